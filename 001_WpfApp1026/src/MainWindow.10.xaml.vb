@@ -1,0 +1,10 @@
+Imports System.Windows
+Imports System.Windows.Controls
+
+Partial Public Class MainWindow
+    Inherits Window
+
+#Region "obj描画"
+#End Region
+
+End Class
