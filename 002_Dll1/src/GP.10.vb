@@ -7,6 +7,10 @@ Imports System.IO
 
 Partial Public Class GP
 
+    ''' <summary>
+    ''' Public Const values are copied into calling code at build time, so a new value takes
+    ''' effect only where that code is rebuilt.
+    ''' </summary>
     Public Const const接近倍率変化度 As Single = 1.3 'マウスホイールによる接近、遠ざかりの倍率
 
 

@@ -190,7 +190,7 @@ Partial Public Class GP
 
         OpenTK.Graphics.OpenGL.GL.Enable(EnableCap.Blend)              'borderで枠
 
-        GL.BlendFunc(BlendingFactor.SrcAlpha, BlendingFactor.OneMinusSrcAlpha)
+        GL.BlendFunc(BlendingFactorSrc.SrcAlpha, BlendingFactorDest.OneMinusSrcAlpha)
 
         OpenTK.Graphics.OpenGL.GL.Disable(EnableCap.Multisample)  '初期状態enableなのでdisableに．光源あたってるように見える．
         OpenTK.Graphics.OpenGL.GL.Enable(EnableCap.DepthTest)   '深度テスト

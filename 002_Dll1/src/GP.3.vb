@@ -11,6 +11,11 @@ Imports OpenTK.Graphics.OpenGL
 
 Partial Public Class GP
 
+    Private Shared _shaderProg As Integer = -1
+    ''' <summary>
+    ''' Until set these hold 0, which GL treats as no program, so using one before the shaders
+    ''' are built draws nothing instead of raising an error here.
+    ''' </summary>
     Public Shared Property shaderProg As Integer
         Get
             Return _shaderProg
@@ -20,6 +25,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _shaderProg_LineObj破線 As Integer = -1
     Public Shared Property shaderProg_LineObj破線 As Integer
         Get
             Return _shaderProg_LineObj破線
@@ -29,6 +35,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _TestshaderProg_球 As Integer = -1
     Public Shared Property TestshaderProg_球 As Integer
         Get
             Return _TestshaderProg_球
@@ -38,6 +45,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _shaderProg_2DTexture As Integer = -1
     Public Shared Property shaderProg_2DTexture As Integer
         Get
             Return _shaderProg_2DTexture
@@ -47,6 +55,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _shaderProg_三角形曲面 As Integer = -1
     Public Shared Property shaderProg_三角形曲面 As Integer
         Get
             Return _shaderProg_三角形曲面
@@ -56,6 +65,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _shaderProg_四角形曲面 As Integer = -1
     Public Shared Property shaderProg_四角形曲面 As Integer
         Get
             Return _shaderProg_四角形曲面
@@ -65,6 +75,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _shaderProg_三四角形1 As Integer = -1
     Public Shared Property shaderProg_三四角形1 As Integer
         Get
             Return _shaderProg_三四角形1
@@ -74,6 +85,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _shaderProg_Circle As Integer = -1
     Public Shared Property shaderProg_Circle As Integer
         Get
             Return _shaderProg_Circle
@@ -83,6 +95,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _shaderProg_LineObj As Integer = -1
     Public Shared Property shaderProg_LineObj As Integer
         Get
             Return _shaderProg_LineObj
@@ -92,6 +105,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _shaderProg_三角形ポリゴン As Integer = -1
     Public Shared Property shaderProg_三角形ポリゴン As Integer
         Get
             Return _shaderProg_三角形ポリゴン
@@ -101,6 +115,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _shaderProg_Tess曲線 As Integer = -1
     Public Shared Property shaderProg_Tess曲線 As Integer
         Get
             Return _shaderProg_Tess曲線
@@ -110,6 +125,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _shaderProg_直線破線3d As Integer = -1
     Public Shared Property shaderProg_直線破線3d As Integer
         Get
             Return _shaderProg_直線破線3d
@@ -119,6 +135,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _shaderProg__エルミート曲線 As Integer = -1
     Public Shared Property shaderProg__エルミート曲線 As Integer
         Get
             Return _shaderProg__エルミート曲線
@@ -128,6 +145,8 @@ Partial Public Class GP
         End Set
     End Property
 
+    'defineData
+    Private Shared _AttribLocation_pos2 As Integer
     Public Shared Property AttribLocation_pos2 As Integer
         Get
             Return _AttribLocation_pos2
@@ -137,6 +156,11 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _AttribLocation_頂点 As Integer
+    ''' <summary>
+    ''' Integer defaults to 0, which is a valid GL attribute location, so an attribute never
+    ''' looked up cannot be told apart from location 0. GL reports a missing attribute as -1.
+    ''' </summary>
     Public Shared Property AttribLocation_頂点 As Integer
         Get
             Return _AttribLocation_頂点
@@ -146,7 +170,8 @@ Partial Public Class GP
         End Set
     End Property
 
-    Public Shared Property AttribLocation_頂点2 As Integer
+    Private Shared _AttribLocation_頂点2 As Integer
+    Public Shared Property AttribLocation_頂点2 As Integer  'LineObj
         Get
             Return _AttribLocation_頂点2
         End Get
@@ -155,6 +180,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _AttribLocation_vec1 As Integer
     Public Shared Property AttribLocation_vec1 As Integer
         Get
             Return _AttribLocation_vec1
@@ -164,6 +190,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _AttribLocation_vec2 As Integer
     Public Shared Property AttribLocation_vec2 As Integer
         Get
             Return _AttribLocation_vec2
@@ -173,6 +200,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _AttribLocation_分割数 As Integer
     Public Shared Property AttribLocation_分割数 As Integer
         Get
             Return _AttribLocation_分割数
@@ -182,6 +210,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _AttribLocation_uv As Integer
     Public Shared Property AttribLocation_uv As Integer
         Get
             Return _AttribLocation_uv
@@ -191,6 +220,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _AttribLocation_color As Integer
     Public Shared Property AttribLocation_color As Integer
         Get
             Return _AttribLocation_color
@@ -200,6 +230,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _AttribLocation_various As Integer
     Public Shared Property AttribLocation_various As Integer
         Get
             Return _AttribLocation_various
@@ -209,6 +240,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _AttribLocation_various2 As Integer
     Public Shared Property AttribLocation_various2 As Integer
         Get
             Return _AttribLocation_various2
@@ -218,6 +250,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _AttribLocation_半径 As Integer
     Public Shared Property AttribLocation_半径 As Integer
         Get
             Return _AttribLocation_半径
@@ -227,6 +260,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _AttribLocation_テクスチャーxy As Integer
     Public Shared Property AttribLocation_テクスチャーxy As Integer
         Get
             Return _AttribLocation_テクスチャーxy
@@ -236,6 +270,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _AttribLocation_normal As Integer
     Public Shared Property AttribLocation_normal As Integer
         Get
             Return _AttribLocation_normal
@@ -245,6 +280,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _ハンドルポイント最大数 As Integer = (1 << 20) - 1
     Public Shared Property ハンドルポイント最大数 As Integer
         Get
             Return _ハンドルポイント最大数
@@ -254,6 +290,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _線最大数 As Integer = (1 << 20) - 1
     Public Shared Property 線最大数 As Integer
         Get
             Return _線最大数
@@ -263,6 +300,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _OpenGL_最大テクスチャー数 As Integer
     Public Shared Property OpenGL_最大テクスチャー数 As Integer
         Get
             Return _OpenGL_最大テクスチャー数
@@ -272,6 +310,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _OpenGL_バージョン情報 As Single
     Public Shared Property OpenGL_バージョン情報 As Single
         Get
             Return _OpenGL_バージョン情報
@@ -281,6 +320,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _Mat4_Viewport As Integer() = New Integer(3) {}
     Public Shared Property Mat4_Viewport As Integer()
         Get
             Return _Mat4_Viewport
@@ -290,6 +330,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _Mat4_viewProjection As OpenTK.Matrix4
     Public Shared Property Mat4_viewProjection As OpenTK.Matrix4
         Get
             Return _Mat4_viewProjection
@@ -299,6 +340,11 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _projectionMatrix As OpenTK.Matrix4
+    ''' <summary>
+    ''' Matrix4 is a structure whose default is all zeros, not identity, so a matrix read before
+    ''' it is first computed maps every vertex to the origin.
+    ''' </summary>
     Public Shared Property projectionMatrix As OpenTK.Matrix4
         Get
             Return _projectionMatrix
@@ -308,6 +354,9 @@ Partial Public Class GP
         End Set
     End Property
 
+    'パース(Perspective)
+    Private Shared _Perspective縦横比率 As Single
+    ''' <summary>パースペクティブ幅を高さからの比率で決める</summary>
     Public Shared Property Perspective縦横比率 As Single
         Get
             Return _Perspective縦横比率
@@ -317,7 +366,8 @@ Partial Public Class GP
         End Set
     End Property
 
-    Public Shared Property PerspectiveFovy As Single
+    Private Shared _PerspectiveFovy As Single
+    Public Shared Property PerspectiveFovy As Single  '視野角
         Get
             Return _PerspectiveFovy
         End Get
@@ -326,6 +376,8 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _Ortho視体積幅 As Single
+    ''' <summary>平行表示での視体積の幅</summary>
     Public Shared Property Ortho視体積幅 As Single
         Get
             Return _Ortho視体積幅
@@ -335,6 +387,8 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _Ortho視体積高さ As Single
+    ''' <summary>平行表示での視体積の高さ</summary>
     Public Shared Property Ortho視体積高さ As Single
         Get
             Return _Ortho視体積高さ
@@ -344,6 +398,8 @@ Partial Public Class GP
         End Set
     End Property
 
+    '描画速度フレーム毎の時間
+    Private Shared _描画速度fps As Double
     Public Shared Property 描画速度fps As Double
         Get
             Return _描画速度fps
@@ -353,6 +409,8 @@ Partial Public Class GP
         End Set
     End Property
 
+    'ラバーバンドボックス
+    Private Shared _v_position_g As Single() = {0.5F, 0.5F, -0.5F, 0.5F, -0.5F, -0.5F, 0.5F, -0.5F}
     Public Shared Property v_position_g As Single()
         Get
             Return _v_position_g
@@ -362,6 +420,11 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _v_position_g_ドラッグ開始時 As Single()
+    ''' <summary>
+    ''' Arrays are reference types, so assigning v_position_g here shares one array, and later
+    ''' edits to it show through. A snapshot taken at drag start needs a separate copy.
+    ''' </summary>
     Public Shared Property v_position_g_ドラッグ開始時 As Single()
         Get
             Return _v_position_g_ドラッグ開始時
@@ -371,6 +434,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _v_uv_g As Single() = {1, 0, 0, 0, 0, 1, 1, 1}
     Public Shared Property v_uv_g As Single()
         Get
             Return _v_uv_g
@@ -380,6 +444,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _顔投影TB As 顔投影ToolBox
     Public Shared Property 顔投影TB As 顔投影ToolBox
         Get
             Return _顔投影TB
@@ -389,6 +454,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _多角形反転管理TB As 多角形反転管理ToolBox
     Public Shared Property 多角形反転管理TB As 多角形反転管理ToolBox
         Get
             Return _多角形反転管理TB
@@ -398,6 +464,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _多角形解除TB As 多角形解除ToolBox
     Public Shared Property 多角形解除TB As 多角形解除ToolBox
         Get
             Return _多角形解除TB
@@ -407,6 +474,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _円形HPTB As 円形HPToolBox
     Public Shared Property 円形HPTB As 円形HPToolBox
         Get
             Return _円形HPTB
@@ -416,6 +484,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _背景画像TB As 背景画像ToolBox
     Public Shared Property 背景画像TB As 背景画像ToolBox
         Get
             Return _背景画像TB
@@ -425,6 +494,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _ブロック変形TB As ブロック変形ToolBox
     Public Shared Property ブロック変形TB As ブロック変形ToolBox
         Get
             Return _ブロック変形TB
@@ -434,6 +504,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _テクスチャー編集TB As テクスチャー編集ToolBox
     Public Shared Property テクスチャー編集TB As テクスチャー編集ToolBox
         Get
             Return _テクスチャー編集TB
@@ -443,6 +514,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _ショートカットキー表示TB As ショートカットキー表示ToolBox
     Public Shared Property ショートカットキー表示TB As ショートカットキー表示ToolBox
         Get
             Return _ショートカットキー表示TB
@@ -452,6 +524,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _テクスチャー選択TB As テクスチャー選択ToolBox
     Public Shared Property テクスチャー選択TB As テクスチャー選択ToolBox
         Get
             Return _テクスチャー選択TB
@@ -461,6 +534,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _char選択TB As char選択ToolBox
     Public Shared Property char選択TB As char選択ToolBox
         Get
             Return _char選択TB
@@ -470,6 +544,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _SVG出力TB As SVG出力ToolBox
     Public Shared Property SVG出力TB As SVG出力ToolBox
         Get
             Return _SVG出力TB
@@ -479,6 +554,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _線チューブ化TB As 線チューブ化ToolBox
     Public Shared Property 線チューブ化TB As 線チューブ化ToolBox
         Get
             Return _線チューブ化TB
@@ -488,6 +564,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _ログ表示TB As ログ表示ToolBox
     Public Shared Property ログ表示TB As ログ表示ToolBox
         Get
             Return _ログ表示TB
@@ -497,6 +574,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _オプションTB As オプションToolBox
     Public Shared Property オプションTB As オプションToolBox
         Get
             Return _オプションTB
@@ -506,6 +584,9 @@ Partial Public Class GP
         End Set
     End Property
 
+    '美しい角度用
+    Private Shared _垂直方向ベクトル As New Point3DUser(0, 1, 0)
+    ''' <summary>カメラ初期配置で画面上方向に対応する世界座標での方向</summary>
     Public Shared Property 垂直方向ベクトル As Point3DUser
         Get
             Return _垂直方向ベクトル
@@ -515,6 +596,8 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _水平方向ベクトル As New Point3DUser(0, 0, -1)
+    ''' <summary>カメラ初期配置で画面右方向に対応する世界座標での方向</summary>
     Public Shared Property 水平方向ベクトル As Point3DUser
         Get
             Return _水平方向ベクトル
@@ -524,6 +607,8 @@ Partial Public Class GP
         End Set
     End Property
 
+    'ブロック選択
+    Private Shared _ブロック選択移動 As Boolean
     Public Shared Property ブロック選択移動 As Boolean
         Get
             Return _ブロック選択移動
@@ -533,6 +618,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _ブロック選択重心 As New Point3DUser(0, 0, 0)
     Public Shared Property ブロック選択重心 As Point3DUser
         Get
             Return _ブロック選択重心
@@ -542,6 +628,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _ブロック選択された点 As New HashSet(Of Integer)
     Public Shared Property ブロック選択された点 As HashSet(Of Integer)
         Get
             Return _ブロック選択された点
@@ -551,6 +638,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _glControl_Load_戻り値 As Integer = -1
     Public Shared Property glControl_Load_戻り値 As Integer
         Get
             Return _glControl_Load_戻り値
@@ -560,6 +648,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _IsResize完了 As Boolean
     Public Shared Property IsResize完了 As Boolean
         Get
             Return _IsResize完了
@@ -569,6 +658,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _IsOnResize As Boolean
     Public Shared Property IsOnResize As Boolean
         Get
             Return _IsOnResize
@@ -578,6 +668,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _破線描画用線座標 As New List(Of System.Windows.Point)
     Public Shared Property 破線描画用線座標 As List(Of System.Windows.Point)
         Get
             Return _破線描画用線座標
@@ -587,6 +678,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _Is選択範囲選択中 As Boolean
     Public Shared Property Is選択範囲選択中 As Boolean
         Get
             Return _Is選択範囲選択中
@@ -596,6 +688,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _追加線起点HP As Integer
     Public Shared Property 追加線起点HP As Integer
         Get
             Return _追加線起点HP
@@ -605,6 +698,11 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _マウスポイント_前 As System.Drawing.Point
+    ''' <summary>
+    ''' System.Drawing.Point is also a structure. Both start at (0, 0) and can only be replaced
+    ''' as a whole through these properties.
+    ''' </summary>
     Public Shared Property マウスポイント_前 As System.Drawing.Point
         Get
             Return _マウスポイント_前
@@ -614,6 +712,7 @@ Partial Public Class GP
         End Set
     End Property
 
+    Private Shared _マウスポイント0 As System.Drawing.Point
     Public Shared Property マウスポイント0 As System.Drawing.Point
         Get
             Return _マウスポイント0
@@ -624,6 +723,8 @@ Partial Public Class GP
     End Property
 
 
+    '点ハイライト表示
+    Private Shared _点ハイライト表示集合 As New List(Of Tuple(Of Point3DUser, Integer))
     Public Shared Property 点ハイライト表示集合 As List(Of Tuple(Of Point3DUser, Integer))
         Get
             Return _点ハイライト表示集合
@@ -634,8 +735,11 @@ Partial Public Class GP
     End Property
 
 
+    Private Shared _テクスチャー画像キャッシュ As New List(Of Tuple(Of String, BitmapImage))
     ''' <summary>
     ''' Entries are path and decoded image pairs, filled by getキャッシュ画像.
+    ''' A List accepts the same path twice and is searched item by item. Nothing here prevents
+    ''' duplicate entries.
     ''' </summary>
     Public Shared Property テクスチャー画像キャッシュ As List(Of Tuple(Of String, BitmapImage))
         Get
@@ -646,7 +750,11 @@ Partial Public Class GP
         End Set
     End Property
 
-    Public Shared Property 表示状態記号 As Object
+    ''' <summary>
+    ''' This is typed as Object, so with Option Strict On every use needs an explicit conversion
+    ''' to its real type.
+    ''' </summary>
+    Public Shared Property 表示状態記号 As Object  'Vertexシェーダーとフラグメントシェーダーへのスイッチ
 
     'バイト配列からCursorオブジェクトを作成する
     Public Shared Function CreateCursorFromByteArray2(ByVal binary As Byte()) As Cursor

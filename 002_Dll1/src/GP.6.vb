@@ -30,7 +30,7 @@ Partial Public Class GP
         End If
 
         追加線起点HP = マウスが乗ったObj.ID
-        操作モード = Gdata._switch操作モード.追加ベジエ制御点
+        操作モード = 操作モードType.ベジエ曲線追加
     End Sub
 #End Region
 
@@ -52,7 +52,7 @@ Partial Public Class GP
         End If
 
         追加線起点HP = マウスが乗ったObj.ID
-        操作モード = Gdata._switch操作モード.追加直線
+        操作モード = 操作モードType.直線追加
     End Sub
 #End Region
 #End Region

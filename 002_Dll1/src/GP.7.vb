@@ -148,7 +148,7 @@ Partial Public Class GP
                 背景色下地用data.AddRange(makeLineData_直線(New Point3DUser(CSng(v0.X), CSng(v0.Y), 0), New Point3DUser(CSng(v3.X), CSng(v3.Y), 0), Brushes.White, 1, 0, False))
                 ' One pixel in normalized device coordinates, since that space spans 2 across the
                 ' viewport. For an 800x600 viewport this is max(0.0025, 0.00333) = 0.00333.
-                Dim 距離 As Double = Enumerable.Max({2 / Mat4_Viewport(2), 2 / Mat4_Viewport(3)})
+                Dim 距離 As Double = Math.Max(2 / Mat4_Viewport(2), 2 / Mat4_Viewport(3))
                 '内線
 
                 背景色下地用data.AddRange(makeLineData_直線(New Point3DUser(CSng(v1.X - 距離), CSng(v1.Y + 距離), 0), New Point3DUser(CSng(v0.X + 距離), CSng(v0.Y + 距離), 0), f色, 1, 0, False))

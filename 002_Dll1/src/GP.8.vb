@@ -176,7 +176,7 @@ Partial Public Class GP
         Dim vv1 As Vector3 = New Vector3(p1.x, p1.y, p1.z)
         Dim vv2 As Vector3 = New Vector3(p2.x, p2.y, p2.z)
 
-        Return Vector3.Distance(vv1, vv2)
+        Return (vv1 - vv2).Length
     End Function
 
     Public Shared Sub drawエルミート1(ByRef po2 As Single())

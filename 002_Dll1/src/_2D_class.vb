@@ -113,6 +113,20 @@ Public Class 線2D_class
     End Function
 
     ''' <summary>
+    ''' 線の端点(起点または終点)がindexの点である
+    ''' </summary>
+    Public Function 点index_共有している(index As Integer) As Boolean
+        Return Me.起点Index = index OrElse Me.終点Index = index
+    End Function
+
+    ''' <summary>
+    ''' 同じ起点、終点、制御点のベジエ線である(追加済みの線と重なる)
+    ''' </summary>
+    Public Function ベジエ最適化(起点 As Integer, 終点 As Integer, 制御点 As Integer) As Boolean
+        Return Me.type1 = 線2DType1.ベジエ AndAlso Me.起点Index = 起点 AndAlso Me.終点Index = 終点 AndAlso Me.制御点Index = 制御点
+    End Function
+
+    ''' <summary>
     ''' Copies only the indices and types. The constructor resets all four flags to False.
     ''' </summary>
     Public Function makeClone() As 線2D_class
@@ -164,8 +178,8 @@ Public Class 線2D_class
             str_線2D = str_線2D & " 直線"
             str_線2D = str_線2D & String.Format(" 起点:{0} 終点:{1}", Me.起点Index, Me.終点Index)
         End If
-        ' Any type2 other than 実線 is shown as 補助線.
-        If Me.type2 <> 線2DType2.実線 Then
+        ' Any type2 other than 通常 is shown as 補助線.
+        If Me.type2 <> 線2DType2.通常 Then
             str_線2D = str_線2D & " 補助線"
         Else
             str_線2D = str_線2D & " 実線"

@@ -23,6 +23,14 @@ Public Class 多角形基本Class
     Public Property IsLocked As Boolean = False
 
     Public Property FG1 As Byte
+    ''' <summary>
+    ''' 辺(線2D_arrの位置)のリスト
+    ''' </summary>
+    Public ReadOnly Property AR1 As List(Of Integer)
+        Get
+            Return 辺.ToList
+        End Get
+    End Property
 
     ''' <summary>
     ''' Copies into sendto's existing arrays, so they must hold at least 角数 entries. Only the first

@@ -19,9 +19,9 @@ Public Class 表裏反転表示要素Class
     Public Function get多角形名(ByVal i As Byte)
         Dim result
         Select Case i
-            Case 色Class.種別.Lips
+            Case Enum多角形種別.Lips型
                 result = "Lips形"
-            Case 色Class.種別.sankaku
+            Case Enum多角形種別.三角形
                 result = "三角形"
             ' Every kind other than Lips or sankaku, including unknown values, is named a
             ' quadrilateral.

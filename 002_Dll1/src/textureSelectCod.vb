@@ -103,7 +103,7 @@ Public Class テクスチャー選択ToolBox
                     Me.選択された番号 = list1.First.Item1
                 End If
             Else
-                list0.Sort(AddressOf テクスチャー貼り付けClass.comp1)
+                list0.Sort(テクスチャー貼り付けClass.comp1)
                 Me.選択された番号 = list0.Last.Item1
             End If
         End If
@@ -163,7 +163,7 @@ Public Class テクスチャー選択ToolBox
         Dim uc As grid_user1 = Nothing
 
         WP外.Children.Clear()
-        GP.登録テクスチャー.Sort(AddressOf テクスチャー貼り付けClass.comp1)
+        GP.登録テクスチャー.Sort(テクスチャー貼り付けClass.comp1)
         Dim b_Selected As Boolean = False
         Dim str As String = ""
         For i = 1 To GP.OpenGL_最大テクスチャー数 - 1
@@ -257,7 +257,7 @@ Public Class テクスチャー選択ToolBox
         '数値をセットした文字列
         Dim str2 As String
         Dim list As New List(Of Tuple(Of Integer, String, Boolean, Single))
-        GP.登録テクスチャー.Sort(AddressOf テクスチャー貼り付けClass.comp1)
+        GP.登録テクスチャー.Sort(テクスチャー貼り付けClass.comp1)
         Dim itemTex As Tuple(Of Integer, String, Boolean, Single)
         Dim itemBG As Tuple(Of Integer, String, Boolean, Single)
         For Each item In WP外.Children
@@ -277,7 +277,7 @@ Public Class テクスチャー選択ToolBox
         Next
         encode = System.Text.Encoding.GetEncoding("Shift_JIS")
 
-        list.Sort(AddressOf テクスチャー貼り付けClass.comp1)
+        list.Sort(テクスチャー貼り付けClass.comp1)
         '情報ファイル書き込み
         For Each item In list
             itemTex = GP.登録テクスチャー_カバー.Find(Function(c) c.Item1 = item.Item1)

@@ -103,18 +103,18 @@ Public Class SVG出力ToolBox
         SVG_PreView(False, False)
     End Sub
 
-    Private Sub BO_h1_MouseLeftButtonUp(sender As Object, e As Input.MouseButtonEventArgs) Handles BO_h1.MouseLeftButtonUp
+    Private Sub BO_h1_MouseLeftButtonUp(sender As Object, e As System.Windows.Input.MouseButtonEventArgs) Handles BO_h1.MouseLeftButtonUp
         色変更0(BO_h1, 設定０.SVG実線表示色)
     End Sub
 
-    Private Sub BO_h2_MouseLeftButtonUp(sender As Object, e As Input.MouseButtonEventArgs) Handles BO_h2.MouseLeftButtonUp
+    Private Sub BO_h2_MouseLeftButtonUp(sender As Object, e As System.Windows.Input.MouseButtonEventArgs) Handles BO_h2.MouseLeftButtonUp
         色変更0(BO_h2, 設定０.SVG補助線表示色)
     End Sub
-    Private Sub BO_s1_MouseLeftButtonUp(sender As Object, e As Input.MouseButtonEventArgs) Handles BO_s1.MouseLeftButtonUp
+    Private Sub BO_s1_MouseLeftButtonUp(sender As Object, e As System.Windows.Input.MouseButtonEventArgs) Handles BO_s1.MouseLeftButtonUp
         色変更0(BO_s1, 設定０.SVG実線出力色)
     End Sub
 
-    Private Sub BO_s2_MouseLeftButtonUp(sender As Object, e As Input.MouseButtonEventArgs) Handles BO_s2.MouseLeftButtonUp
+    Private Sub BO_s2_MouseLeftButtonUp(sender As Object, e As System.Windows.Input.MouseButtonEventArgs) Handles BO_s2.MouseLeftButtonUp
         色変更0(BO_s2, 設定０.SVG補助線出力色)
     End Sub
 
@@ -202,7 +202,7 @@ Public Class SVG出力ToolBox
         SVG_PreView0(True, False)
 
         Dim str1 As String = ""
-        For Each str In SVG_Lines
+        For Each str As String In SVG_Lines
 
 
             str1 = str1 + str + vbCrLf
@@ -913,11 +913,11 @@ skip1:
         Await Task.Delay(4)
 
         Select Case e.Key
-            Case Input.Key.F1
+            Case System.Windows.Input.Key.F1
                 Dim IsWF As Boolean = Not MainW_CB_Isワイヤーフレーム表示.IsChecked
                 MainW_CB_Isワイヤーフレーム表示.IsChecked = IsWF
                 drawobj()
-            Case Input.Key.D2
+            Case System.Windows.Input.Key.D2
                 Dim Is点 As Boolean = Not MainW_CB_Is点表示.IsChecked
                 MainW_CB_Is点表示.IsChecked = Is点
                 drawobj()

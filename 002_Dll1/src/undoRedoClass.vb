@@ -112,7 +112,7 @@ Public Class undoRedoClass
     ''' The snapshot is the state undo will return to, so this must run before the edit changes the
     ''' parts named in mode. A new entry clears the redo history.
     ''' </summary>
-    Shared Sub addNew(mode As Integer())
+    Shared Sub addNew(ParamArray mode As Integer())
         Dim savedata As New List(Of Byte)
         アプリ保存情報.Isデーター改変 = True
         Dim i As Integer
@@ -213,7 +213,7 @@ Public Class undoRedoClass
                 Case 5
                     result.Add(5)
                     result.AddRange(strTobytes(多角形表裏反転Class.要素第一次.Count.ToString))
-                    For Each str In 多角形表裏反転Class.要素第一次
+                    For Each str As String In 多角形表裏反転Class.要素第一次
                         result.AddRange(strTobytes(str))
                     Next
 
@@ -342,7 +342,7 @@ Public Class undoRedoClass
                         End If
                         ' Lines whose point indices fall outside the restored point list are
                         ' dropped rather than added.
-                        If line1.起点Index <= ハンドルポイント.Count - 1 AndAlso line1.起点Index <= ハンドルポイント.Count - 1 Then
+                        If line1.起点Index <= ハンドルポイント.Count - 1 AndAlso line1.終点Index <= ハンドルポイント.Count - 1 Then
                             If Not (line1.type1 = 線2DType1.ベジエ AndAlso line1.制御点Index > ハンドルポイント.Count - 1) Then
                                 線2D_arr_Add(line1)
                             End If
