@@ -40,6 +40,10 @@ Partial Public Class GP
     '多角形前後スライダー値(パーツ(アニメーション)用)
     Public Shared Property getSli_多角形前後Value() As Single
     'MainWindow(GUIコントロール包含)
+    ''' <summary>
+    ''' MainWindow_Closingがツールボックスを閉じる間True。それ以外でタイトルバーから閉じたツールボックスは非表示になる
+    ''' </summary>
+    Public Shared Property Is終了処理中 As Boolean = False
     Public Shared Property MainWindow As Object '本体ウインドへの参照(メインスレッドで作成した本体ウインドの参照を別スレッドのウインドから呼ぶと例外エラーになることがあるので)
     'Canvas反転中
     Public Shared Property 線2D_arr As New List(Of 線2D_class)
