@@ -22,6 +22,26 @@ Partial Public Class MainWindow
     Inherits Window
     Implements System.Windows.Markup.IComponentConnector
 
+    Private _contentLoaded As Boolean
+
+    ''' <summary>
+    ''' InitializeComponent
+    ''' </summary>
+    <System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+     System.CodeDom.Compiler.GeneratedCodeAttribute("PresentationBuildTasks", "4.0.0.0")>  _
+    Public Sub InitializeComponent() Implements System.Windows.Markup.IComponentConnector.InitializeComponent
+        If _contentLoaded Then
+            Return
+        End If
+        _contentLoaded = true
+        Dim resourceLocater As System.Uri = New System.Uri("/WpfApp1026;component/mainwindow.xaml", System.UriKind.Relative)
+        
+        #ExternalSource("..\..\MainWindow.xaml",1)
+        System.Windows.Application.LoadComponent(Me, resourceLocater)
+        
+        #End ExternalSource
+    End Sub
+
     ''' <summary>
     ''' Runs once for each element in MainWindow.xaml that has an x:Name or an event attribute,
     ''' receiving that element's connection id and the live object. Each id has exactly one branch,

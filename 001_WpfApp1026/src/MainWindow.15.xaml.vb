@@ -380,4 +380,20 @@ Partial Public Class MainWindow
         End If
     End Sub
 
+    ''' <summary>
+    ''' ツールリボンの上書きセーブボタンの有効、無効(ライブラリからも呼ばれる)
+    ''' </summary>
+    Public Sub BT上書きセーブChgEnable(ByVal Is有効 As Boolean)
+        For Each ボタン In CV1.Children.OfType(Of ButtonUser1)()
+            If ボタン.Name.EndsWith("上書きセーブ") Then ボタン.IsEnabled = Is有効
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' オプションで変えたボタンサイズでツールリボンを作り直す(ライブラリから呼ばれる)
+    ''' </summary>
+    Public Sub change_ボタンサイズ()
+        ツールリボン設置()
+    End Sub
+
 End Class

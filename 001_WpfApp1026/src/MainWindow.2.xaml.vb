@@ -270,14 +270,14 @@ Partial Public Class MainWindow
             GP.ハンドルポイントclone.Add(se.makeClone)
         Next
 
-        If マウスが乗ったObj.IsValid And マウスが乗ったObj.選択要素種別 = Dll_1.マウスが乗ったObj.マウスが乗ったObj種別.マウスが乗ったObj_点 Then
+        If マウスが乗ったObj.IsValid And マウスが乗ったObj.選択要素種別 = Dll_1.マウスが乗ったObj.マウスが乗ったObj種別.ハンドルポイント Then
             ' Points are recorded for undo only outside select and fill modes, and only while
             ' BT_Del選択 is drawn at more than half opacity.
             If Dll_1.GP.操作モード <> TB2_ListboxNo.選択 AndAlso Dll_1.GP.操作モード <> TB2_ListboxNo.塗りつぶし AndAlso BT_Del選択.Opacity > 0.5 Then
                 '線がドラッグ移動された時 と 線選択解除時（ただのクリック）は別処理
                 undoRedoClass.addNew(0)
             End If
-        ElseIf マウスが乗ったObj.IsValid And マウスが乗ったObj.選択要素種別 = Dll_1.マウスが乗ったObj.マウスが乗ったObj種別.マウスが乗ったObj_画像 Then
+        ElseIf マウスが乗ったObj.IsValid And マウスが乗ったObj.選択要素種別 = Dll_1.マウスが乗ったObj.マウスが乗ったObj種別.背景画像 Then
             'ドラッグ開始点glHostコントロール内座標
             '画像左下とドラッグ開始点の関係を調べる
             Dim p As System.Drawing.Point = e.Location
@@ -296,7 +296,7 @@ Partial Public Class MainWindow
             GP.v_position_g_ドラッグ開始時 = vlist.ToArray '値渡し
 
             undoRedoClass.addNew(1)
-        ElseIf マウスが乗ったObj.IsValid And マウスが乗ったObj.選択要素種別 = Dll_1.マウスが乗ったObj.マウスが乗ったObj種別.マウスが乗ったObj_画像ハンドル Then
+        ElseIf マウスが乗ったObj.IsValid And マウスが乗ったObj.選択要素種別 = Dll_1.マウスが乗ったObj.マウスが乗ったObj種別.背景画像ハンドルポイント Then
             Dim p As System.Drawing.Point = e.Location
             Dim v_x As Single = (2 * p.X / GP.Mat4_Viewport(2) - 1)
             Dim v_y As Single = (-2 * p.Y / GP.Mat4_Viewport(3) + 1)
@@ -308,12 +308,12 @@ Partial Public Class MainWindow
             GP.v_position_g_ドラッグ開始時 = vlist.ToArray '値渡し
 
             undoRedoClass.addNew(1)
-        ElseIf マウスが乗ったObj.IsValid And マウスが乗ったObj.選択要素種別 = Dll_1.マウスが乗ったObj.マウスが乗ったObj種別.マウスが乗ったObj_線 Then
+        ElseIf マウスが乗ったObj.IsValid And マウスが乗ったObj.選択要素種別 = Dll_1.マウスが乗ったObj.マウスが乗ったObj種別.線 Then
             If GP.線2D_arr(マウスが乗ったObj.ID).IsBLKSelect Then
                 GP.ブロック選択移動 = True
                 undoRedoClass.addNew(0)
             End If
-        ElseIf マウスが乗ったObj.IsValid And マウスが乗ったObj.選択要素種別 = Dll_1.マウスが乗ったObj.マウスが乗ったObj種別.マウスが乗ったObj_多角形 Then
+        ElseIf マウスが乗ったObj.IsValid And マウスが乗ったObj.選択要素種別 = Dll_1.マウスが乗ったObj.マウスが乗ったObj種別.面 Then
             Dim 多角形 = マウスが乗ったObj.選択された多角形()
             If 多角形 IsNot Nothing Then
                 Dim 辺ID = 多角形.辺(0)
@@ -329,7 +329,7 @@ Partial Public Class MainWindow
                 End If
             End If
         Else
-            If マウスが乗ったObj.IsValid AndAlso マウスが乗ったObj.選択要素種別 = Dll_1.マウスが乗ったObj.マウスが乗ったObj種別.マウスが乗ったObj_円形HP Then
+            If マウスが乗ったObj.IsValid AndAlso マウスが乗ったObj.選択要素種別 = Dll_1.マウスが乗ったObj.マウスが乗ったObj種別.円形ハンドルポイント Then
                 Dim n As Integer = 円形ハンドルポイント管理.最後にポイントした点
                 ' -1 means no circular handle has been pointed at, so nothing is recorded.
                 If n > -1 Then
@@ -343,7 +343,7 @@ Partial Public Class MainWindow
             If GP.線2D_arr.Exists(Function(c) c.IsBLKSelect) Then
                 'ブロック移動がドラッグでなく始まる時
                 undoRedoClass.addNew(0)
-            ElseIf マウスが乗ったObj.IsValid And マウスが乗ったObj.選択要素種別 = Dll_1.マウスが乗ったObj.マウスが乗ったObj種別.マウスが乗ったObj_光源 Then
+            ElseIf マウスが乗ったObj.IsValid And マウスが乗ったObj.選択要素種別 = Dll_1.マウスが乗ったObj.マウスが乗ったObj種別.光源 Then
                 uprojectLIB.Mat4__viewProjection = GP.Mat4_viewProjection
                 uprojectLIB.Mat4__Viewport = GP.Mat4_Viewport
                 Dim psts As Point = uprojectLIB._2D投影(GP.光源位置, GP.pan) 'pstsは光源スクリーン座標
@@ -415,7 +415,7 @@ Partial Public Class MainWindow
             End If
         End If
 
-        If マウスが乗ったObj.IsValid AndAlso マウスが乗ったObj.選択要素種別 = Dll_1.マウスが乗ったObj.マウスが乗ったObj種別.マウスが乗ったObj_点 Then
+        If マウスが乗ったObj.IsValid AndAlso マウスが乗ったObj.選択要素種別 = Dll_1.マウスが乗ったObj.マウスが乗ったObj種別.ハンドルポイント Then
 
             Dll_1.GP.最後にクリックされた点 = マウスが乗ったObj.ID
             ' The slider is reset to 0 for the newly clicked point without its ValueChanged
@@ -425,10 +425,10 @@ Partial Public Class MainWindow
             Disable_slider_ValueChanged = False
         End If
 
-        If マウスが乗ったObj.IsValid = False OrElse マウスが乗ったObj.選択要素種別 = Dll_1.マウスが乗ったObj.マウスが乗ったObj種別.マウスが乗ったObj_多角形 Then
+        If マウスが乗ったObj.IsValid = False OrElse マウスが乗ったObj.選択要素種別 = Dll_1.マウスが乗ったObj.マウスが乗ったObj種別.面 Then
 
 
-            If マウスが乗ったObj.IsValid And マウスが乗ったObj.選択要素種別 = Dll_1.マウスが乗ったObj.マウスが乗ったObj種別.マウスが乗ったObj_多角形 Then
+            If マウスが乗ったObj.IsValid And マウスが乗ったObj.選択要素種別 = Dll_1.マウスが乗ったObj.マウスが乗ったObj種別.面 Then
                 'shift キーを押しながら多角形クリック → その多角形のテクスチャー選択を切り替える
                 If Keyboard.IsKeyDown(Key.LeftShift) OrElse Keyboard.IsKeyDown(Key.RightShift) Then
                     Dim cp = マウスが乗ったObj.選択された多角形()

@@ -30,11 +30,6 @@ Partial Public Class MainWindow
         End Set
     End Property
 
-    Property Disable_slider_ValueChanged As Boolean
-    Property IsSpaceKeyPushed As Boolean
-    Property mouse中ボタン_isDrag As Boolean
-    Property mouse_isDrag As Boolean
-
     Private Sub sli_点前後_ValueChanged(sender As Object, e As RoutedPropertyChangedEventArgs(Of Double)) Handles sli_点前後.ValueChanged
         If Disable_slider_ValueChanged Then Return
         Dim 方向v As New Vector3
@@ -72,7 +67,6 @@ Partial Public Class MainWindow
         sli_点前後valueOLD = CSng(sli_点前後.Value)
         GP.drawobj()
     End Sub
-    Property sli_点前後valueOLD As Single
     Private Sub sli_点前後_MouseEnter(sender As Object, e As MouseEventArgs) Handles sli_点前後.MouseEnter
         Dim 注視点 = GP.最後にクリックされた点
         Dim Nextv As New Vector3
@@ -181,11 +175,11 @@ Partial Public Class MainWindow
                         Dim 中間点3D = GP.get中間点3D(GP.ハンドルポイント(GP.追加線起点HP).point_3D, GP.ハンドルポイント(idx).point_3D)
                         Dim 中間点HP = New ハンドルポイントclass(中間点3D, 0)
                         GP.ハンドルポイント_add(中間点HP)
-                        Dim New線2D = New 線2D_class(GP.追加線起点HP, GP.ハンドルポイント.Count - 1, idx, 線2DType1.ベジュ曲線, 線2DType2.実線)
+                        Dim New線2D = New 線2D_class(GP.追加線起点HP, GP.ハンドルポイント.Count - 1, idx, 線2DType1.ベジエ, 線2DType2.通常)
                         GP.線2D_arr_Add(New線2D)
                     Else
                         ' Straight lines get control index 0.
-                        Dim New線2D = New 線2D_class(GP.追加線起点HP, 0, idx, 線2DType1.直線, 線2DType2.実線)
+                        Dim New線2D = New 線2D_class(GP.追加線起点HP, 0, idx, 線2DType1.直線, 線2DType2.通常)
                         GP.線2D_arr_Add(New線2D)
                     End If
                     組み合わせテストClass.三角形四角形抽出(1)
@@ -201,10 +195,10 @@ Partial Public Class MainWindow
                         Dim 中間点3D = GP.get中間点3D(GP.ハンドルポイント(GP.追加線起点HP).point_3D, GP.ハンドルポイント(idx).point_3D)
                         Dim 中間点HP = New ハンドルポイントclass(中間点3D, 0)
                         GP.ハンドルポイント_add(中間点HP)
-                        Dim New線2D = New 線2D_class(GP.追加線起点HP, GP.ハンドルポイント.Count - 1, idx, 線2DType1.ベジュ曲線, 線2DType2.実線)
+                        Dim New線2D = New 線2D_class(GP.追加線起点HP, GP.ハンドルポイント.Count - 1, idx, 線2DType1.ベジエ, 線2DType2.通常)
                         GP.線2D_arr_Add(New線2D)
                     Else
-                        Dim New線2D = New 線2D_class(GP.追加線起点HP, 0, idx, 線2DType1.直線, 線2DType2.実線)
+                        Dim New線2D = New 線2D_class(GP.追加線起点HP, 0, idx, 線2DType1.直線, 線2DType2.通常)
                         GP.線2D_arr_Add(New線2D)
                     End If
                 End If
@@ -221,7 +215,7 @@ Partial Public Class MainWindow
             If マウスが乗ったObj.IsValid Then
                 If マウスが乗ったObj.選択要素種別 = マウスが乗ったObj.マウスが乗ったObj種別.ハンドルポイント Then
                     GP.右クリック処理1_ハンドルポイント()
-                ElseIf マウスが乗ったObj.選択要素種別 = マウスが乗ったObj.マウスが乗ったObj種別.線分 Then
+                ElseIf マウスが乗ったObj.選択要素種別 = マウスが乗ったObj.マウスが乗ったObj種別.線 Then
                     GP.右クリック処理2_線()
                 ElseIf マウスが乗ったObj.選択要素種別 = マウスが乗ったObj.マウスが乗ったObj種別.面 Then
                     GP.右クリック処理3_面()
@@ -384,7 +378,7 @@ Partial Public Class MainWindow
             Dim b = 読み替え配列(p.zix)
             ' Bezier lines whose control index is out of range are skipped. cix is checked before
             ' it is mapped.
-            If p.tp1 = 線2DType1.ベジュ曲線 AndAlso (p.cix < 0 OrElse p.cix > GP.ハンドルポイント.Count - 1) Then Continue For
+            If p.tp1 = 線2DType1.ベジエ AndAlso (p.cix < 0 OrElse p.cix > GP.ハンドルポイント.Count - 1) Then Continue For
             ' A negative control index stays -1 and is not mapped.
             Dim c As Integer = If(p.cix < 0, -1, 読み替え配列(p.cix))
             If 0 <= a AndAlso a <= GP.ハンドルポイント.Count - 1 AndAlso
@@ -436,7 +430,7 @@ Partial Public Class MainWindow
             If p.起点Index > GP.ハンドルポイント.Count - 1 OrElse
                p.終点Index > GP.ハンドルポイント.Count - 1 OrElse
             p.起点Index = p.終点Index OrElse
-           (p.type1 = 線2DType1.ベジュ曲線 AndAlso p.制御点Index > GP.ハンドルポイント.Count - 1) Then
+           (p.type1 = 線2DType1.ベジエ AndAlso p.制御点Index > GP.ハンドルポイント.Count - 1) Then
                 GP.線2D_arr.RemoveAt(idx)
             End If
         Next
@@ -490,10 +484,7 @@ Partial Public Class MainWindow
     End Sub
 #Region "ディスクラシマー"
 
-    Private Property IsOnsli_点前後 As Integer
-
 #End Region
 
-    Private Property ブロックコピー用点arrBK As List(Of Integer)
 
 End Class

@@ -63,7 +63,7 @@ Partial Public Class MainWindow
                     Exit Sub
                 ElseIf マウスが乗ったObj番号 >= &HFF0000 AndAlso マウスが乗ったObj番号 < &HFF000F Then
                     選択id = マウスが乗ったObj番号 - &HFF0000
-                    マウスが乗ったObj.SetID(選択id, マウスが乗ったObj種別.ペンイメージ)
+                    マウスが乗ったObj.SetID(選択id, マウスが乗ったObj種別.背景画像ハンドルポイント)
                     Exit Sub
                 End If
             Else
@@ -80,7 +80,7 @@ Partial Public Class MainWindow
                 ElseIf rgba(0) = &HF1 Then
                     '光源ポイント
                     選択id = マウスが乗ったObj番号 And &HFF
-                    マウスが乗ったObj.SetID(選択id, マウスが乗ったObj種別.光源ポイント)
+                    マウスが乗ったObj.SetID(選択id, マウスが乗ったObj種別.光源)
                     Main_LB1.Content = String.Format("光源位置: ({0:F2},{1:F2},{2:F2}) 原点から {3:F2}", GP.光源位置.x, GP.光源位置.y, GP.光源位置.z, GP.getlength3D(GP.光源位置, New Point3DUser(0, 0, 0)))
                     LB3.Content = "光源"
                     Exit Sub
@@ -106,9 +106,9 @@ Partial Public Class MainWindow
                         マウスが乗ったObj.SetID(選択id, マウスが乗ったObj種別.線)
                         With GP.線2D_arr(選択id)
                             GP.点ハイライト表示集合.Add(Tuple.Create(GP.ハンドルポイント(.起点Index).point_3D, 0))
-                            ' Control points are highlighted with tag 1 and only for 一般線分, while
+                            ' Control points are highlighted with tag 1 and only for ベジエ, while
                             ' end points use tag 0.
-                            If .type1 = 線2DType1.一般線分 Then
+                            If .type1 = 線2DType1.ベジエ Then
                                 GP.点ハイライト表示集合.Add(Tuple.Create(GP.ハンドルポイント(.制御点Index).point_3D, 1))
                             End If
                             GP.点ハイライト表示集合.Add(Tuple.Create(GP.ハンドルポイント(.終点Index).point_3D, 0))
@@ -120,7 +120,7 @@ Partial Public Class MainWindow
                 Else
                     '多角形
                     選択id = マウスが乗ったObj番号 And ((1 << 20) - 1)
-                    マウスが乗ったObj.SetID(選択id, マウスが乗ったObj種別.多角形)
+                    マウスが乗ったObj.SetID(選択id, マウスが乗ったObj種別.面)
 
                     obj_名 = ""
                     Dim i As Integer = 0
@@ -473,10 +473,10 @@ Partial Public Class MainWindow
         If マウスが乗ったObj.IsValid AndAlso マウスが乗ったObj.選択要素種別 = マウスが乗ったObj種別.線 Then
             Dim n As Integer = マウスが乗ったObj.ID
             undoRedoClass.addNew(2)
-            If GP.線2D_arr(n).type2 = 線2DType2.Linear Then
-                GP.線2D_arr(n).type2 = 線2DType2.破線
-            ElseIf GP.線2D_arr(n).type2 = 線2DType2.破線 Then
-                GP.線2D_arr(n).type2 = 線2DType2.Linear
+            If GP.線2D_arr(n).type2 = 線2DType2.通常 Then
+                GP.線2D_arr(n).type2 = 線2DType2.補助線
+            ElseIf GP.線2D_arr(n).type2 = 線2DType2.補助線 Then
+                GP.線2D_arr(n).type2 = 線2DType2.通常
             End If
 
         End If
@@ -551,7 +551,7 @@ Partial Public Class MainWindow
                     If .IsBLKSelect Then
                         GP.ブロック選択された点.Add(.起点Index)
                         GP.ブロック選択された点.Add(.終点Index)
-                        If .type1 = 線2DType1.一般線分 Then
+                        If .type1 = 線2DType1.ベジエ Then
                             GP.ブロック選択された点.Add(.制御点Index)
                         End If
 
@@ -559,7 +559,7 @@ Partial Public Class MainWindow
                 End With
             Next
 
-        ElseIf マウスが乗ったObj.選択要素種別 = マウスが乗ったObj種別.多角形 Then
+        ElseIf マウスが乗ったObj.選択要素種別 = マウスが乗ったObj種別.面 Then
             Dim n2 As Integer = マウスが乗ったObj.ID
             With 組み合わせテストClass.多角形情報統合(n2)
                 Dim f As Boolean = False
@@ -585,7 +585,7 @@ Partial Public Class MainWindow
                             If .IsBLKSelect Then
                                 GP.ブロック選択された点.Add(.起点Index)
                                 GP.ブロック選択された点.Add(.終点Index)
-                                If .type1 = 線2DType1.一般線分 Then
+                                If .type1 = 線2DType1.ベジエ Then
                                     GP.ブロック選択された点.Add(.制御点Index)
                                 End If
                             End If
@@ -614,7 +614,7 @@ Partial Public Class MainWindow
                                     .IsBLKSelect = True
                                     GP.ブロック選択された点.Add(.起点Index)
                                     GP.ブロック選択された点.Add(.終点Index)
-                                    If .type1 = 線2DType1.一般線分 Then
+                                    If .type1 = 線2DType1.ベジエ Then
                                         GP.ブロック選択された点.Add(.制御点Index)
                                     End If
                                 End With

@@ -13,15 +13,10 @@ Partial Public Class MainWindow
 
 #Region "メンバー変数 競合防止のため、一か所にまとめる。"
 
-    Public Property プログラム名 As String
-    Public Property version As String
-    Public Property 編集中ファイル名 As String
 
 
 #End Region
 
-    Public Property Disable_slider_ValueChanged As Boolean
-    Public Property IsSpaceKeyPushed As Boolean
 
     ''' <summary>
     ''' 選択された線分を削除
@@ -29,7 +24,7 @@ Partial Public Class MainWindow
     ''' <remarks></remarks>
     Private Sub Key_Delete_KeyDown()
         If マウスが乗ったObj.IsValid Then
-            If マウスが乗ったObj.選択要素種別 = マウスが乗ったObj.マウスが乗ったObj種別.線2D Then
+            If マウスが乗ったObj.選択要素種別 = マウスが乗ったObj.マウスが乗ったObj種別.線 Then
                 Dim n As Integer = マウスが乗ったObj.ID
                 ' An ID beyond the last line is ignored, and undo is only recorded when a line is
                 ' actually deleted.

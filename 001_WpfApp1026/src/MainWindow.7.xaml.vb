@@ -14,8 +14,8 @@ Partial Public Class MainWindow
     ''' <summary>
     ''' Parallel lists: entry k of 後 is the copy of the point in entry k of 前.
     ''' </summary>
-    Private Property 点対応リスト前 As List(Of Integer)
-    Private Property 点対応リスト後 As List(Of Integer)
+    Private Property 点対応リスト前 As New List(Of Integer)
+    Private Property 点対応リスト後 As New List(Of Integer)
 
     Private Sub BT_多角形表裏反転tb(sender As Object, e As RoutedEventArgs)
         ' A ButtonUser1 click toggles the checkbox here. A click on the checkbox itself has
@@ -204,7 +204,7 @@ Partial Public Class MainWindow
                 End If
             Next
 
-            For Each str In pat1_data
+            For Each str As String In pat1_data
                 GP.除外多角形hash.Add(str)
             Next
 
@@ -241,7 +241,7 @@ Partial Public Class MainWindow
                 End If
             Next
 
-            For Each str In pat2_data
+            For Each str As String In pat2_data
                 多角形表裏反転Class.要素第一次.Add(str)
             Next
 
@@ -322,29 +322,29 @@ Partial Public Class MainWindow
             Return (-1)
         End If
         Dim tgt = GP.線2D_arr(k)
-        Dim v1 As Integer = 点対応リスト前.FindIndex(Function(c As Integer) c = tgt.V1)
+        Dim v1 As Integer = 点対応リスト前.FindIndex(Function(c As Integer) c = tgt.起点Index)
         If v1 < 0 Then
             Return (-1)
         End If
         v1 = 点対応リスト後(v1)
-        Dim v2 As Integer = 点対応リスト前.FindIndex(Function(c As Integer) c = tgt.V2)
+        Dim v2 As Integer = 点対応リスト前.FindIndex(Function(c As Integer) c = tgt.終点Index)
         If v2 < 0 Then
             Return (-1)
         End If
         v2 = 点対応リスト後(v2)
         Dim index1 As Integer
-        If tgt.type1 = 線2DType1.lips45度系 Then
-            Dim v12 As Integer = 点対応リスト前.FindIndex(Function(c As Integer) c = tgt.V12)
+        If tgt.type1 = 線2DType1.ベジエ Then
+            Dim v12 As Integer = 点対応リスト前.FindIndex(Function(c As Integer) c = tgt.制御点Index)
             If v12 < 0 Then
                 Return (-1)
             End If
             v12 = 点対応リスト後(v12)
-            ' The copy is searched with its ends swapped (V1 = mapped V2, V2 = mapped V1), so a
-            ' copied line stored in the same direction as its source is not found. For lips45度系
-            ' the mapped V12 must match too, or the candidate's V12 must be -1.
-            index1 = GP.線2D_arr.FindIndex(Function(c As 線2D_class) ((c.V1 = v2) And (c.V2 = v1) And ((c.V12 = v12) Or (c.V12 = -1))))
+            ' The copy is searched with its ends swapped (起点 = mapped 終点, 終点 = mapped 起点), so a
+            ' copied line stored in the same direction as its source is not found. For ベジエ
+            ' the mapped 制御点 must match too, or the candidate's 制御点 must be -1.
+            index1 = GP.線2D_arr.FindIndex(Function(c As 線2D_class) ((c.起点Index = v2) And (c.終点Index = v1) And ((c.制御点Index = v12) Or (c.制御点Index = -1))))
         Else
-            index1 = GP.線2D_arr.FindIndex(Function(c As 線2D_class) (((c.V1 = v2) And (c.V2 = v1)) And (c.type1 = 線2DType1.直線)))
+            index1 = GP.線2D_arr.FindIndex(Function(c As 線2D_class) (((c.起点Index = v2) And (c.終点Index = v1)) And (c.type1 = 線2DType1.直線)))
         End If
         If index1 > (-1) Then
             Return index1

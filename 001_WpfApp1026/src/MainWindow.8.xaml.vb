@@ -104,12 +104,12 @@ Partial Public Class MainWindow
         GP.drawobj()
     End Sub
 
-    Private Property ブロックコピー用線arrBK As List(Of Dll_1.線2D_class)
+    Private Property ブロックコピー用線arrBK As New List(Of Dll_1.線2D_class)
     Private Property ブロックコピー用点座標arrBK As List(Of Point3DUser)
-    Private Property ブロックコピー用点arrBK As List(Of Integer)
+    Private Property ブロックコピー用点arrBK As New List(Of Integer)
     ''' <summary>
     ''' Stores clones of the lines and the point indexes they use, unique and in first-seen order.
-    ''' The Bezier control point is included only for ベジェ2次元 lines. The source lines lose their
+    ''' The Bezier control point is included only for ベジエ lines. The source lines lose their
     ''' block selection.
     ''' </summary>
     Private Sub 選択範囲オブジェクトコピー(ByRef コピー元線Arr As List(Of Dll_1.線2D_class))
@@ -123,14 +123,12 @@ Partial Public Class MainWindow
             Dim 制御点 As Integer = gl.制御点Index
             Dim 終点 As Integer = gl.終点Index
             If Not ブロックコピー用点arrBK.Contains(起点番号) Then ブロックコピー用点arrBK.Add(起点番号)
-            If gl.type1 = Dll_1.線2DType1.ベジェ2次元 Then
+            If gl.type1 = Dll_1.線2DType1.ベジエ Then
                 If Not ブロックコピー用点arrBK.Contains(制御点) Then ブロックコピー用点arrBK.Add(制御点)
             End If
             If Not ブロックコピー用点arrBK.Contains(終点) Then ブロックコピー用点arrBK.Add(終点)
         Next
     End Sub
-    Private Property 点対応リスト前 As List(Of Integer)
-    Private Property 点対応リスト後 As List(Of Integer)
     ''' <summary>
     ''' Duplicates the selected points, mirrored or offset according to the radio buttons. 点対応リスト前
     ''' and 点対応リスト後 pair each source index with its copy at the same position. Block-selected lines
@@ -181,7 +179,7 @@ Partial Public Class MainWindow
                     追加線.終点Index = 点対応リスト後(sInd2)
                     GP.ブロック選択された点.Add(点対応リスト後(sInd2))
                 End If
-                If 追加線.type1 = Dll_1.線2DType1.ベジェ2次元 Then
+                If 追加線.type1 = Dll_1.線2DType1.ベジエ Then
                     sInd2 = 点対応リスト前.FindIndex(Function(x) x = gl.制御点Index)
                     If sInd2 > -1 Then
                         追加線.制御点Index = 点対応リスト後(sInd2)
@@ -233,7 +231,7 @@ Partial Public Class MainWindow
             lInd1 = ブロックコピー用点arrBK.FindIndex(Function(x) x = gl.起点Index)
             sInd2 = コピー先点arr(lInd1)
             GP.ブロック選択された点.Add(sInd2)
-            If gl.type1 = Dll_1.線2DType1.ベジェ2次元 Then
+            If gl.type1 = Dll_1.線2DType1.ベジエ Then
                 lInd2 = ブロックコピー用点arrBK.FindIndex(Function(x) x = gl.制御点Index)
                 sInd3 = コピー先点arr(lInd2)
                 GP.ブロック選択された点.Add(sInd3)
@@ -437,6 +435,7 @@ Partial Public Class MainWindow
         End If
         ' Each open tool window has its bounds stored before it is closed, and its reference is
         ' then cleared.
+        GP.Is終了処理中 = True
         If GP.背景画像TB IsNot Nothing Then
             設定０.背景画像TBサイズ記憶 = New Windowサイズ記憶(GP.背景画像TB.Left, GP.背景画像TB.Top, GP.背景画像TB.Width, GP.背景画像TB.Height)
             GP.背景画像TB.Close() : GP.背景画像TB = Nothing

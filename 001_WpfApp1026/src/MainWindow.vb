@@ -193,7 +193,7 @@ raakai:
             GP.選択中テクスチャー = 0
         End If
 
-        設定０.テクスチャー選択TBサイズ記憶 = New Windowサイズ記憶(テクスチャー選択TB.Left, テクスチャー選択TB.Top, テクスチャー選択TB.Width, テクスチャー選択TB.Height, テクスチャー選択TB.pvsizeValue)
+        設定０.テクスチャー選択TBサイズ記憶 = New Windowサイズ記憶(テクスチャー選択TB.Left, テクスチャー選択TB.Top, テクスチャー選択TB.Width, テクスチャー選択TB.Height, テクスチャー選択TB.get_pvsizeValue())
         テクスチャー選択TB = Nothing
 
         多角形塗りつぶし状態表示()

@@ -36,7 +36,7 @@ Partial Public Class MainWindow
                     GP.線2D_arr.RemoveAt(ii)
                 ElseIf .終点Index < 0 OrElse .終点Index > GP.ハンドルポイント.Count - 1 Then
                     GP.線2D_arr.RemoveAt(ii)
-                ElseIf .type1 = 線2DType1.ベジェ Then
+                ElseIf .type1 = 線2DType1.ベジエ Then
                     If .制御点Index < 0 OrElse .制御点Index > GP.ハンドルポイント.Count - 1 Then
                         GP.線2D_arr.RemoveAt(ii)
                     End If
@@ -121,7 +121,7 @@ Partial Public Class MainWindow
 
             If k1.起点Index > -1 AndAlso k1.起点Index <= dm2.Length - 1 Then dm2(k1.起点Index) = 1
             If k1.終点Index > -1 AndAlso k1.終点Index <= dm2.Length - 1 Then dm2(k1.終点Index) = 1
-            If k1.type1 = 線2DType1.ベジェ Then
+            If k1.type1 = 線2DType1.ベジエ Then
                 If k1.制御点Index > -1 AndAlso k1.制御点Index <= dm2.Length - 1 Then dm2(k1.制御点Index) = 1
             End If
         Next
@@ -148,10 +148,10 @@ Partial Public Class MainWindow
                 ' so these old indices fall inside dm1. A -1 from the map drops the line in
                 ' the check below.
                 .起点Index = dm1(.起点Index)
-                If .type1 = 線2DType1.ベジェ Then .制御点Index = dm1(.制御点Index)
+                If .type1 = 線2DType1.ベジエ Then .制御点Index = dm1(.制御点Index)
                 .終点Index = dm1(.終点Index)
                 If .起点Index < 0 OrElse .起点Index > GP.ハンドルポイント.Count - 1 OrElse
-                   If(.type1 = 線2DType1.ベジェ, (.制御点Index < 0 OrElse .制御点Index > GP.ハンドルポイント.Count - 1), False) OrElse
+                   If(.type1 = 線2DType1.ベジエ, (.制御点Index < 0 OrElse .制御点Index > GP.ハンドルポイント.Count - 1), False) OrElse
                    .終点Index < 0 OrElse .終点Index > GP.ハンドルポイント.Count - 1 Then
                     GP.線2D_arr.RemoveAt(i1)
                 End If

@@ -2,6 +2,23 @@ Imports System.Xml.Serialization
 Imports System.Windows
 Imports System.Drawing
 Public Class undoRedoClass
+    ''' <summary>
+    ''' addNewのモード(2:線 4:多角形 5:表裏反転)
+    ''' </summary>
+    Public Enum UndoType
+        頂点移動 = 2
+        三次元移動 = 4
+        座標を範囲選択内移動直線コピー切断 = 5
+    End Enum
+    ''' <summary>
+    ''' addNewのモード(0:点 2:線 4:多角形)
+    ''' </summary>
+    Public Enum Ope
+        線追加 = 2
+        ハンドル移動 = 0
+        線削除 = 2
+        線編集 = 4
+    End Enum
     Public Shared Property MaxCapacity As Integer = 100
     Public Shared Property undostack As New List(Of List(Of Byte))
     Public Shared Property undostackMode As New List(Of Integer())
