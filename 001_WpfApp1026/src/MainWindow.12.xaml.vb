@@ -1366,16 +1366,32 @@ Partial Public Class MainWindow
         ''' wherever a handler is added to timer1.
         ''' </summary>
         Public Shared Property IsAddedHandler As Boolean = False
+        ''' <summary>
+        ''' 左ボタンを押した時に開始。1秒押し続けると右クリックと同じ処理(MyClock)
+        ''' </summary>
         Public Shared Sub Run()
-
+            If Not IsAddedHandler Then
+                AddHandler timer1.Elapsed, AddressOf MyClock
+                IsAddedHandler = True
+            End If
+            timer1.Interval = 1000
+            timer1.AutoReset = False
+            timer1.Start()
         End Sub
         Public Shared Sub timerStop()
+            timer1.Stop()
         End Sub
         ''' <summary>
         ''' The signature matches ElapsedEventHandler, so this method can be attached to
         ''' timer1.Elapsed with AddressOf.
         ''' </summary>
         Public Shared Sub MyClock(sender As Object, e As ElapsedEventArgs)
+            Dim w As MainWindow = CType(GP.MainWindow, MainWindow)
+            w.Dispatcher.BeginInvoke(Sub()
+                                         'ドラッグをやめ、マウスの位置で右クリックの処理
+                                         w.mouse_isDrag = False
+                                         w.glHost_MouseDown(GP.glc, New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Right, 1, GP.マウスポイント_前.X, GP.マウスポイント_前.Y, 0))
+                                     End Sub)
         End Sub
     End Class
 

@@ -19,6 +19,23 @@ Partial Public Class MainWindow
     End Sub
 
 
+    ''' <summary>
+    ''' 座標値編集で入力した「x , y , z」をEnterで座標編集中のハンドルポイントに設定する
+    ''' </summary>
+    Private Sub 座標値編集用_KeyDown(sender As Object, e As KeyEventArgs) Handles 座標値編集用.KeyDown
+        If e.Key <> Key.Enter Then Exit Sub
+        Dim id As Integer = GP.座標編集中HPID
+        If id < 0 OrElse id > GP.ハンドルポイント.Count - 1 Then Exit Sub
+        Dim s = 座標値編集用.Text.Split(","c)
+        Dim x, y, z As Single
+        If s.Length <> 3 OrElse Not Single.TryParse(s(0), x) OrElse Not Single.TryParse(s(1), y) OrElse Not Single.TryParse(s(2), z) Then Exit Sub
+        undoRedoClass.addNew(0)
+        GP.ハンドルポイント(id).point_3D = New Point3DUser(x, y, z)
+        GP.IsIn座標値編集 = False
+        GP.drawobj()
+        GP.glc.Focus()
+    End Sub
+
     Private Async Sub makedata1()
 
         Dim i_count As Integer = 0

@@ -335,6 +335,7 @@ Partial Public Class MainWindow
                 If n > -1 Then
                     undoRedoClass.addNew(0, 3)
                     円形ハンドルポイント管理.円形HP_ドラッグ開始点 = 円形ハンドルポイント管理.円形ハンドルポイント情報List(n).point3D
+                    円形ハンドルポイント管理.円形HPTB_影響線init(n)
                 End If
             End If
 

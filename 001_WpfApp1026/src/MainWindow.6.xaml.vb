@@ -516,6 +516,11 @@ Partial Public Class MainWindow
         GP.drawobj()
     End Sub
 
+    Private Sub Menu_円形HPTB_Click(sender As Object, e As RoutedEventArgs)
+        CB_Is表示円形HP.IsChecked = Not CB_Is表示円形HP.IsChecked
+        BT_円形ハンドルtb(sender, e)
+    End Sub
+
     Private Sub BT_背景画像tb(sender As Object, e As RoutedEventArgs)
         If TypeOf sender Is ButtonUser1 Then
             CB_Is表示背景画像.IsChecked = Not CB_Is表示背景画像.IsChecked
@@ -526,6 +531,15 @@ Partial Public Class MainWindow
         Else
             GP.背景画像TB.Hidden()
         End If
+    End Sub
+
+    Private Sub Menu_背景画像TB_Click(sender As Object, e As RoutedEventArgs)
+        CB_Is表示背景画像.IsChecked = Not CB_Is表示背景画像.IsChecked
+        BT_背景画像tb(sender, e)
+    End Sub
+
+    Private Sub Menu_テクスチャー編集TB_Click(sender As Object, e As RoutedEventArgs)
+        GP.テクスチャー編集TB.SetVisible()
     End Sub
 
 #End Region
@@ -549,6 +563,72 @@ Partial Public Class MainWindow
         Else
             GP.多角形解除TB.Hidden()
         End If
+    End Sub
+
+    Private Sub Menu_多角形解除TB_Click(sender As Object, e As RoutedEventArgs)
+        CB_Is表示除外多角形.IsChecked = Not CB_Is表示除外多角形.IsChecked
+        BT_除外多角形tb(sender, e)
+    End Sub
+
+    ''' <summary>
+    ''' メニューとボタンから。初回に作成し、CB_Is表示ブロック変形 に従って表示・非表示する。
+    ''' </summary>
+    Private Sub Menu_ブロック変形TB_Click(sender As Object, e As RoutedEventArgs) Handles BT_ブロック変形TB.Click
+        CB_Is表示ブロック変形.IsChecked = Not CB_Is表示ブロック変形.IsChecked
+        If GP.ブロック変形TB Is Nothing Then
+            GP.ブロック変形TB = New ブロック変形ToolBox
+            GP.ブロック変形TB.Owner = GP.MainWindow
+            GP.ブロック変形TB.Top = 設定０.ブロック変形TBサイズ記憶.top
+            GP.ブロック変形TB.Left = 設定０.ブロック変形TBサイズ記憶.left
+            GP.ブロック変形TB.Width = 設定０.ブロック変形TBサイズ記憶.width
+            GP.ブロック変形TB.Height = 設定０.ブロック変形TBサイズ記憶.height
+        End If
+        If CB_Is表示ブロック変形.IsChecked Then
+            GP.ブロック変形TB.SetVisible()
+        Else
+            GP.ブロック変形TB.Hidden()
+        End If
+    End Sub
+
+    Private Sub BT_ブロック編集TB_Click(sender As Object, e As RoutedEventArgs) Handles BT_ブロック編集TB.Click
+        CB_Is表示ブロック編集.IsChecked = Not CB_Is表示ブロック編集.IsChecked
+    End Sub
+
+    ''' <summary>
+    ''' ヘルプメニューから。ショートカットキー一覧を表示する(閉じるボタンで隠れる)。
+    ''' </summary>
+    Private Sub BT_ShortCutkeys(sender As Object, e As RoutedEventArgs)
+        CB_Is表示ショートカットキー.IsChecked = True
+        If GP.ショートカットキー表示TB Is Nothing Then
+            GP.ショートカットキー表示TB = New ショートカットキー表示ToolBox
+            GP.ショートカットキー表示TB.Owner = GP.MainWindow
+            GP.ショートカットキー表示TB.Top = 設定０.ショートカットキー表示TBサイズ記憶.top
+            GP.ショートカットキー表示TB.Left = 設定０.ショートカットキー表示TBサイズ記憶.left
+            GP.ショートカットキー表示TB.Width = 設定０.ショートカットキー表示TBサイズ記憶.width
+            GP.ショートカットキー表示TB.Height = 設定０.ショートカットキー表示TBサイズ記憶.height
+        End If
+        GP.ショートカットキー表示TB.SetVisible()
+    End Sub
+
+    ''' <summary>
+    ''' プログラム名とバージョン
+    ''' </summary>
+    Private Sub BT_HelpMenu1(sender As Object, e As RoutedEventArgs)
+        MessageBox.Show(String.Format("{0}{1}バージョン：{2}", プログラム名, vbCrLf, version), プログラム名)
+    End Sub
+
+    ''' <summary>
+    ''' 起動時のログ(プログラム名、バージョン、OpenGLの情報)
+    ''' </summary>
+    Private Sub BT_HelpMenu2(sender As Object, e As RoutedEventArgs)
+        MessageBox.Show(String.Join(vbCrLf, GP.ログファイル), プログラム名)
+    End Sub
+
+    ''' <summary>
+    ''' メーカーのホームページ
+    ''' </summary>
+    Private Sub BT_OpenHP(sender As Object, e As RoutedEventArgs)
+        Process.Start("https://beldelor.com/")
     End Sub
 
 #End Region

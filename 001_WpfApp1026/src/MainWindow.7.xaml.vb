@@ -40,6 +40,11 @@ Partial Public Class MainWindow
         End If
     End Sub
 
+    Private Sub Menu_多角形反転管理TB_Click(sender As Object, e As RoutedEventArgs)
+        CB_Is表示多角形表裏反転.IsChecked = Not CB_Is表示多角形表裏反転.IsChecked
+        BT_多角形表裏反転tb(sender, e)
+    End Sub
+
     Private Sub BT_顔投影tb(sender As Object, e As RoutedEventArgs)
         If TypeOf sender Is ButtonUser1 Then
             CB_Is表示顔投影.IsChecked = Not CB_Is表示顔投影.IsChecked
@@ -59,6 +64,11 @@ Partial Public Class MainWindow
         End If
     End Sub
 
+    Private Sub Menu_顔投影TB_Click(sender As Object, e As RoutedEventArgs)
+        CB_Is表示顔投影.IsChecked = Not CB_Is表示顔投影.IsChecked
+        BT_顔投影tb(sender, e)
+    End Sub
+
     ''' <summary>
     ''' The options window is modal and rebuilt on every call. Its position and size are saved after
     ''' it closes.
@@ -74,6 +84,45 @@ Partial Public Class MainWindow
         GP.オプションTB.ShowDialog()
         設定０.オプションTBサイズ記憶 = New Windowサイズ記憶(GP.オプションTB.Left, GP.オプションTB.Top, GP.オプションTB.Width, GP.オプションTB.Height)
         GP.オプションTB = Nothing
+    End Sub
+
+    ''' <summary>
+    ''' ログ表示はモーダル。閉じた後に位置とサイズを記憶する。
+    ''' </summary>
+    Private Sub BT_ログ表示_Click(sender As Object, e As RoutedEventArgs) Handles BT_ログ表示.Click
+        GP.ログ表示TB = New ログ表示ToolBox()
+        GP.ログ表示TB.Owner = GP.MainWindow
+        GP.ログ表示TB.Top = 設定０.ログ表示TBサイズ記憶.top
+        GP.ログ表示TB.Left = 設定０.ログ表示TBサイズ記憶.left
+        GP.ログ表示TB.Width = 設定０.ログ表示TBサイズ記憶.width
+        GP.ログ表示TB.Height = 設定０.ログ表示TBサイズ記憶.height
+
+        GP.ログ表示TB.ShowDialog()
+        設定０.ログ表示TBサイズ記憶 = New Windowサイズ記憶(GP.ログ表示TB.Left, GP.ログ表示TB.Top, GP.ログ表示TB.Width, GP.ログ表示TB.Height)
+        GP.ログ表示TB = Nothing
+    End Sub
+
+    ''' <summary>
+    ''' モデル名とコメント(.psk2に保存される)を変更する。空欄はキャンセル扱いで元のまま
+    ''' </summary>
+    Private Sub BT_モデル名変更(sender As Object, e As RoutedEventArgs)
+        Dim 名前 As String = InputBox("モデル名", プログラム名, アプリ保存情報.name)
+        If 名前 = "" Then 名前 = アプリ保存情報.name
+        Dim コメント As String = InputBox("コメント", プログラム名, アプリ保存情報.comment)
+        If コメント = "" Then コメント = アプリ保存情報.comment
+        If 名前 = アプリ保存情報.name AndAlso コメント = アプリ保存情報.comment Then Exit Sub
+        undoRedoClass.addNew(10)
+        アプリ保存情報.name = 名前
+        アプリ保存情報.comment = コメント
+    End Sub
+
+    ''' <summary>
+    ''' 光源を注視点を通る縦の軸の周りにCBO_光源回転の角度(度)だけ回す
+    ''' </summary>
+    Private Sub BT_光源回転_Click(sender As Object, e As RoutedEventArgs)
+        Dim 角度 As Single = CSng(CType(CBO_光源回転.SelectedItem, ComboBoxItem).Content)
+        GP.光源位置 = GP.任意方向の軸で回転2(GP.光源位置, New Point3DUser(GP.注視点.x, GP.注視点.y + 1, GP.注視点.z), 角度, GP.注視点)
+        GP.drawobj()
     End Sub
 
     Private Sub BT_線チューブ化(sender As Object, e As RoutedEventArgs)

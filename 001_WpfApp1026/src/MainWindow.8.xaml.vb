@@ -68,7 +68,7 @@ Partial Public Class MainWindow
     ''' direction is the axis, so the block turns left or right. Each point is shifted to the
     ''' centroid, rotated, and shifted back. Indexes beyond the handle list are skipped.
     ''' </summary>
-    Private Sub ブロック左右回転(角度 As Single)
+    Public Sub ブロック左右回転(角度 As Single)
         Dim 移動後座標 As Point3DUser
         Dim 移動前座標 As Point3DUser
         Dim 回転軸ベクトル As New Vector3(GP.垂直方向ベクトル.x, GP.垂直方向ベクトル.y, GP.垂直方向ベクトル.z)
@@ -87,7 +87,7 @@ Partial Public Class MainWindow
     ''' <summary>
     ''' Same steps as the left/right turn, but with the horizontal direction as the axis.
     ''' </summary>
-    Private Sub ブロック上下回転(角度 As Single)
+    Public Sub ブロック上下回転(角度 As Single)
         Dim 移動後座標 As Point3DUser
         Dim 移動前座標 As Point3DUser
         Dim 回転軸ベクトル As New Vector3(GP.水平方向ベクトル.x, GP.水平方向ベクトル.y, GP.水平方向ベクトル.z)
@@ -102,6 +102,22 @@ Partial Public Class MainWindow
             GP.ハンドルポイント(gl).point_3D = New Point3DUser(移動後座標.x, 移動後座標.y, 移動後座標.z)
         Next
         GP.drawobj()
+    End Sub
+
+    ''' <summary>
+    ''' ブロック選択された点を15度ずつ回転する(点をundoに記録してから)
+    ''' </summary>
+    Private Sub BT_ブロック横回転_Click(sender As Object, e As RoutedEventArgs) Handles BT_ブロック横回転.Click
+        GP.ブロック重心求積()
+        If GP.ブロック選択された点.Count = 0 Then Exit Sub
+        undoRedoClass.addNew(0)
+        ブロック左右回転(15)
+    End Sub
+    Private Sub BT_ブロック縦回転_Click(sender As Object, e As RoutedEventArgs) Handles BT_ブロック縦回転.Click
+        GP.ブロック重心求積()
+        If GP.ブロック選択された点.Count = 0 Then Exit Sub
+        undoRedoClass.addNew(0)
+        ブロック上下回転(15)
     End Sub
 
     Private Property ブロックコピー用線arrBK As New List(Of Dll_1.線2D_class)
@@ -408,7 +424,7 @@ Partial Public Class MainWindow
     End Sub
 
 
-    Private Sub button＿選択線削除(sender As Object, e As RoutedEventArgs)
+    Private Sub button＿選択線削除(sender As Object, e As RoutedEventArgs) Handles BT_選択線削除.Click
         If GP.線2D_arr.Exists(Function(x) x.IsDELSelect = True) Then
 
             ' Records the undo step before any line is removed.

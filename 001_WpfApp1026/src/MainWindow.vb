@@ -641,4 +641,47 @@ raakai:
         End If
     End Sub
 
+    Private Sub BT_ブロック全選択_Click(sender As Object, e As RoutedEventArgs) Handles BT_ブロック全選択.Click
+        undoRedoClass.addNew({2})
+        For Each c In 線2D_arr
+            'ロックされている意外
+            If c.IsLocked = False Then c.IsBLKSelect = True
+        Next
+        GP.ブロック重心求積()
+        GP.drawobj()
+    End Sub
+
+    Private Sub BT_DelToBlk_Click(sender As Object, e As RoutedEventArgs) Handles BT_DelToBlk.Click
+        Dim selected_tempDEL As List(Of 線2D_class) = 線2D_arr.FindAll(Function(c As 線2D_class) c.IsDELSelect)
+
+        If selected_tempDEL IsNot Nothing Then
+            'UNDO REDO
+            undoRedoClass.addNew({2})
+            'UNDO REDO
+            For Each c In selected_tempDEL
+                c.IsDELSelect = False
+                'ロックされている意外
+                If c.IsLocked = False Then c.IsBLKSelect = True
+            Next
+            GP.ブロック重心求積()
+            GP.drawobj()
+        End If
+    End Sub
+
+    Private Sub BT_BlkToDel_Click(sender As Object, e As RoutedEventArgs) Handles BT_BlkToDel.Click
+        Dim selected_tempDEL As List(Of 線2D_class) = 線2D_arr.FindAll(Function(c As 線2D_class) c.IsBLKSelect)
+
+        If selected_tempDEL IsNot Nothing Then
+            'UNDO REDO
+            undoRedoClass.addNew({2})
+            'UNDO REDO
+            For Each c In selected_tempDEL
+                c.IsBLKSelect = False
+                c.IsDELSelect = True
+            Next
+            GP.ブロック重心求積()
+            GP.drawobj()
+        End If
+    End Sub
+
 End Class
