@@ -397,7 +397,7 @@ Public Class grid_user1
         If Not GP.背景画像TB Is Nothing AndAlso GP.背景テクスチャー番号 = Me.id Then
             ' When this texture is the background, the background tool's opacity slider follows
             ' this one.
-            GP.背景画像TB.set_sli_不透明度value(A1)
+            GP.背景画像TB.sli_不透明度value = A1
         End If
 
         Dim dd0 = GP.登録テクスチャー_カバー.Find(Function(c As Tuple(Of Integer, String, Boolean, Single)) c.Item1 = Me.id)
