@@ -106,6 +106,12 @@ Partial Public Class MainWindow
         Dll_1.GP.MainW_LB性能限界情報 = LB_性能限界情報
         Dll_1.GP.MainW_IM_テクスチャーサンプル = IM_テクスチャーサンプル
 
+        ' The drawing reads these three tool windows on every frame and init00 sets their Owner,
+        ' so they exist from the start.
+        GP.背景画像TB = New 背景画像ToolBox()
+        GP.顔投影TB = New 顔投影ToolBox()
+        GP.テクスチャー編集TB = New テクスチャー編集ToolBox()
+
         Me.RB1_水平.IsChecked = True
 
         '■プロパティをmainwindowのプロパティセットする
