@@ -483,6 +483,14 @@ raakai:
         GP.drawobj()
     End Sub
 
+    Private Sub CB_Isメッシュ描画_Checked(sender As Object, e As RoutedEventArgs) Handles CB_Isメッシュ描画.Checked
+        GP.drawobj()
+    End Sub
+
+    Private Sub CB_Isメッシュ描画_Unchecked(sender As Object, e As RoutedEventArgs) Handles CB_Isメッシュ描画.Unchecked
+        GP.drawobj()
+    End Sub
+
     Private Sub CB_IsHighlightOn_Checked(sender As Object, e As RoutedEventArgs) Handles CB_IsHighlightOn.Checked
         GP.drawobj()
     End Sub
