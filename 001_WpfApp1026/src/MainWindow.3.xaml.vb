@@ -155,7 +155,7 @@ Partial Public Class MainWindow
 
     Private Sub glHost_MouseDown(sender As Object, e As Forms.MouseEventArgs)
 
-        If e.Button = Forms.MouseButtons.Middle Then mouse中ボタン_isDrag = True : Return
+        If e.Button = Forms.MouseButtons.Middle Then mouse中ボタン_isDrag = True : Drag開始時pan = GP.pan : Drag開始時mouse座標 = e.Location : Return
         If e.Button = Forms.MouseButtons.Left Then
             glc_MouseLeftButtonDown(sender, e)
             Dim collect = ListBox_Custom.GetWindowsFormsHostCollection
@@ -247,6 +247,131 @@ Partial Public Class MainWindow
         If e.Button = Forms.MouseButtons.Middle Then mouse中ボタン_isDrag = False : Return
 
     End Sub
+    ''' <summary>
+    ''' ボタン無し: マウス位置を記憶し、マウスが乗ったObjをピックして再描画(強調表示・追加線の追従線)。
+    ''' ドラッグ中: 押下時(glc_MouseLeftButtonDown / glHost_MouseDown)に記録した状態に従い、
+    ''' パン・Zキー拡大・範囲選択・点・背景画像・円形HP・ブロック・光源を動かす。
+    ''' </summary>
+    Private Sub glHost_MouseMove(sender As Object, e As Forms.MouseEventArgs)
+        If glHost_MouseMove_Busy Then Return
+        glHost_MouseMove_Busy = True
+        Try
+            If e.Button = Forms.MouseButtons.None Then
+                GP.マウスポイント_前 = e.Location
+                drawobj_pre(e.Location)
+                '円形HPに乗ったら、その点を最後にポイントした点にして連動する点を影響線で示す
+                If マウスが乗ったObj.IsValid AndAlso マウスが乗ったObj.選択要素種別 = マウスが乗ったObj.マウスが乗ったObj種別.円形ハンドルポイント AndAlso
+                   マウスが乗ったObj.ID <> 円形ハンドルポイント管理.最後にポイントした点 Then
+                    円形ハンドルポイント管理.最後にポイントした点 = マウスが乗ったObj.ID
+                    円形ハンドルポイント管理.円形HPTB_影響線init(マウスが乗ったObj.ID)
+                    円形ハンドルポイント管理.影響線表示2(マウスが乗ったObj.ID)
+                End If
+                GP.drawobj()
+                Return
+            End If
+            If Not (mouse_isDrag OrElse mouse中ボタン_isDrag) Then Return
+
+            Dim dx As Integer = e.X - Drag開始時mouse座標.X
+            Dim dy As Integer = e.Y - Drag開始時mouse座標.Y
+            '数ピクセル動いたら長押し(右クリック扱い)をやめる
+            If mouse_isDrag AndAlso Math.Abs(dx) + Math.Abs(dy) > 3 Then 右クリックタイマー.timerStop()
+            'マウス位置の正規化デバイス座標
+            Dim v As New Windows.Point(2 * e.X / GP.Mat4_Viewport(2) - 1, -2 * e.Y / GP.Mat4_Viewport(3) + 1)
+            Dim 種別 = マウスが乗ったObj.選択要素種別
+            Dim 有効 = マウスが乗ったObj.IsValid
+
+            If mouse中ボタン_isDrag OrElse IsSpaceKeyPushed Then
+                'パン(getPan座標の単位、Yは上向き)
+                Dim a = GP.getPan座標(New Windows.Point(e.X, e.Y))
+                Dim b = GP.getPan座標(New Windows.Point(Drag開始時mouse座標.X, Drag開始時mouse座標.Y))
+                GP.pan = New Windows.Point(Drag開始時pan.X + a.X - b.X, Drag開始時pan.Y - (a.Y - b.Y))
+                GP.drawobj()
+            ElseIf GP.IsZoomKeyPushed Then
+                'Zキー: 上下ドラッグで拡大縮小(20ピクセルでホイール1段分、上へで拡大)
+                Dim ズーム値 As Single = CSng(dy / 20)
+                Dim 差 As Single = ズーム値 - マウス移動ズーム値前
+                If (差 > 0 AndAlso GP.カメラ距離() > 10000) OrElse (差 < 0 AndAlso GP.カメラ距離() < 0.5) Then Return
+                GP.表示倍率 *= CSng(GP.const接近倍率変化度 ^ 差)
+                マウス移動ズーム値前 = ズーム値
+                GP.MouseWheel_Move3()
+                GP.表示倍率反映()
+            ElseIf BT_Del選択.Opacity < 0.5 Then
+                '削除選択モード: 押下点と現在点の範囲を破線で示す(離した時に線の選択メニュー)
+                GP.Is選択範囲選択中 = True
+                GP.破線描画用線座標.Clear()
+                GP.破線描画用線座標.Add(ドラッグ開始点)
+                GP.破線描画用線座標.Add(v)
+                GP.drawobj()
+            ElseIf 有効 AndAlso 種別 = マウスが乗ったObj.マウスが乗ったObj種別.ハンドルポイント Then
+                '押下時の位置から視平面内で動かす
+                Dim id = マウスが乗ったObj.ID
+                Dim 元 = GP.ハンドルポイントclone(id).point_3D
+                Dim u = 視平面移動量(元, dx, dy)
+                GP.ハンドルポイント(id).point_3D = 元
+                GP.ハンドルポイント移動(CSng(u.X), CSng(u.Y), id, True)
+            ElseIf 有効 AndAlso (種別 = マウスが乗ったObj.マウスが乗ったObj種別.背景画像 OrElse 種別 = マウスが乗ったObj.マウスが乗ったObj種別.背景画像ハンドルポイント) Then
+                '背景画像は4隅ごと、ハンドルは辺のビット(上8 下4 左2 右1)の座標だけ動かす
+                Dim s = GP.v_position_g_ドラッグ開始時
+                Dim 辺 As Integer = マウスが乗ったObj.ID
+                Dim 移動x = v.X - ドラッグ開始点.X, 移動y = v.Y - ドラッグ開始点.Y
+                If 種別 = マウスが乗ったObj.マウスが乗ったObj種別.背景画像 Then
+                    辺 = 15
+                    移動x = v.X - 画像ドラッグ開始点左下より.X - s(2)
+                    移動y = v.Y - 画像ドラッグ開始点左下より.Y - s(7)
+                End If
+                Dim 辺bit = {1, 8, 2, 8, 2, 4, 1, 4} 'p0.x p0.y p1.x p1.y p2.x p2.y p3.x p3.y
+                For i = 0 To 7
+                    GP.v_position_g(i) = CSng(s(i) + If((辺 And 辺bit(i)) > 0, If(i Mod 2 = 0, 移動x, 移動y), 0))
+                Next
+                If 辺 <> 15 Then GP.背景画像サイズ調整()
+                GP.drawobj()
+            ElseIf 有効 AndAlso 種別 = マウスが乗ったObj.マウスが乗ったObj種別.円形ハンドルポイント Then
+                Dim n = 円形ハンドルポイント管理.最後にポイントした点
+                If n > -1 Then
+                    Dim 開始点 As Point3DUser = 円形ハンドルポイント管理.円形HP_ドラッグ開始点
+                    Dim u = 視平面移動量(開始点, dx, dy)
+                    円形ハンドルポイント管理.円形ハンドルポイント情報List(n).point3D = 開始点
+                    Dim 新 = 円形ハンドルポイント管理.円形ハンドルポイント移動(CSng(u.X), CSng(u.Y), n, True)
+                    円形ハンドルポイント管理.HP移動(開始点, 新)
+                    円形ハンドルポイント管理.影響線表示(n)
+                    GP.drawobj()
+                End If
+            ElseIf GP.ブロック選択移動 OrElse ((Not 有効 OrElse 種別 = マウスが乗ったObj.マウスが乗ったObj種別.光源) AndAlso GP.線2D_arr.Exists(Function(c) c.IsBLKSelect)) Then
+                'ブロック(線・面の上、またはブロックがある時の空き場所から)の全点を押下時の位置から同じだけ動かす
+                GP.ブロック選択移動 = True '離した時に重心を求め直す
+                Dim u = 視平面移動量(GP.ブロック選択重心, dx, dy)
+                For Each i In GP.ブロック選択された点
+                    If GP.ハンドルポイントclone.Count - 1 < i Then Continue For 'ブロック左右回転と同じく範囲外は飛ばす
+                    GP.ハンドルポイント(i).point_3D = GP.ハンドルポイントclone(i).point_3D
+                    GP.ハンドルポイント(i).point_3D = GP.ハンドルポイント移動(CSng(u.X), CSng(u.Y), i, False)
+                Next
+                GP.drawobj()
+            ElseIf 有効 AndAlso 種別 = マウスが乗ったObj.マウスが乗ったObj種別.光源 Then
+                '押下時のマウスと光源のずれ(光源移動距離)を保って光源をマウスに付いて行かせる
+                uprojectLIB.Mat4__viewProjection = GP.Mat4_viewProjection
+                uprojectLIB.Mat4__Viewport = GP.Mat4_Viewport
+                Dim psts As Windows.Point = uprojectLIB._2D投影(GP.光源位置, GP.pan)
+                Dim ab As Windows.Point = uprojectLIB._2D投影(GP.光源移動(1, 1, False), GP.pan)
+                Dim 比 As Double = Math.Abs(1 / (ab.X - psts.X))
+                GP.光源移動(CSng(比 * (e.X - psts.X) - GP.光源移動距離.X), CSng(GP.光源移動距離.Y - 比 * (e.Y - psts.Y)), True)
+                GP.drawobj()
+            End If
+        Finally
+            glHost_MouseMove_Busy = False
+        End Try
+    End Sub
+    ''' <summary>
+    ''' 画面上のピクセル移動量を、点po3の奥行きでの視平面内の移動量(ハンドルポイント移動の単位)に換算する。
+    ''' GP.7の追従線と同じく、視平面内の10単位の移動を投影した比による。
+    ''' </summary>
+    Private Function 視平面移動量(po3 As Point3DUser, dx As Integer, dy As Integer) As Windows.Point
+        uprojectLIB.Mat4__viewProjection = GP.Mat4_viewProjection
+        uprojectLIB.Mat4__Viewport = GP.Mat4_Viewport
+        Dim m = GP.ハンドルポイント移動(10, 10, -1, False) '注視点を視平面内で(10,10)動かした点
+        Dim p2 = uprojectLIB._2D投影(po3, GP.pan)
+        Dim p4 = uprojectLIB._2D投影(New Point3DUser(po3.x + m.x - GP.注視点.x, po3.y + m.y - GP.注視点.y, po3.z + m.z - GP.注視点.z), GP.pan)
+        Return New Windows.Point(dx * 10 / (p4.X - p2.X), dy * 10 / (p4.Y - p2.Y))
+    End Function
     Private Sub glHost_MouseDoubleClick(sender As Object, e As Forms.MouseEventArgs)
         mouse_isDrag = False
         右クリックタイマー.timerStop()
