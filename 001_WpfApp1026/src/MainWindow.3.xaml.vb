@@ -267,6 +267,8 @@ Partial Public Class MainWindow
                     円形ハンドルポイント管理.影響線表示2(マウスが乗ったObj.ID)
                 End If
                 GP.drawobj()
+                'スポイト中はマウスの下の色を単色にする
+                If GP.IsSpuitMode Then piccolor()
                 Return
             End If
             If Not (mouse_isDrag OrElse mouse中ボタン_isDrag) Then Return

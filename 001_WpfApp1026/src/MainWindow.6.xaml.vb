@@ -492,7 +492,7 @@ Partial Public Class MainWindow
         End Try
     End Sub
 
-    Private Sub BT_円形ハンドルtb(sender As Object, e As RoutedEventArgs)
+    Private Sub BT_円形ハンドルtb(sender As Object, e As RoutedEventArgs) Handles CB_Is表示円形HP.Click
         If TypeOf sender Is ButtonUser1 Then
             CB_Is表示円形HP.IsChecked = Not CB_Is表示円形HP.IsChecked
         End If
@@ -521,7 +521,7 @@ Partial Public Class MainWindow
         BT_円形ハンドルtb(sender, e)
     End Sub
 
-    Private Sub BT_背景画像tb(sender As Object, e As RoutedEventArgs)
+    Private Sub BT_背景画像tb(sender As Object, e As RoutedEventArgs) Handles CB_Is表示背景画像.Click
         If TypeOf sender Is ButtonUser1 Then
             CB_Is表示背景画像.IsChecked = Not CB_Is表示背景画像.IsChecked
         End If
@@ -545,7 +545,7 @@ Partial Public Class MainWindow
 #End Region
 
 #Region "ツールバー"
-    Private Sub BT_除外多角形tb(sender As Object, e As RoutedEventArgs)
+    Private Sub BT_除外多角形tb(sender As Object, e As RoutedEventArgs) Handles CB_Is表示除外多角形.Click
         If TypeOf sender Is ButtonUser1 Then
             CB_Is表示除外多角形.IsChecked = Not CB_Is表示除外多角形.IsChecked
         End If
@@ -571,10 +571,10 @@ Partial Public Class MainWindow
     End Sub
 
     ''' <summary>
-    ''' メニューとボタンから。初回に作成し、CB_Is表示ブロック変形 に従って表示・非表示する。
+    ''' メニュー、ボタン、チェックボックスから。初回に作成し、CB_Is表示ブロック変形 に従って表示・非表示する。
     ''' </summary>
-    Private Sub Menu_ブロック変形TB_Click(sender As Object, e As RoutedEventArgs) Handles BT_ブロック変形TB.Click
-        CB_Is表示ブロック変形.IsChecked = Not CB_Is表示ブロック変形.IsChecked
+    Private Sub Menu_ブロック変形TB_Click(sender As Object, e As RoutedEventArgs) Handles BT_ブロック変形TB.Click, CB_Is表示ブロック変形.Click
+        If sender IsNot CB_Is表示ブロック変形 Then CB_Is表示ブロック変形.IsChecked = Not CB_Is表示ブロック変形.IsChecked
         If GP.ブロック変形TB Is Nothing Then
             GP.ブロック変形TB = New ブロック変形ToolBox
             GP.ブロック変形TB.Owner = GP.MainWindow
@@ -595,10 +595,10 @@ Partial Public Class MainWindow
     End Sub
 
     ''' <summary>
-    ''' ヘルプメニューから。ショートカットキー一覧を表示する(閉じるボタンで隠れる)。
+    ''' ヘルプメニューから表示する。チェックボックスからは表示・非表示(閉じるボタンで隠れる)。
     ''' </summary>
-    Private Sub BT_ShortCutkeys(sender As Object, e As RoutedEventArgs)
-        CB_Is表示ショートカットキー.IsChecked = True
+    Private Sub BT_ShortCutkeys(sender As Object, e As RoutedEventArgs) Handles CB_Is表示ショートカットキー.Click
+        If sender IsNot CB_Is表示ショートカットキー Then CB_Is表示ショートカットキー.IsChecked = True
         If GP.ショートカットキー表示TB Is Nothing Then
             GP.ショートカットキー表示TB = New ショートカットキー表示ToolBox
             GP.ショートカットキー表示TB.Owner = GP.MainWindow
@@ -607,7 +607,11 @@ Partial Public Class MainWindow
             GP.ショートカットキー表示TB.Width = 設定０.ショートカットキー表示TBサイズ記憶.width
             GP.ショートカットキー表示TB.Height = 設定０.ショートカットキー表示TBサイズ記憶.height
         End If
-        GP.ショートカットキー表示TB.SetVisible()
+        If CB_Is表示ショートカットキー.IsChecked Then
+            GP.ショートカットキー表示TB.SetVisible()
+        Else
+            GP.ショートカットキー表示TB.Hidden()
+        End If
     End Sub
 
     ''' <summary>

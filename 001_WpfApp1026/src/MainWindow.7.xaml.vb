@@ -17,7 +17,7 @@ Partial Public Class MainWindow
     Private Property 点対応リスト前 As New List(Of Integer)
     Private Property 点対応リスト後 As New List(Of Integer)
 
-    Private Sub BT_多角形表裏反転tb(sender As Object, e As RoutedEventArgs)
+    Private Sub BT_多角形表裏反転tb(sender As Object, e As RoutedEventArgs) Handles CB_Is表示多角形表裏反転.Click
         ' A ButtonUser1 click toggles the checkbox here. A click on the checkbox itself has
         ' already changed its state.
         If TypeOf sender Is ButtonUser1 Then
@@ -45,7 +45,7 @@ Partial Public Class MainWindow
         BT_多角形表裏反転tb(sender, e)
     End Sub
 
-    Private Sub BT_顔投影tb(sender As Object, e As RoutedEventArgs)
+    Private Sub BT_顔投影tb(sender As Object, e As RoutedEventArgs) Handles CB_Is表示顔投影.Click
         If TypeOf sender Is ButtonUser1 Then
             CB_Is表示顔投影.IsChecked = Not CB_Is表示顔投影.IsChecked
         End If

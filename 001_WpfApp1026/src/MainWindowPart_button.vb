@@ -78,7 +78,7 @@ Partial Public Class MainWindow
         Next
         ' Records the state before any vertex is removed, so undo can bring the removed points
         ' back.
-        undoRedoClass.addNew({0, 2, 4}) '記録()
+        undoRedoClass.addNew({0, 2, 4, 5}) '記録()
 
         Dim zc(-1) As Integer
 
@@ -164,6 +164,8 @@ Partial Public Class MainWindow
             Dim temps As String = GP.除外多角形hash(i1)
             Dim tempd() As Integer = 多角形表裏反転Class.頂点文字列配列化(temps)
             GP.除外多角形hash(i1) = temps
+            ' Two numbers are the lines of a Lips shape, not points.
+            If tempd.Length = 2 Then Continue For
             For i2 As Integer = 0 To tempd.Length - 1
                 tempd(i2) = dm1(tempd(i2))
             Next
@@ -178,9 +180,12 @@ Partial Public Class MainWindow
         多角形表裏反転Class.要素第一次.Clear()
         For Each s2 As String In temp2
             Dim temps1 As Integer() = 多角形表裏反転Class.頂点文字列配列化(s2)
-            For i02 As Integer = 0 To temps1.Length - 1
-                temps1(i02) = dm1(temps1(i02))
-            Next
+            If temps1.Length <> 2 Then
+                For i02 As Integer = 0 To temps1.Length - 1
+                    temps1(i02) = dm1(temps1(i02))
+                Next
+                s2 = 多角形表裏反転Class.頂点配列toString(temps1)
+            End If
             多角形表裏反転Class.要素第一次.Add(s2)
         Next
 

@@ -57,10 +57,14 @@ Public Class 線チューブ化ToolBox
     End Sub
 
     Private Sub CB_元の線を残す_Unchecked(sender As Object, e As RoutedEventArgs) Handles CB_元の線を残す.Unchecked
+        If CB_元の線を残す.ActualHeight < 1 Then Exit Sub
         Sli_太さ_ValueChanged()
     End Sub
 
     Private Sub CB_元の線を残す_Checked(sender As Object, e As RoutedEventArgs) Handles CB_元の線を残す.Checked
+        ' IsChecked="True" in the markup raises Checked inside InitializeComponent, before the
+        ' window is laid out.
+        If CB_元の線を残す.ActualHeight < 1 Then Exit Sub
         Sli_太さ_ValueChanged()
     End Sub
 

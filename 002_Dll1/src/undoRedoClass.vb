@@ -338,6 +338,7 @@ Public Class undoRedoClass
                     position = position + v_position_g.Length * 4
                     背景テクスチャー番号 = savedata(position)
                     position = position + 1
+                    背景画像TB.背景テクスチャー番号表示()
 
                 Case 2
                     vsize = 17
