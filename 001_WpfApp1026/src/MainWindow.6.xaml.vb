@@ -378,6 +378,8 @@ Partial Public Class MainWindow
         GP.注視点 = New Point3DUser(0, 0, 0)
         GP.光源位置 = New Point3DUser(200, 60, 0)
         GP.表示倍率 = 1.0
+        ' Zoom scales this base distance, as after a load, so it is the new camera's distance.
+        GP.ズーム時距離初期値 = GP.カメラ距離()
         GP.表示倍率反映()
         ' The flag is raised around the assignment so the slider's value-changed handler does not
         ' react to this reset.

@@ -29,15 +29,16 @@ Partial Public Class MainWindow
 
         ' MainWの座標と大きさ
         returnValue = CInt(CurrentUserKey.GetValue("MainW_top", 0))
-        ' A missing value reads as 0 and passes the check. A negative stored value is skipped, so
-        ' that bound keeps whatever the window already had.
+        ' A missing top or left reads as 0 and passes the check. A negative stored value, and a
+        ' missing (0) width or height, is skipped, so that bound keeps whatever the window already
+        ' had.
         If returnValue >= 0 Then Me.Top = CDbl(returnValue)
         returnValue = CInt(CurrentUserKey.GetValue("MainW_left", 0))
         If returnValue >= 0 Then Me.Left = CDbl(returnValue)
         returnValue = CInt(CurrentUserKey.GetValue("MainW_width", 0))
-        If returnValue >= 0 Then Me.Width = CDbl(returnValue)
+        If returnValue > 0 Then Me.Width = CDbl(returnValue)
         returnValue = CInt(CurrentUserKey.GetValue("MainW_height", 0))
-        If returnValue >= 0 Then Me.Height = CDbl(returnValue)
+        If returnValue > 0 Then Me.Height = CDbl(returnValue)
 
 
         ' 各TBの座標と大きさ

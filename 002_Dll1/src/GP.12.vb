@@ -231,6 +231,8 @@ Partial Public Class GP
         IsOnResize = False
         ' Set only once a resize has run through to the end.
         IsResize完了 = True
+        ' The new viewport and aspect are drawn at once.
+        If glControl_Load_戻り値 = 0 Then drawobj()
 
     End Sub
 
