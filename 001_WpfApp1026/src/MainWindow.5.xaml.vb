@@ -386,6 +386,8 @@ Partial Public Class MainWindow
         Dim Byteリスト As New List(Of Byte)
 
         Dim binaryArr As Byte() = File.ReadAllBytes(FileName)
+        ' The previous model's cover textures are put back first, as the .xml load does.
+        カバーテクスチャー全復旧()
         If binaryArr IsNot Nothing Then
             Byteリスト.AddRange(binaryArr)
         End If
@@ -511,6 +513,8 @@ Partial Public Class MainWindow
 
     Private Sub BT_上書きセーブ(sender As Object, e As RoutedEventArgs)
         Dim fname As String = 編集中ファイル名.Trim
+        ' A model never saved has no file to overwrite (the menu item stays enabled).
+        If fname = "" Then BT_セーブ(sender, e) : Exit Sub
         ' Saving is refused when the file's folder equals the system folder.
         If Path.GetDirectoryName(fname) = GP.roamingフォルダー名 Then
             System.Windows.Forms.MessageBox.Show($"ぷりスカのシステムフォルダーには保存できません。{vbCrLf}{fname}")

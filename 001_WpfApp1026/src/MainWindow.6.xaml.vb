@@ -109,6 +109,7 @@ Partial Public Class MainWindow
                 IO.File.WriteAllBytes(fileName, binAllList.ToArray)
             Catch ex As Exception
                 System.Windows.Forms.MessageBox.Show("書き込みできませんでした。処理を中止します。")
+                Exit Sub
             End Try
             undoRedoClass.clearBuffer()
             Me.編集中ファイル名 = fileName
@@ -224,7 +225,7 @@ Partial Public Class MainWindow
         ' BitmapオブジェクトにOpenGLコントロールの描画内容を書き込み
         Dim tempColor As System.Drawing.Color
         Dim k = 0
-        For y As Integer = 0 To height - 1 - 1
+        For y As Integer = 0 To height - 1
             For x As Integer = 0 To width - 1
                 tempColor = System.Drawing.Color.FromArgb(255, bits(k + 0), bits(k + 1), bits(k + 2))
                 ' OpenGL returns rows from the bottom up, so row y is written at height - 1 - y to
@@ -411,6 +412,8 @@ Partial Public Class MainWindow
         End If
 
         多角形表裏反転Class.表裏反転多角形list.Clear()
+        多角形表裏反転Class.表裏反転多角形list2.Clear()
+        多角形表裏反転Class.要素第一次.Clear()
 
         Me.編集中ファイル名 = ""
         BT上書きセーブChgEnable(False)
@@ -459,8 +462,8 @@ Partial Public Class MainWindow
 
         index = 0
         For Each キャッシュイメージ As Tuple(Of String, BitmapImage) In GP.テクスチャー画像キャッシュ
-            ' A cached image is kept if any registered or cover texture has the same Item1.
-            If 記録テクスチャerg.Find(Function(itm As Tuple(Of Integer, String, Boolean, Single)) (itm.Item1 = キャッシュイメージ.Item1)) Is Nothing Then
+            ' A cached image is kept if any registered or cover texture has its file (Item2).
+            If 記録テクスチャerg.Find(Function(itm As Tuple(Of Integer, String, Boolean, Single)) (itm.Item2 = キャッシュイメージ.Item1)) Is Nothing Then
                 If 参照無しList.Contains(index) = False Then
                     参照無しList.Add(index)
                 End If

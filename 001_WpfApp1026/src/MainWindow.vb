@@ -298,7 +298,7 @@ raakai:
                 '画像を充填。
                 Dim im As String = ""
 
-                Dim image = lst_image.Find(Function(str) str.IndexOf(fn_characters & ".") = 0)
+                Dim image = lst_image.Find(Function(str) IO.Path.GetFileName(str).IndexOf(fn_characters & ".") = 0)
                 If image IsNot Nothing Then
                     im = image
                 Else
