@@ -275,6 +275,8 @@ Partial Public Class MainWindow
         For Each se In GP.ハンドルポイント
             GP.ハンドルポイントclone.Add(se.makeClone)
         Next
+        'ブロック選択された点を線から求め直す(点の番号が変わっていることがある)
+        If GP.線2D_arr.Exists(Function(c) c.IsBLKSelect) Then GP.ブロック重心求積()
 
         If マウスが乗ったObj.IsValid And マウスが乗ったObj.選択要素種別 = Dll_1.マウスが乗ったObj.マウスが乗ったObj種別.ハンドルポイント Then
             ' Points are recorded for undo only outside select and fill modes, and only while

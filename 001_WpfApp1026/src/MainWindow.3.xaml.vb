@@ -162,6 +162,7 @@ Partial Public Class MainWindow
             ' While a custom list box host is open, a left click only closes it and adds nothing.
             If collect.Count > 0 Then
                 マウスが乗ったObj.init() '未処理項目を残したままにしない。
+                GP.破線描画用線座標.Clear()
                 ListBox_Custom.delete()
                 Return
             End If

@@ -466,7 +466,7 @@ Partial Public Class MainWindow
     End Sub
 
     ''' <summary>
-    ''' The undo snapshot is taken before the change. Only Linear and 破線 swap, and other types are
+    ''' The undo snapshot is taken before the change. Only 通常 and 補助線 swap, and other types are
     ''' left as they are.
     ''' </summary>
     Private Sub Key_F5_KeyDown()
@@ -478,7 +478,7 @@ Partial Public Class MainWindow
             ElseIf GP.線2D_arr(n).type2 = 線2DType2.補助線 Then
                 GP.線2D_arr(n).type2 = 線2DType2.通常
             End If
-
+            GP.drawobj()
         End If
 
     End Sub
@@ -490,7 +490,7 @@ Partial Public Class MainWindow
             Dim n As Integer = マウスが乗ったObj.ID
             undoRedoClass.addNew(2)
             GP.線2D_arr(n).IsSelected = Not (GP.線2D_arr(n).IsSelected)
-
+            GP.drawobj()
 
         End If
 
@@ -641,10 +641,9 @@ Partial Public Class MainWindow
         With GP.線2D_arr(対象線id)
             辺検索済み(対象線id) = Not (IsReset)
 
-            ' A line counts as connected when it shares its start index but not its end, or its
-            ' end but not its start. A start meeting another line's end does not match, and
-            ' neither does a line with both ends equal.
-            Dim lisy As List(Of 線2D_class) = GP.線2D_arr.FindAll(Function(x) ((x.起点Index = (.起点Index) AndAlso x.終点Index <> (.終点Index)) OrElse (x.起点Index <> (.起点Index) AndAlso x.終点Index = (.終点Index))))
+            ' A line counts as connected when one of its end points is one of this line's end
+            ' points.
+            Dim lisy As List(Of 線2D_class) = GP.線2D_arr.FindAll(Function(x) x.点index_共有している(.起点Index) OrElse x.点index_共有している(.終点Index))
             lisy.Remove(GP.線2D_arr(対象線id))
             For Each aa In lisy
                 With aa

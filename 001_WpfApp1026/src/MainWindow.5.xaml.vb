@@ -31,6 +31,8 @@ Partial Public Class MainWindow
                 If n <= GP.線2D_arr.Count - 1 Then
                     undoRedoClass.addNew(undoRedoClass.UndoType.頂点移動, undoRedoClass.UndoType.三次元移動)
                     GP.線2D_arr.Item(n).線削除()
+                    'ID の線は無くなった
+                    マウスが乗ったObj.init()
                     GP.drawobj()
                 End If
             End If

@@ -179,6 +179,8 @@ Partial Public Class MainWindow
 
     Private Sub BT_ブロックCopy_Click(sender As Object, e As RoutedEventArgs) Handles BT_ブロックコピー.Click
         If GP.線2D_arr.FindIndex(Function(c) c.IsBLKSelect) >= 0 Then
+            'ブロック選択された点を線から求め直す(点の番号が変わっていることがある)
+            GP.ブロック重心求積()
             ' The undo entry is registered before any point or line changes. Nothing is registered
             ' when no line is block-selected.
             undoRedoClass.addNew(New Integer() {UndoRedoKind.点移動, UndoRedoKind.新規線追加, UndoRedoKind.新規線追加除外多角形})
@@ -388,12 +390,12 @@ Partial Public Class MainWindow
                 Return (-1)
             End If
             v12 = 点対応リスト後(v12)
-            ' The copy is searched with its ends swapped (起点 = mapped 終点, 終点 = mapped 起点), so a
-            ' copied line stored in the same direction as its source is not found. For ベジエ
-            ' the mapped 制御点 must match too, or the candidate's 制御点 must be -1.
-            index1 = GP.線2D_arr.FindIndex(Function(c As 線2D_class) ((c.起点Index = v2) And (c.終点Index = v1) And ((c.制御点Index = v12) Or (c.制御点Index = -1))))
+            ' A line stores the smaller end index as 起点, so the copy is searched with the mapped ends
+            ' in that order. For ベジエ the mapped 制御点 must match too, or the candidate's 制御点
+            ' must be -1.
+            index1 = GP.線2D_arr.FindIndex(Function(c As 線2D_class) ((c.起点Index = Math.Min(v1, v2)) And (c.終点Index = Math.Max(v1, v2)) And ((c.制御点Index = v12) Or (c.制御点Index = -1))))
         Else
-            index1 = GP.線2D_arr.FindIndex(Function(c As 線2D_class) (((c.起点Index = v2) And (c.終点Index = v1)) And (c.type1 = 線2DType1.直線)))
+            index1 = GP.線2D_arr.FindIndex(Function(c As 線2D_class) (((c.起点Index = Math.Min(v1, v2)) And (c.終点Index = Math.Max(v1, v2))) And (c.type1 = 線2DType1.直線)))
         End If
         If index1 > (-1) Then
             Return index1

@@ -75,7 +75,7 @@ Partial Public Class MainWindow
         回転軸ベクトル.NormalizeFast()
         For Each gl In GP.ブロック選択された点
             If GP.ハンドルポイント.Count - 1 < gl Then Continue For
-            移動前座標 = GP.ハンドルポイント(gl).point_3D
+            移動前座標 = GP.ハンドルポイント(gl).point_3D.makeClone
             移動前座標.x -= GP.ブロック選択重心.x : 移動前座標.y -= GP.ブロック選択重心.y : 移動前座標.z -= GP.ブロック選択重心.z
             Dim v As Vector3 = GP.任意方向の軸で回転(移動前座標, 回転軸ベクトル, -角度)
             移動後座標 = New Point3DUser(v.X, v.Y, v.Z)
@@ -94,7 +94,7 @@ Partial Public Class MainWindow
         回転軸ベクトル.NormalizeFast()
         For Each gl In GP.ブロック選択された点
             If GP.ハンドルポイント.Count - 1 < gl Then Continue For
-            移動前座標 = GP.ハンドルポイント(gl).point_3D
+            移動前座標 = GP.ハンドルポイント(gl).point_3D.makeClone
             移動前座標.x -= GP.ブロック選択重心.x : 移動前座標.y -= GP.ブロック選択重心.y : 移動前座標.z -= GP.ブロック選択重心.z
             Dim v As Vector3 = GP.任意方向の軸で回転(移動前座標, 回転軸ベクトル, -角度)
             移動後座標 = New Point3DUser(v.X, v.Y, v.Z)

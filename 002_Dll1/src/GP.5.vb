@@ -289,7 +289,7 @@ Partial Public Class GP
                 Exit Sub
             End If
         End If
-        undoRedoClass.addNew(2, 4)
+        undoRedoClass.addNew(0, 2, 4)
 
         If l2d.type1 = 線2DType1.ベジエ Then
             l2d.type1 = 線2DType1.直線

@@ -155,6 +155,9 @@ Public Class ListBox_Custom
         Dim _MyDelegate As MyDelegate = MenuArr(key).Item2
         If _MyDelegate Is Nothing Then Exit Sub
         _MyDelegate.Invoke()
+        '処理で対象が消えたり番号が変わるので、乗っているObjを捨てて描き直す
+        マウスが乗ったObj.init()
+        drawobj()
     End Sub
     ''' <summary>
     ''' Runs an entry by index as if it were clicked, closing the menu first.
@@ -164,6 +167,9 @@ Public Class ListBox_Custom
         Dim _MyDelegate As MyDelegate = MenuArr(押された要素番号).Item2
         If _MyDelegate Is Nothing Then Exit Sub
         _MyDelegate.Invoke()
+        '処理で対象が消えたり番号が変わるので、乗っているObjを捨てて描き直す
+        マウスが乗ったObj.init()
+        drawobj()
 
     End Sub
     ''' <summary>
