@@ -38,7 +38,12 @@ Partial Public Class MainWindow
 
     End Sub
     Private Async Sub BT_load_obj_Click(sender As Object, e As RoutedEventArgs) Handles BT_load_obj.Click
-        Dll_1.DXF入出力.readOBJ("C:\Users\user\Desktop\使えるｘｍｌ\tree.obj")
+        Dim dialog0 As New Microsoft.Win32.OpenFileDialog()
+        dialog0.Filter = "OBJ(.obj)|*.obj"
+        If Not dialog0.ShowDialog() Then
+            Exit Sub
+        End If
+        Dll_1.DXF入出力.readOBJ(dialog0.FileName)
         組み合わせテストClass.三角形ポリゴンarr.Clear()
         ' Corners shared between triangles are added once per triangle.
         For Each obj In DXF入出力.三角形配列

@@ -171,12 +171,12 @@ Partial Public Class MainWindow
                     Dim idx = マウスが乗ったObj.ID
                     undoRedoClass.addNew({0, 2, 4})
                     If GP.操作モード = 2 Then
-                        ' In mode 2 a midpoint handle is added as the Bezier control point, so the
-                        ' control index is Count - 1 right after that add.
+                        ' In mode 2 a midpoint handle is added as the Bezier control point. Its index is
+                        ' the one the add returns, which is an existing point's when one already sits there.
                         Dim 中間点3D = GP.get中間点3D(GP.ハンドルポイント(GP.追加線起点HP).point_3D, GP.ハンドルポイント(idx).point_3D)
                         Dim 中間点HP = New ハンドルポイントclass(中間点3D, 0)
-                        GP.ハンドルポイント_add(中間点HP)
-                        Dim New線2D = New 線2D_class(GP.追加線起点HP, GP.ハンドルポイント.Count - 1, idx, 線2DType1.ベジエ, 線2DType2.通常)
+                        Dim 制御点idx = GP.ハンドルポイント_add(中間点HP)
+                        Dim New線2D = New 線2D_class(GP.追加線起点HP, 制御点idx, idx, 線2DType1.ベジエ, 線2DType2.通常)
                         GP.線2D_arr_Add(New線2D)
                     Else
                         ' Straight lines get control index 0.
@@ -187,16 +187,15 @@ Partial Public Class MainWindow
 
                 Else
                     undoRedoClass.addNew({0, 2})
-                    ' The new endpoint is added before any midpoint, so idx must be read before
-                    ' the midpoint add.
+                    ' The new endpoint is added before any midpoint. Both indices are the ones the
+                    ' adds return, which are an existing point's when one already sits there.
                     Dim NewHP = New ハンドルポイントclass(GP.追従ポイント, 0)
-                    GP.ハンドルポイント_add(NewHP)
-                    Dim idx = GP.ハンドルポイント.Count - 1
+                    Dim idx = GP.ハンドルポイント_add(NewHP)
                     If GP.操作モード = 2 Then
                         Dim 中間点3D = GP.get中間点3D(GP.ハンドルポイント(GP.追加線起点HP).point_3D, GP.ハンドルポイント(idx).point_3D)
                         Dim 中間点HP = New ハンドルポイントclass(中間点3D, 0)
-                        GP.ハンドルポイント_add(中間点HP)
-                        Dim New線2D = New 線2D_class(GP.追加線起点HP, GP.ハンドルポイント.Count - 1, idx, 線2DType1.ベジエ, 線2DType2.通常)
+                        Dim 制御点idx = GP.ハンドルポイント_add(中間点HP)
+                        Dim New線2D = New 線2D_class(GP.追加線起点HP, 制御点idx, idx, 線2DType1.ベジエ, 線2DType2.通常)
                         GP.線2D_arr_Add(New線2D)
                     Else
                         Dim New線2D = New 線2D_class(GP.追加線起点HP, 0, idx, 線2DType1.直線, 線2DType2.通常)

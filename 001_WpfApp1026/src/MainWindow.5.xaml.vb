@@ -139,12 +139,14 @@ Partial Public Class MainWindow
             Case Key.Back
                 e.Handled = True
                 undoRedoClass.undo()
+                マウスが乗ったObj.init()
                 glHost.Focus()
                 GP.glc.Focus()
 
             Case Key.Insert
                 e.Handled = True
                 undoRedoClass.redo()
+                マウスが乗ったObj.init()
                 glHost.Focus()
                 GP.glc.Focus()
 
@@ -388,8 +390,10 @@ Partial Public Class MainWindow
         Dim Byteリスト As New List(Of Byte)
 
         Dim binaryArr As Byte() = File.ReadAllBytes(FileName)
-        ' The previous model's cover textures are put back first, as the .xml load does.
+        ' The previous model's cover textures are put back and dropped first, as the .xml load does.
         カバーテクスチャー全復旧()
+        GP.登録テクスチャー_カバー.Clear()
+        GP.登録テクスチャー_カバー非表示要素.Clear()
         If binaryArr IsNot Nothing Then
             Byteリスト.AddRange(binaryArr)
         End If

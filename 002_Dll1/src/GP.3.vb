@@ -13,8 +13,8 @@ Partial Public Class GP
 
     Private Shared _shaderProg As Integer = -1
     ''' <summary>
-    ''' Until set these hold 0, which GL treats as no program, so using one before the shaders
-    ''' are built draws nothing instead of raising an error here.
+    ''' These shader program handles start at -1, meaning not built yet: GP.12 builds a program
+    ''' only while its handle is negative.
     ''' </summary>
     Public Shared Property shaderProg As Integer
         Get

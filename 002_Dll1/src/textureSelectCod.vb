@@ -294,8 +294,8 @@ Public Class テクスチャー選択ToolBox
             str2 += ("," + CInt(itemBG.Item3).ToString)
             str2 += String.Format(",{0:F2}", itemBG.Item4)
             str1 += str2 & vbCrLf
-            System.IO.File.WriteAllText(FilePath, str1, encode)
         Next
+        System.IO.File.WriteAllText(FilePath, str1, encode)
 
         '-------------新しいテクスチャーを追加、もしくはテクスチャーに変更があった場合-------------
 
