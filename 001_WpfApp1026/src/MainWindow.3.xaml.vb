@@ -83,12 +83,15 @@ Partial Public Class MainWindow
                 光源移動座標 = GP.ブロック選択重心
                 Nextv = New Vector3(基点.x - GP.ブロック選択重心.x, 基点.y - GP.ブロック選択重心.y, 基点.z - GP.ブロック選択重心.z)
             Else
-                光源移動座標 = New Point3DUser(0, 0, 0)
-                Nextv = New Vector3(基点.x, 基点.y, 基点.z)
+                光源移動座標 = GP.注視点
+                Nextv = New Vector3(基点.x - GP.注視点.x, 基点.y - GP.注視点.y, 基点.z - GP.注視点.z)
             End If
         ElseIf RB_sli方向注視点.IsChecked Then
-            Nextv = New Vector3(GP.注視点.x - GP.カメラ位置.x, GP.注視点.y - GP.カメラ位置.y, GP.注視点.z - GP.カメラ位置.z)
-            Nextv = New Vector3(基点.x - GP.カメラ位置.x, 基点.y - GP.カメラ位置.y, 基点.z - GP.カメラ位置.z)
+            If CB_IsOrtho.IsChecked Then
+                Nextv = New Vector3(GP.注視点.x - GP.カメラ位置.x, GP.注視点.y - GP.カメラ位置.y, GP.注視点.z - GP.カメラ位置.z)
+            Else
+                Nextv = New Vector3(基点.x - GP.カメラ位置.x, 基点.y - GP.カメラ位置.y, 基点.z - GP.カメラ位置.z)
+            End If
             Nextv.NormalizeFast()
             光源移動座標 = New Point3DUser(Nextv.X + 基点.x, Nextv.Y + 基点.y, Nextv.Z + 基点.z)
         Else

@@ -37,17 +37,17 @@ Partial Public Class MainWindow
 
         GL.ReadBuffer(ReadBufferMode.Back)
         ' The mouse Y is measured from the top, but GL rows count from the bottom, so the row is
-        ' ViewPort_Height - p.Y. Both reads use the back buffer, where the pick colours were
+        ' ViewPort_Height - 1 - p.Y. Both reads use the back buffer, where the pick colours were
         ' drawn.
-        GL.ReadPixels(p.X, ViewPort_Height - p.Y, 1, 1, PixelFormat.DepthComponent, PixelType.Float, Depth)
-        GL.ReadPixels(p.X, ViewPort_Height - p.Y, 1, 1, PixelFormat.Rgba, PixelType.UnsignedByte, rgba)
+        GL.ReadPixels(p.X, ViewPort_Height - 1 - p.Y, 1, 1, PixelFormat.DepthComponent, PixelType.Float, Depth)
+        GL.ReadPixels(p.X, ViewPort_Height - 1 - p.Y, 1, 1, PixelFormat.Rgba, PixelType.UnsignedByte, rgba)
 
 
         str &= rgba(0).ToString() & ", "
         str &= rgba(1).ToString() & ", "
         str &= rgba(2).ToString() & ", "
         str &= rgba(3).ToString()
-        str &= " " & Depth & "  id=" & マウスが乗ったObj番号
+        str &= " " & Depth & "  id=" & (rgba(0) * 256 * 256 + rgba(1) * 256 + rgba(2))
         LB2.Content = str
 
         ' Picking is skipped only when a background image panel exists, is hidden, and the depth

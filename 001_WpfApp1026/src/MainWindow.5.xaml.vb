@@ -479,7 +479,7 @@ Partial Public Class MainWindow
 
             Case ".psk2"
                 BT_load_prsk(FileName)
-                GP.背景画像TB.背景テクスチャー番号表示()
+                If GP.背景画像TB IsNot Nothing Then GP.背景画像TB.背景テクスチャー番号表示()
             Case Else
                 Exit Sub
         End Select

@@ -188,6 +188,7 @@ Partial Public Class MainWindow
                         resNameList.Add(System.Web.HttpUtility.UrlDecode(key))
                     End If
                 Next
+                resourceReader.Close()
             End If
         Next
         resNameList.Sort()

@@ -22,11 +22,11 @@ Partial Public Class MainWindow
 
 
     ''' <summary>
-    ''' dW is a ratio of widths, not pixels. For example, a 600 wide view over a 1200 wide canvas
-    ''' gives 0.5.
+    ''' dW is the canvas width hidden from the view, in pixels. For example, a 600 wide view over a
+    ''' 1200 wide canvas gives 600.
     ''' </summary>
     Private Sub BT_objFit_Copy1_Click(sender As Object, e As RoutedEventArgs) Handles BT_SVscllR.Click
-        Dim dW As Single = 1 - (SV1.ActualWidth / CV1.ActualWidth)
+        Dim dW As Single = CV1.ActualWidth - SV1.ActualWidth
         If dW < GP.コマンドボタンサイズ * 5 Then
             SV1Offset += GP.コマンドボタンサイズ * 5
         Else
@@ -217,7 +217,7 @@ Partial Public Class MainWindow
             For Each s1 In 点対応リスト前
                 sInd2 = s1
                 sInd3 = 点対応リスト後(lInd)
-                If Not GP.線2D_arr.Exists(Function(x) (x.起点Index = sInd2 OrElse x.終点Index = sInd2) AndAlso (x.制御点Index = sInd3 OrElse x.終点Index = sInd3)) Then
+                If Not GP.線2D_arr.Exists(Function(x) (x.起点Index = sInd2 OrElse x.終点Index = sInd2) AndAlso (x.起点Index = sInd3 OrElse x.終点Index = sInd3)) Then
                     Dim 連結線 As New Dll_1.線2D_class(sInd2, -1, sInd3, 1, 0)
                     GP.線2D_arr_Add(連結線)
                 End If

@@ -532,7 +532,7 @@ Partial Public Class MainWindow
     End Property
 
     Private Sub BT_objFit_Copy_Click(sender As Object, e As RoutedEventArgs) Handles BT_SVscllL.Click
-        Dim dm1 As Single = 1 - SV1.ActualWidth / CV1.ActualWidth
+        Dim dm1 As Single = CV1.ActualWidth - SV1.ActualWidth
 
         If dm1 < GP.コマンドボタンサイズ * 5 Then
             SV1Offset -= GP.コマンドボタンサイズ * 5
