@@ -54,7 +54,7 @@ Public Class ButtonUser1
         VerticalAlignment = VerticalAlignment.Top
         Content = ("")
         Background = Nothing
-        ToolTip = Name
+        ToolTip = ボタン名
         ' The button does not take keyboard focus when clicked.
         Focusable = False
 

@@ -217,8 +217,6 @@ Public Class GLSL
 
         ' With points as input and a single invocation, gl_InvocationID is 0, which indexes the
         ' only input vertex.
-        g_source &= "vertex_color2 = vertex_color[gl_InvocationID];" & vbCrLf
-        g_source &= "circleRadius2 = circleRadius[gl_InvocationID];" & vbCrLf
         g_source &= "int bunkatu20 = int(bunkatu2[gl_InvocationID]);" & vbCrLf
         g_source &= "if (bunkatu20>10) bunkatu20=10;" & vbCrLf
         g_source &= "vec3 p_0 = position2[gl_InvocationID];" & vbCrLf
@@ -226,13 +224,17 @@ Public Class GLSL
         g_source &= "vec3 v_0 = position_vec_s2[gl_InvocationID];" & vbCrLf
         g_source &= "vec3 v_1 = position_vec_e2[gl_InvocationID];" & vbCrLf
         g_source &= "vec3 r;" & vbCrLf
-        g_source &= "float s1;" & vbCrLf
+        g_source &= "float s1=0.0;" & vbCrLf
         g_source &= "float sa=0.2;" & vbCrLf
         ' For bunkatu 4, s1 starts at 0.03 and grows by 0.22 before each point, giving 0.25, 0.47,
-        ' 0.69 and 0.91. The end values s=0 and s=1 are never emitted.
+        ' 0.69 and 0.91; for bunkatu 3 it gives 0.25, 0.59 and 0.93. The end values s=0 and s=1
+        ' are never emitted.
         g_source &= "if (bunkatu20==4) {s1=0.03; sa=0.22;}" & vbCrLf
-        g_source &= "if (bunkatu20==3) {s1=0.07; sa=0.34;};" & vbCrLf
+        g_source &= "if (bunkatu20==3) {s1=-0.09; sa=0.34;};" & vbCrLf
         g_source &= "for (int i=0; i<bunkatu20; i++){" & vbCrLf
+        ' Outputs are undefined after each EmitVertex, so they are written again for every point.
+        g_source &= "vertex_color2 = vertex_color[gl_InvocationID];" & vbCrLf
+        g_source &= "circleRadius2 = circleRadius[gl_InvocationID];" & vbCrLf
         g_source &= "s1 += sa;" & vbCrLf
         g_source &= "float s2 = pow(s1,2.0);" & vbCrLf
         g_source &= "float s3 = pow(s1,3.0);" & vbCrLf
@@ -1277,7 +1279,7 @@ Public Class GLSL
         Frag_source += "}" & vbCrLf
         ' Dashes follow the curve parameter scaled by the control polygon length. With leng2 = 0.4
         ' the product spans 0 to 40, which is 10 periods of 4.
-        Frag_source += "if (DotLine>0 && mod((leng2*100 * Coordx) , 4) <2) {return;}" & vbCrLf
+        Frag_source += "if (DotLine>0 && mod((leng2*100 * Coordx) , 4) <2) {discard;}" & vbCrLf
         Frag_source += "gl_FragColor = vertex_color3;" & vbCrLf
         Frag_source += "}" & vbCrLf
 
@@ -1434,7 +1436,7 @@ Public Class GLSL
             If fs_err_msg <> "" Then Debug.Print("!!!FS " & fs_err_msg)
             If インフォログ <> "" Then Debug.Print("!!!VS " & インフォログ)
             MessageBox.Show("GPU不整合エラー" & vbCrLf & errStr & 実行中ログ)
-
+            GL.DeleteProgram(Prog)
             Return 0
         End If
 

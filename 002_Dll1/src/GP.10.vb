@@ -72,8 +72,6 @@ Partial Public Class GP
 
 
         DeleteBuffers(1, vbo)
-        DeleteVertexArrays(1, vbo)
-        DeleteBuffers(1, vao) '----これ１個でも飛ぶ
         DeleteVertexArrays(1, vao) '-----------------これ１個でも飛ぶ
 
     End Sub
@@ -125,8 +123,6 @@ Partial Public Class GP
         GL.PointSize(size)
         DrawArrays(PrimitiveType.Points, 0, 頂点Count)
         DeleteBuffers(1, vbo) '----これ１個でも飛ぶ
-        DeleteVertexArrays(1, vbo) '-----------------これ１個でも飛ぶ
-        DeleteBuffers(1, vao) '----これ１個でも飛ぶ
         DeleteVertexArrays(1, vao) '-----------------これ１個でも飛ぶ
 
     End Sub
@@ -171,8 +167,6 @@ Partial Public Class GP
         DrawArrays(PrimitiveType.Patches, 0, 頂点Count)
 
         DeleteBuffers(1, vbo)
-        DeleteVertexArrays(1, vbo)
-        DeleteBuffers(1, vao) '----これ１個でも飛ぶ
         DeleteVertexArrays(1, vao) '-----------------これ１個でも飛ぶ
 
     End Sub
@@ -249,8 +243,6 @@ Partial Public Class GP
         ' GL_LINES pairs consecutive vertices, so an odd count leaves the last vertex undrawn.
         DrawArrays(PrimitiveType.Lines, 0, 頂点Count)
         DeleteBuffers(1, vbo) '----------------これ１個でも飛ぶ
-        DeleteVertexArrays(1, vbo) '-----------------これ１個でも飛ぶ
-        DeleteBuffers(1, vao) '----------------これ１個でも飛ぶ
         DeleteVertexArrays(1, vao) '-----------------これ１個でも飛ぶ
 
     End Sub
@@ -324,8 +316,6 @@ Partial Public Class GP
         GL.LineWidth(太さ)
         DrawArrays(PrimitiveType.Lines, 0, 頂点Count)
         DeleteBuffers(1, vbo)
-        DeleteVertexArrays(1, vbo)
-        DeleteBuffers(1, vao) '----これ１個でも飛ぶ
         DeleteVertexArrays(1, vao) '-----------------これ１個でも飛ぶ
     End Sub
 
@@ -351,8 +341,6 @@ Partial Public Class GP
         DrawArrays(PrimitiveType.Lines, 0, 頂点Count)
 
         DeleteBuffers(1, vbo)
-        DeleteVertexArrays(1, vbo)
-        DeleteBuffers(1, vao) '----これ１個でも飛ぶ
         DeleteVertexArrays(1, vao) '-----------------これ１個でも飛ぶ
 
     End Sub

@@ -412,9 +412,8 @@ Partial Public Class GP
     Public Shared Sub 視点移動forOrtho_o()
 
         ' The perspective pass uses a fixed fovy of 1.425 radians only to measure screen scale.
-        ' PerspectiveFovy stays at that value afterwards.
-        PerspectiveFovy = 1.425
-        projectionMatrix = Matrix4.CreatePerspectiveFieldOfView(PerspectiveFovy, Perspective縦横比率, 0.01, 10000)
+        ' PerspectiveFovy keeps the user's value for the next perspective view.
+        projectionMatrix = Matrix4.CreatePerspectiveFieldOfView(1.425F, Perspective縦横比率, 0.01, 10000)
 
         Mat4_viewProjection = Matrix4.LookAt(カメラ位置.x, カメラ位置.y, カメラ位置.z,
                                     注視点.x, 注視点.y, 注視点.z,
@@ -425,9 +424,9 @@ Partial Public Class GP
 
         Dim t1 = uprojectLIB._2D投影(New Point3DUser(注視点.x, 注視点.y, 注視点.z), pan)
 
-        ' Projects the point offset one unit along the horizontal vector and one along the
-        ' vertical vector from 注視点. Its pixel distance from t1 measures the scale.
-        Dim t2 = uprojectLIB._2D投影(ハンドルポイント移動(1, 1, -1, isPoint移動:=False), pan)
+        ' Projects the point offset one unit along the horizontal vector from 注視点. Its pixel
+        ' distance from t1 measures the scale.
+        Dim t2 = uprojectLIB._2D投影(ハンドルポイント移動(1, 0, -1, isPoint移動:=False), pan)
 
         Dim dd = getlength2D(t1, t2)
         Dim 比率 As Single
@@ -456,8 +455,7 @@ Partial Public Class GP
     End Sub
     Public Shared Sub 視点移動forOrtho()
 
-        PerspectiveFovy = 1.425
-        projectionMatrix = Matrix4.CreatePerspectiveFieldOfView(PerspectiveFovy, Perspective縦横比率, 0.01, 10000)
+        projectionMatrix = Matrix4.CreatePerspectiveFieldOfView(1.425F, Perspective縦横比率, 0.01, 10000)
 
         Mat4_viewProjection = Matrix4.LookAt(カメラ位置.x, カメラ位置.y, カメラ位置.z,
                                     注視点.x, 注視点.y, 注視点.z,
@@ -469,7 +467,7 @@ Partial Public Class GP
 
         Dim t1 = uprojectLIB._2D投影(New Point3DUser(注視点.x, 注視点.y, 注視点.z), pan)
 
-        Dim t2 = uprojectLIB._2D投影(ハンドルポイント移動(1, 1, -1, isPoint移動:=False), pan)
+        Dim t2 = uprojectLIB._2D投影(ハンドルポイント移動(1, 0, -1, isPoint移動:=False), pan)
 
         Dim dd = getlength2D(t1, t2)
         Dim 比率 As Single

@@ -47,7 +47,7 @@ Partial Public Class GP
             version1 = -1
         End If
 
-        If Integer.TryParse(s(1), version2) Then
+        If Integer.TryParse(s(1).Split(" "c)(0), version2) Then
         Else
             version2 = -1
         End If

@@ -964,10 +964,10 @@ Partial Public Class GP
                 bmp.EndInit()
 
             Catch ex As Exception
-                System.Windows.Forms.MessageBox.Show("このピクセル形式に関する情報は見つかりませんでした")
-                ' A failed image is returned but not cached, so the next call for the same path
+                System.Windows.Forms.MessageBox.Show(ex.Message)
+                ' A failed image is not returned or cached, so the next call for the same path
                 ' tries again and shows the message again.
-                Return bmp
+                Return Nothing
             End Try
             テクスチャー画像キャッシュ.Add(Tuple.Create(fs, bmp))
             Return bmp

@@ -337,6 +337,11 @@ Partial Public Class GP
                 Next
                 For Each l In 線2D_arr
                     If l.IsSelected = False Then Continue For
+                    ' Lines with an out-of-range index are skipped, as in the line drawing above.
+                    If l.起点Index < 0 OrElse l.起点Index > ハンドルポイント.Count - 1 Then Continue For
+                    If l.終点Index < 0 OrElse l.終点Index > ハンドルポイント.Count - 1 Then Continue For
+                    If l.type1 = 線2DType1.ベジエ AndAlso
+                       (l.制御点Index < 0 OrElse l.制御点Index > ハンドルポイント.Count - 1) Then Continue For
                     ハンドルポイント(l.起点Index).Isマーク = True
                     ハンドルポイント(l.終点Index).Isマーク = True
                     If l.type1 = 線2DType1.ベジエ Then
@@ -817,9 +822,9 @@ ScreenShot描画前:
                 ' Each curve gets a helper line from the midpoint of its end points to its control
                 ' point.
                 If l.type1 <> 線2DType1.ベジエ Then Continue For
-                If l.起点Index > ハンドルポイント.Count - 1 Then Continue For
-                If l.終点Index > ハンドルポイント.Count - 1 Then Continue For
-                If l.制御点Index > ハンドルポイント.Count - 1 Then Continue For
+                If l.起点Index < 0 OrElse l.起点Index > ハンドルポイント.Count - 1 Then Continue For
+                If l.終点Index < 0 OrElse l.終点Index > ハンドルポイント.Count - 1 Then Continue For
+                If l.制御点Index < 0 OrElse l.制御点Index > ハンドルポイント.Count - 1 Then Continue For
                 p2D = get中間点3D(ハンドルポイント(l.起点Index).point_3D, ハンドルポイント(l.終点Index).point_3D)
                 linedata.Add(p2D)
                 linedata.Add(ハンドルポイント(l.制御点Index).point_3D)

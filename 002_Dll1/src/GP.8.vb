@@ -232,8 +232,6 @@ Partial Public Class GP
         End If
 
         GL.DeleteBuffers(1, vbo1)
-        GL.DeleteVertexArrays(1, vbo1)
-        GL.DeleteBuffers(1, vao1)
         GL.DeleteVertexArrays(1, vao1)
 
     End Sub
@@ -368,8 +366,6 @@ Partial Public Class GP
         GL.DrawArrays(PrimitiveType.Patches, 0, num)
 
         GL.DeleteBuffers(1, vbo1)
-        GL.DeleteVertexArrays(1, vbo1)
-        GL.DeleteBuffers(1, vao1)
         GL.DeleteVertexArrays(1, vao1)
 
     End Sub
@@ -460,8 +456,6 @@ Partial Public Class GP
         GL.DrawArrays(PrimitiveType.Patches, 0, num)
 
         GL.DeleteBuffers(1, vbo1)
-        GL.DeleteVertexArrays(1, vbo1)
-        GL.DeleteBuffers(1, vao1)
         GL.DeleteVertexArrays(1, vao1)
 
     End Sub
@@ -516,8 +510,6 @@ Partial Public Class GP
         GL.DrawArrays(BeginMode.Lines, 0, longtai)
 
         GL.DeleteBuffers(1, vbo1)
-        GL.DeleteVertexArrays(1, vbo1)
-        GL.DeleteBuffers(1, vao1)
         GL.DeleteVertexArrays(1, vao1)
 
     End Sub
@@ -547,8 +539,6 @@ Partial Public Class GP
         GL.DrawArrays(BeginMode.Lines, 0, longtai)
 
         GL.DeleteBuffers(1, vbo1)
-        GL.DeleteVertexArrays(1, vbo1)
-        GL.DeleteBuffers(1, vao1)
         GL.DeleteVertexArrays(1, vao1)
     End Sub
 
@@ -583,8 +573,6 @@ Partial Public Class GP
         GL.DrawArrays(BeginMode.Triangles, 0, longtai)
 
         GL.DeleteBuffers(1, vbo1)
-        GL.DeleteVertexArrays(1, vbo1)
-        GL.DeleteBuffers(1, vao1)
         GL.DeleteVertexArrays(1, vao1)
     End Sub
 

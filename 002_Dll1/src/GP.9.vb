@@ -154,9 +154,7 @@ Partial Public Class GP
         ' Each sphere is drawn as one patch vertex.
         OpenTK.Graphics.OpenGL.GL.DrawArrays(OpenTK.Graphics.OpenGL.PrimitiveType.Patches, 0, p_num)
         OpenTK.Graphics.OpenGL.GL.DeleteBuffers(1, vbo_p)
-        OpenTK.Graphics.OpenGL.GL.DeleteVertexArrays(1, vbo_p)
 
-        OpenTK.Graphics.OpenGL.GL.DeleteBuffers(1, handleppidp)
         OpenTK.Graphics.OpenGL.GL.DeleteVertexArrays(1, handleppidp)
 
     End Sub
@@ -650,9 +648,7 @@ Partial Public Class GP
         End If
 
         OpenTK.Graphics.OpenGL.GL.DeleteBuffers(1, vbo_p)
-        OpenTK.Graphics.OpenGL.GL.DeleteVertexArrays(1, vbo_p)
 
-        OpenTK.Graphics.OpenGL.GL.DeleteBuffers(1, handleppidp)
         OpenTK.Graphics.OpenGL.GL.DeleteVertexArrays(1, handleppidp)
 
     End Sub

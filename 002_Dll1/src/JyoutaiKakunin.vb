@@ -339,6 +339,7 @@ Public Class 組み合わせテストClass
                     src_List.Add(Tuple.Create(Of Integer, 多角形要素001, 多角形要素001)(c_線番号, f_list(0), f_list(1)))
                 Else
                     If f_list.Count = 3 Then
+                        src_List.Add(Tuple.Create(Of Integer, 多角形要素001, 多角形要素001)(c_線番号, f_list(0), f_list(1)))
                         src_List.Add(Tuple.Create(Of Integer, 多角形要素001, 多角形要素001)(c_線番号, f_list(1), f_list(2)))
                         src_List.Add(Tuple.Create(Of Integer, 多角形要素001, 多角形要素001)(c_線番号, f_list(2), f_list(0)))
                     End If
@@ -375,6 +376,9 @@ Public Class 組み合わせテストClass
                     多角形HashList.Remove(tmpTH)
                 End If
             Next
+            ' The faces removed from the set are dropped from the face list as well.
+            Dim 残す頂点str As New HashSet(Of String)(多角形HashList.Select(Function(h) h.intArr2str))
+            多角形表現list.RemoveAll(Function(c) Not 残す頂点str.Contains(c.頂点str))
         End If
 
         除外多角形削除()

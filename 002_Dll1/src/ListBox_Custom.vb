@@ -68,6 +68,7 @@ Public Class ListBox_Custom
             Dim br = New SolidBrush(Color.Black)
             g.DrawString(MenuArr(i).Item1, f, br, 10, 0, New StringFormat)
             g2.DrawString(MenuArr(i).Item1, f, br, 10, 0, New StringFormat)
+            g.Dispose() : g2.Dispose() : f.Dispose() : br.Dispose()
             pc.Image = bm2
             pc.Width = wfh.Width
             pc.Height = wfh.Height
@@ -83,10 +84,10 @@ Public Class ListBox_Custom
             Dim th As New System.Windows.Thickness
             th = wfh.Margin
             x = マウスポインター.X
-            If x > Mat4_Viewport(2) Then x = Mat4_Viewport(2) + 30
+            If x > Mat4_Viewport(2) Then x = Mat4_Viewport(2) - 30
             If x < 10 Then x = 30
             y = マウスポインター.Y
-            If y > Mat4_Viewport(3) Then y = Mat4_Viewport(3) + 20
+            If y > Mat4_Viewport(3) Then y = Mat4_Viewport(3) - 20
 
             If y < 10 Then y = 20
             th.Left = MainW_glHost.Margin.Left + x

@@ -14,7 +14,7 @@ Public Class Slider目盛element : Inherits FrameworkElement
 
         For i As Integer = 0 To sliderInfo.Count - 1
             '##目盛文字列描画
-            If sliderInfo(i).Item5 Is Nothing Then Return
+            If sliderInfo(i).Item5 Is Nothing Then Continue For
             Dim X As Integer
             Dim Y As Integer
             If sliderInfo(i).Item6 = 0 Then
@@ -39,8 +39,8 @@ Public Class Slider目盛element : Inherits FrameworkElement
 
                 drawingContext.DrawText(formatedText, pt(0))
                 ' Step is the label span over the gaps: Item2.X 214 with five labels gives 200 / 4
-                ' = 50, placing labels at 0, 50, 100, 150, 200.
-                Y = CType(Y + X幅 / (目盛ラインコンテイン.Count - 1), Integer)
+                ' = 50, placing labels at 0, 50, 100, 150, 200. A single label has no step.
+                If 目盛ラインコンテイン.Count > 1 Then Y = CType(Y + X幅 / (目盛ラインコンテイン.Count - 1), Integer)
 
             Next
         Next

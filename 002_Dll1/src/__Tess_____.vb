@@ -114,6 +114,7 @@ Public Class 曲線Tess動作テストClass
                     myBitmap.SetPixel(x, y, c)
                 Next
             Next
+            myBitmap.Dispose()
         End If
         For y As Integer = 0 To me_Mat4_Viewport.Y
             GL.ReadPixels(HH, y, 1, 1, PixelFormat.DepthComponent, PixelType.Float, pixel)
@@ -162,8 +163,6 @@ Public Class 曲線Tess動作テストClass
         GL.LineWidth(2.0F)
         GL.DrawArrays(PrimitiveType.Patches, 0, v1)
         GL.DeleteBuffers(1, VertexBufferObject)
-        GL.DeleteVertexArrays(1, VertexBufferObject)
-        GL.DeleteBuffers(1, VertexArrayObject)
         GL.DeleteVertexArrays(1, VertexArrayObject)
     End Sub
 

@@ -91,6 +91,8 @@ Public Class 線チューブ化ToolBox
 
                     結果 = GP.ベジエをチューブ状に(i, Sli_起点太さ.Value, Sli_終点太さ.Value, CB_元の線を残す.IsChecked)
                 Catch ex As Exception
+                    ' True means nothing was made, so the line is kept.
+                    結果 = True
 
                 End Try
 

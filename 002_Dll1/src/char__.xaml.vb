@@ -88,9 +88,7 @@ Public Class char選択ToolBox
                 Dim gu As grid_user2 = uie
 
                 gu.im1.Width = v - 10
-                gu.im1.Height = gu.Height - gu.上マージン
                 gu.im白黒.Width = v - 10
-                gu.im白黒.Height = gu.Height - gu.上マージン
                 gu.lb1.Width = gu.im1.Width
                 gu.lb2.Width = gu.im1.Width
 
@@ -108,6 +106,8 @@ Public Class char選択ToolBox
                     gu.Height = gu.Width
 
                 End If
+                gu.im1.Height = gu.Height - gu.上マージン
+                gu.im白黒.Height = gu.Height - gu.上マージン
 
             End If
 

@@ -37,6 +37,11 @@ Public Class grid_user1
     Public Property sl1 As Slider = New Slider
     Public Property 上マージン As Integer = 60
 
+    ' Frees the GDI bitmap handle that GetHbitmap returns.
+    <Runtime.InteropServices.DllImport("gdi32.dll")>
+    Private Shared Function DeleteObject(hObject As IntPtr) As Boolean
+    End Function
+
     Public Property 選択番号 As Integer
     Private Property 背景元の色_選択 = New SolidColorBrush(Color.FromRgb(136, 153, 153))
     Private Property 背景元の色_非選択 = New SolidColorBrush(Color.FromRgb(65, 75, 75))
@@ -237,7 +242,9 @@ Public Class grid_user1
                     .Source = X1
                     .ToolTip = name1
                 Else
-                    Dim BM0 = Interop.Imaging.CreateBitmapSourceFromHBitmap(My.Resources.無画像.GetHbitmap(), IntPtr.Zero, Windows.Int32Rect.Empty, BitmapSizeOptions.FromEmptyOptions())
+                    Dim hBM0 = My.Resources.無画像.GetHbitmap()
+                    Dim BM0 = Interop.Imaging.CreateBitmapSourceFromHBitmap(hBM0, IntPtr.Zero, Windows.Int32Rect.Empty, BitmapSizeOptions.FromEmptyOptions())
+                    DeleteObject(hBM0)
                     .Source = BM0
                     .ToolTip = "画像がありません"
                 End If
@@ -267,7 +274,9 @@ Public Class grid_user1
                     .Source = X2
                     .ToolTip = name1
                 Else
-                    Dim BM0 = Interop.Imaging.CreateBitmapSourceFromHBitmap(My.Resources.無画像.GetHbitmap(), IntPtr.Zero, Windows.Int32Rect.Empty, BitmapSizeOptions.FromEmptyOptions())
+                    Dim hBM0 = My.Resources.無画像.GetHbitmap()
+                    Dim BM0 = Interop.Imaging.CreateBitmapSourceFromHBitmap(hBM0, IntPtr.Zero, Windows.Int32Rect.Empty, BitmapSizeOptions.FromEmptyOptions())
+                    DeleteObject(hBM0)
                     .Source = BM0
                     .ToolTip = "画像がありません"
                 End If

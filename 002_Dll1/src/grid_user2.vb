@@ -149,10 +149,10 @@ Public Class grid_user2
         '------------------------------------
         Dim bmp As BitmapSource = im1.Source
 
-        If im1.Height = 0 Then
+        If bmp.PixelHeight = 0 Then
             ImgAsp比 = 1 '初期値(たぶんあり得ない)
         Else
-            ImgAsp比 = im1.Width / im1.Height
+            ImgAsp比 = bmp.PixelWidth / bmp.PixelHeight
         End If
 
         ' Ratios strictly between 2.1 and 3.4 get the three-row height. For example, Width 240

@@ -240,9 +240,9 @@ Public Class テクスチャー選択ToolBox
                 With CType(item, grid_user1)
                     .sl1.Width = wFull - 8
                     .image_背景.Width = wFull - 8
-                    .image_背景.Height = .Height - .上マージン
                     .Width = wFull
                     .Height = wFull
+                    .image_背景.Height = .Height - .上マージン
                 End With
             End If
         Next
@@ -291,8 +291,9 @@ Public Class テクスチャー選択ToolBox
             str3 = If(itemBG.Item2 Is Nothing, "", itemBG.Item2.Trim)
             If str3 = "" Then Continue For
             str2 += ("," + str3)
-            str2 += ("," + CInt(itemBG.Item3).ToString)
-            str2 += String.Format(",{0:F2}", itemBG.Item4)
+            ' Without a shown cover the edited flag and opacity belong to the base texture.
+            str2 += ("," + CInt(If(itemTex Is Nothing, item, itemBG).Item3).ToString)
+            str2 += String.Format(",{0:F2}", If(itemTex Is Nothing, item, itemBG).Item4)
             str1 += str2 & vbCrLf
         Next
         System.IO.File.WriteAllText(FilePath, str1, encode)

@@ -245,11 +245,13 @@ Public Class SVG出力ToolBox
 
             Dim maskedPictName As String = roamingフォルダー名 + "\maskpict.png"
 
-            ' File.Delete on a missing file does not throw. Any other failure ends SVG_PreView0
-            ' here, after the lists were cleared and before lines are classified or drawobj runs.
+            ' File.Delete on a missing file does not throw. Any other failure is shown and ends
+            ' SVG_PreView0 here, after the lists were cleared and before lines are classified or
+            ' drawobj runs.
             Try
                 System.IO.File.Delete(maskedPictName)
             Catch ex As Exception
+                System.Windows.Forms.MessageBox.Show(ex.Message)
                 Exit Sub
             End Try
             Dim bmp As New System.Drawing.Bitmap(width, height)
@@ -304,6 +306,8 @@ skip1:
             Next
 
             bmp.Save(maskedPictName, ImageFormat.Png)
+            bmp.Dispose()
+            bmp2.Dispose()
             Dim p1 As System.Diagnostics.Process = System.Diagnostics.Process.Start(maskedPictName)
 
 
@@ -859,8 +863,8 @@ skip1:
     Public Function ConvTo小数点３桁(si As Single) As String
 
         ' Formats with up to three decimals and drops trailing zeros: 3.14159 → "3.142", 2.0 →
-        ' "2". Uses the current culture's decimal separator.
-        Dim si2 As String = String.Format("{0:0.###}", si)
+        ' "2". The decimal separator is always a point, as SVG requires.
+        Dim si2 As String = String.Format(Globalization.CultureInfo.InvariantCulture, "{0:0.###}", si)
         Return si2
 
     End Function
