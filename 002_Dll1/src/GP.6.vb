@@ -141,7 +141,6 @@ Partial Public Class GP
                 視点移動()
                 resBool2 = Is幅高さ70P以内()
                 If resBool2.Item1 Then
-                    視点移動()
                     Exit Do
                 End If
 

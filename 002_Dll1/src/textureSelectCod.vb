@@ -292,8 +292,9 @@ Public Class テクスチャー選択ToolBox
             If str3 = "" Then Continue For
             str2 += ("," + str3)
             ' Without a shown cover the edited flag and opacity belong to the base texture.
-            str2 += ("," + CInt(If(itemTex Is Nothing, item, itemBG).Item3).ToString)
-            str2 += String.Format(",{0:F2}", If(itemTex Is Nothing, item, itemBG).Item4)
+            Dim 書く値 = If(itemTex Is Nothing, item, itemBG)
+            str2 += ("," + CInt(書く値.Item3).ToString)
+            str2 += String.Format(",{0:F2}", 書く値.Item4)
             str1 += str2 & vbCrLf
         Next
         System.IO.File.WriteAllText(FilePath, str1, encode)

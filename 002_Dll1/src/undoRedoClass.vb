@@ -641,12 +641,12 @@ Public Class undoRedoClass
             magnif = p.Item4
             Try
                 If Not IO.File.Exists(p.Item2) Then Continue For
+                Dim arr1 As Byte()
                 ' Using releases the image file and the bitmaps once the bytes are taken.
                 Using 登録テクスチャーbm As Bitmap = Bitmap.FromFile(p.Item2)
                     登録テクスチャーw = 登録テクスチャーbm.Width
                     登録テクスチャーh = 登録テクスチャーbm.Height
                     If 登録テクスチャーw = 0 Then Continue For
-                    Dim arr1 As Byte()
                     ' Images wider than 1000 pixels are scaled to width 1000 keeping the aspect ratio:
                     ' 2000×1500 becomes 1000×750.
                     If 登録テクスチャーw > 1000 Then
@@ -657,16 +657,16 @@ Public Class undoRedoClass
                     Else
                         arr1 = ImageToByteArray(登録テクスチャーbm)
                     End If
-
-                    result.Add(32 + テクスチャー番号 - 1)
-                    result.AddRange(文字列からbyte配列に(p.Item2))
-                    ' The name ends with a zero byte, which the reader uses to find its end.
-                    result.Add(0)
-                    result.Add(CByte(p1))
-                    result.AddRange(BitConverter.GetBytes(CSng(magnif)))
-                    result.AddRange(BitConverter.GetBytes(CDbl(arr1.Length)))
-                    result.AddRange(arr1)
                 End Using
+
+                result.Add(32 + テクスチャー番号 - 1)
+                result.AddRange(文字列からbyte配列に(p.Item2))
+                ' The name ends with a zero byte, which the reader uses to find its end.
+                result.Add(0)
+                result.Add(CByte(p1))
+                result.AddRange(BitConverter.GetBytes(CSng(magnif)))
+                result.AddRange(BitConverter.GetBytes(CDbl(arr1.Length)))
+                result.AddRange(arr1)
             Catch ex As Exception
             End Try
 
