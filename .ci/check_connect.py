@@ -1,6 +1,6 @@
 #!/usr/bin/env python3
 """Compares the Connect that the markup compiler generates from MainWindow.xaml
-(obj/<config>/net48/MainWindow.g.vb) with the one kept in MainWindow.12.xaml.vb:
+(obj/<config>/net48/MainWindow.g.vb) with the one kept in MainWindow.Connect.vb:
 for each connection id, the element type, the field and the handlers must be the same."""
 import glob, re, sys
 
@@ -22,13 +22,13 @@ src = sys.argv[1] if len(sys.argv) > 1 else "001_WpfApp1026/src"
 generated = glob.glob(f"{src}/obj/*/net48/MainWindow.g.vb")
 if not generated:
     sys.exit("MainWindow.g.vb not found: build the program first")
-kept = connect(f"{src}/MainWindow.12.xaml.vb")
+kept = connect(f"{src}/MainWindow.Connect.vb")
 bad = 0
 for g in generated:
     made = connect(g)
     for cid in sorted(set(kept) | set(made)):
         if kept.get(cid) != made.get(cid):
             bad += 1
-            print(f"{g}: id {cid}: MainWindow.12 {kept.get(cid)} / markup {made.get(cid)}")
-print(f"Connect: {len(kept)} ids in MainWindow.12.xaml.vb, {bad} differ from the markup")
+            print(f"{g}: id {cid}: MainWindow.Connect {kept.get(cid)} / markup {made.get(cid)}")
+print(f"Connect: {len(kept)} ids in MainWindow.Connect.vb, {bad} differ from the markup")
 sys.exit(1 if bad else 0)

@@ -367,7 +367,7 @@ Partial Public Class MainWindow
     End Sub
     ''' <summary>
     ''' 画面上のピクセル移動量を、点po3の奥行きでの視平面内の移動量(ハンドルポイント移動の単位)に換算する。
-    ''' GP.7の追従線と同じく、視平面内の10単位の移動を投影した比による。
+    ''' drawobjの追従線と同じく、視平面内の10単位の移動を投影した比による。
     ''' </summary>
     Private Function 視平面移動量(po3 As Point3DUser, dx As Integer, dy As Integer) As Windows.Point
         uprojectLIB.Mat4__viewProjection = GP.Mat4_viewProjection
