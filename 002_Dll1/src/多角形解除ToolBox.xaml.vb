@@ -9,7 +9,7 @@ Public Class 多角形解除ToolBox
     Public Property DGSource As New ObservableCollection(Of 多角形Class)
 
     ''' <summary>
-    ''' 一覧でマウスが乗った行の頂点str。表示中はその多角形を非表示でも描画する(GP.7)
+    ''' 一覧でマウスが乗った行の頂点str。表示中はその多角形を非表示でも描画する(drawobj)
     ''' </summary>
     Public Property 多角形強制表示str As String = ""
 

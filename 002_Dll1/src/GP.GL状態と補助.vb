@@ -13,7 +13,7 @@ Partial Public Class GP
 
     Private Shared _shaderProg As Integer = -1
     ''' <summary>
-    ''' These shader program handles start at -1, meaning not built yet: GP.12 builds a program
+    ''' These shader program handles start at -1, meaning not built yet: glControl_Load builds a program
     ''' only while its handle is negative.
     ''' </summary>
     Public Shared Property shaderProg As Integer
