@@ -25,7 +25,7 @@ Partial Public Class MainWindow
         カメラ位置左右回転22(動かす値)
     End Sub
 
-    Private Async Sub MainWindow_PreviewKeyUp(sender As Object, e As KeyEventArgs) Handles Me.KeyUp
+    Private Async Sub MainWindow_KeyUp(sender As Object, e As KeyEventArgs) Handles Me.KeyUp
         Select Case e.Key
             Case System.Windows.Input.Key.Space
                 Await Task.Delay(2)
@@ -43,11 +43,11 @@ Partial Public Class MainWindow
         If Not dialog0.ShowDialog() Then
             Exit Sub
         End If
-        Dll_1.DXF入出力.readOBJ(dialog0.FileName)
+        Dll_1.OBJ入出力.readOBJ(dialog0.FileName)
         組み合わせテストClass.三角形ポリゴンarr.Clear()
         ' Corners shared between triangles are added once per triangle.
-        For Each obj In DXF入出力.三角形配列
-            Dim p3 As DXF入出力.三角形Structure = obj
+        For Each obj In OBJ入出力.三角形配列
+            Dim p3 As OBJ入出力.三角形Structure = obj
             組み合わせテストClass.三角形ポリゴンarr.Add(p3.point0)
             組み合わせテストClass.三角形ポリゴンarr.Add(p3.point1)
             組み合わせテストClass.三角形ポリゴンarr.Add(p3.point2)

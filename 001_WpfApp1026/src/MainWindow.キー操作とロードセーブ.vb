@@ -121,7 +121,7 @@ Partial Public Class MainWindow
         piccolor()
     End Sub
 
-    Private Sub MainWindow_PreviewKeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
+    Private Sub MainWindow_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
         ' While the coordinate box has focus, keys go to the box and are not treated as shortcuts.
         If 座標値編集用.IsFocused Then
             Return
@@ -166,8 +166,8 @@ Partial Public Class MainWindow
                 ' PageUp zooms in by 1/1.3 per press, but only while the camera is farther than
                 ' 0.5. For example, 表示倍率 goes 1.0 → 0.769 → 0.592.
                 If GP.カメラ距離() > 0.5 Then
-                    GP.表示倍率 *= 1 / 1.3F
-                    GP.MouseWheel_Move3()
+                    GP.表示倍率 *= 1 / GP.const接近倍率変化度
+                    GP.カーソル基準ズーム()
 
                     GP.表示倍率反映()
                 End If
@@ -180,8 +180,8 @@ Partial Public Class MainWindow
                 ' PageDown zooms out by 1.3 per press, but only while the camera distance is below
                 ' 10000.
                 If GP.カメラ距離() < 10000 Then
-                    GP.表示倍率 *= 1.3F
-                    GP.MouseWheel_Move3()
+                    GP.表示倍率 *= GP.const接近倍率変化度
+                    GP.カーソル基準ズーム()
 
                     GP.表示倍率反映()
                 End If
@@ -359,7 +359,7 @@ Partial Public Class MainWindow
         slider_zoom.ToolTip = slider_zoom.Value.ToString
         ' Each slider step is a factor of 1.3, matching PageUp and PageDown. For example, sv=2
         ' gives 1/1.69≈0.592 and sv=-1 gives 1.3.
-        GP.表示倍率 = 1.3F ^ (-sv)
+        GP.表示倍率 = GP.const接近倍率変化度 ^ (-sv)
 
         ' The camera keeps its current viewing direction from 注視点 and only its distance changes,
         ' to ズーム時距離初期値 × 表示倍率.

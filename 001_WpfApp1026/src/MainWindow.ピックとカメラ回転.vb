@@ -354,7 +354,7 @@ Partial Public Class MainWindow
         '---- 回転
 
 
-        GP.カメラ位置 = GP.任意方向の軸で回転2old(GP.カメラ位置, GP.垂直方向ベクトル, -角度, GP.注視点)
+        GP.カメラ位置 = GP.任意方向の軸で回転_注視点中心(GP.カメラ位置, GP.垂直方向ベクトル, -角度, GP.注視点)
 
         Dim v As New Point3DUser(GP.注視点.x - GP.カメラ位置.x, GP.注視点.y - GP.カメラ位置.y, GP.注視点.z - GP.カメラ位置.z)
         v = v.normalizeFast()

@@ -25,7 +25,7 @@ Partial Public Class MainWindow
     ''' dW is the canvas width hidden from the view, in pixels. For example, a 600 wide view over a
     ''' 1200 wide canvas gives 600.
     ''' </summary>
-    Private Sub BT_objFit_Copy1_Click(sender As Object, e As RoutedEventArgs) Handles BT_SVscllR.Click
+    Private Sub BT_SVscllR_Click(sender As Object, e As RoutedEventArgs) Handles BT_SVscllR.Click
         Dim dW As Single = CV1.ActualWidth - SV1.ActualWidth
         If dW < GP.コマンドボタンサイズ * 5 Then
             SV1Offset += GP.コマンドボタンサイズ * 5

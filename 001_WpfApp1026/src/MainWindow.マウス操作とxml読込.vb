@@ -169,11 +169,11 @@ Partial Public Class MainWindow
                 ListBox_Custom.delete()
                 Return
             End If
-            If GP.操作モード = 2 Or GP.操作モード = 1 Then
+            If GP.操作モード = 操作モードType.ベジエ曲線追加 Or GP.操作モード = 操作モードType.直線追加 Then
                 If マウスが乗ったObj.IsValid And マウスが乗ったObj.選択要素種別 = マウスが乗ったObj.マウスが乗ったObj種別.ハンドルポイント Then
                     Dim idx = マウスが乗ったObj.ID
                     undoRedoClass.addNew({0, 2, 4})
-                    If GP.操作モード = 2 Then
+                    If GP.操作モード = 操作モードType.ベジエ曲線追加 Then
                         ' In mode 2 a midpoint handle is added as the Bezier control point. Its index is
                         ' the one the add returns, which is an existing point's when one already sits there.
                         Dim 中間点3D = GP.get中間点3D(GP.ハンドルポイント(GP.追加線起点HP).point_3D, GP.ハンドルポイント(idx).point_3D)
@@ -194,7 +194,7 @@ Partial Public Class MainWindow
                     ' adds return, which are an existing point's when one already sits there.
                     Dim NewHP = New ハンドルポイントclass(GP.追従ポイント, 0)
                     Dim idx = GP.ハンドルポイント_add(NewHP)
-                    If GP.操作モード = 2 Then
+                    If GP.操作モード = 操作モードType.ベジエ曲線追加 Then
                         Dim 中間点3D = GP.get中間点3D(GP.ハンドルポイント(GP.追加線起点HP).point_3D, GP.ハンドルポイント(idx).point_3D)
                         Dim 中間点HP = New ハンドルポイントclass(中間点3D, 0)
                         Dim 制御点idx = GP.ハンドルポイント_add(中間点HP)
@@ -206,7 +206,7 @@ Partial Public Class MainWindow
                     End If
                 End If
                 ' Mode 0 ends line drawing after one segment.
-                GP.操作モード = 0
+                GP.操作モード = 操作モードType.ノーマル
             End If
             GP.drawobj()
             If GP.多角形解除TB IsNot Nothing Then GP.多角形解除TB.多角形解除SetItemSource()
@@ -298,7 +298,7 @@ Partial Public Class MainWindow
                 If (差 > 0 AndAlso GP.カメラ距離() > 10000) OrElse (差 < 0 AndAlso GP.カメラ距離() < 0.5) Then Return
                 GP.表示倍率 *= CSng(GP.const接近倍率変化度 ^ 差)
                 マウス移動ズーム値前 = ズーム値
-                GP.MouseWheel_Move3()
+                GP.カーソル基準ズーム()
                 GP.表示倍率反映()
             ElseIf BT_Del選択.Opacity < 0.5 Then
                 '削除選択モード: 押下点と現在点の範囲を破線で示す(離した時に線の選択メニュー)

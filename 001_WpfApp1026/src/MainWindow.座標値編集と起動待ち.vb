@@ -36,7 +36,7 @@ Partial Public Class MainWindow
         GP.glc.Focus()
     End Sub
 
-    Private Async Sub makedata1()
+    Private Async Sub 起動待ちと初期ロード()
 
         Dim i_count As Integer = 0
         Do
@@ -45,7 +45,7 @@ Partial Public Class MainWindow
             If GP.glControl_Load_戻り値 > -1 AndAlso GP.IsResize完了 Then Exit Do
             Await Task.Delay(50)
             i_count += 1
-            Debug.Print($"in makedata1 {i_count * 500} mS  Wait.. 　")
+            Debug.Print($"in 起動待ちと初期ロード {i_count * 500} mS  Wait.. 　")
             ' At 50 ms per poll this gives up after at least 201 polls, about 10 seconds.
             If i_count > 200 Then
                 System.Windows.Forms.MessageBox.Show("OpenGLが起動できません。" & vbCrLf &

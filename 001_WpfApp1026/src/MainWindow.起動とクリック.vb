@@ -54,7 +54,7 @@ Partial Public Class MainWindow
         関連付け起動処理()
 
         ' Library code in Dll_1 reaches these window controls through GP, so the references are
-        ' set before init00, makedata1 and readREG run.
+        ' set before init00, 起動待ちと初期ロード and readREG run.
         Dll_1.GP.MainW_grid1 = grid1
         Dll_1.GP.MainW_canvas1 = glHost
         Dll_1.GP.MainW_CB_IsOrtho = CB_IsOrtho
@@ -192,7 +192,7 @@ Partial Public Class MainWindow
         GP.glc.Margin = New WinForms.Padding(0, 0, 0, 0)
         円形ハンドルポイント管理.円形ハンドル追加(円形ハンドルポイント管理.ハンドル分割数初期値)
         Dll_1.GP.init00()
-        makedata1()
+        起動待ちと初期ロード()
 
         'レジストリ読み込み
         readREG()
@@ -416,9 +416,9 @@ Partial Public Class MainWindow
                     Exit Sub
                 End If
                 Dim list As New List(Of Tuple(Of String, ListBox_Custom.MyDelegate))
-                list.Add(Tuple.Create(Of String, ListBox_Custom.MyDelegate)("範囲に掛かる線を選択", AddressOf Dll_1.GP.線の選択モードchange1))
-                list.Add(Tuple.Create(Of String, ListBox_Custom.MyDelegate)("範囲に含まれる線を選択", AddressOf Dll_1.GP.線の選択モードchange2))
-                list.Add(Tuple.Create(Of String, ListBox_Custom.MyDelegate)("キャンセル", AddressOf Dll_1.GP.線の選択モードchange3))
+                list.Add(Tuple.Create(Of String, ListBox_Custom.MyDelegate)("範囲に掛かる線を選択", AddressOf Dll_1.GP.範囲に掛かる線を選択))
+                list.Add(Tuple.Create(Of String, ListBox_Custom.MyDelegate)("範囲に含まれる線を選択", AddressOf Dll_1.GP.範囲に含まれる線を選択))
+                list.Add(Tuple.Create(Of String, ListBox_Custom.MyDelegate)("キャンセル", AddressOf Dll_1.GP.範囲選択キャンセル))
                 Dim items = list.ToArray
                 Dll_1.ListBox_Custom.init(items, e.Location, 180)
             End If
@@ -479,7 +479,7 @@ Partial Public Class MainWindow
                 ' The texture view is refreshed only when the clicked polygon is not itself
                 ' selected.
                 If Not 多角形.Isテクスチャー選択中 Then
-                    GP.vu調整_画面更新(a)
+                    GP.uv調整_画面更新(a)
                 End If
 
                 GP.drawobj()

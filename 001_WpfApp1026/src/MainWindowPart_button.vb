@@ -531,7 +531,7 @@ Partial Public Class MainWindow
         End Set
     End Property
 
-    Private Sub BT_objFit_Copy_Click(sender As Object, e As RoutedEventArgs) Handles BT_SVscllL.Click
+    Private Sub BT_SVscllL_Click(sender As Object, e As RoutedEventArgs) Handles BT_SVscllL.Click
         Dim dm1 As Single = CV1.ActualWidth - SV1.ActualWidth
 
         If dm1 < GP.コマンドボタンサイズ * 5 Then

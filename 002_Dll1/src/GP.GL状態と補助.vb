@@ -35,13 +35,13 @@ Partial Public Class GP
         End Set
     End Property
 
-    Private Shared _TestshaderProg_球 As Integer = -1
-    Public Shared Property TestshaderProg_球 As Integer
+    Private Shared _shaderProg_球 As Integer = -1
+    Public Shared Property shaderProg_球 As Integer
         Get
-            Return _TestshaderProg_球
+            Return _shaderProg_球
         End Get
         Set(value As Integer)
-            _TestshaderProg_球 = value
+            _shaderProg_球 = value
         End Set
     End Property
 

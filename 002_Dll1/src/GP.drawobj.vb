@@ -377,7 +377,7 @@ Partial Public Class GP
             End If
             ' In add-line modes the follow point is appended with index -1, which matches no
             ' handle point.
-            If 操作モード = 2 OrElse 操作モード = 1 Then
+            If 操作モード = 操作モードType.ベジエ曲線追加 OrElse 操作モード = 操作モードType.直線追加 Then
                 arr_点表示.Add(New Tuple(Of Point3DUser, Byte, Integer)(追従ポイント, 0, -1))
             End If
             drawハンドルポイント(arr_点表示, False, 18)
@@ -832,13 +832,13 @@ ScreenShot描画前:
             drawLine3D_col4(linedata, False, 0, True, Brushes.OrangeRed, 1, 0.8, False)
         End If
 
-        If 操作モード = 1 OrElse 操作モード = 2 Then
+        If 操作モード = 操作モードType.直線追加 OrElse 操作モード = 操作モードType.ベジエ曲線追加 Then
             Dim p As System.Drawing.Point = マウスポイント_前
             Dim p3d As Point3DUser
             ' An invalid start point cancels add-line mode. Returning here skips SwapBuffers, so
             ' this frame is not shown.
             If 追加線起点HP < 0 OrElse 追加線起点HP > ハンドルポイント.Count - 1 Then
-                操作モード = 0
+                操作モード = 操作モードType.ノーマル
                 Exit Sub
             End If
             p3d = ハンドルポイント(追加線起点HP).point_3D

@@ -137,9 +137,9 @@ Partial Public Class GP
             End If
         End If
 
-        If TestshaderProg_球 < 0 Then
-            TestshaderProg_球 = GLSL.Initshader_球("球")
-            If TestshaderProg_球 = 0 Then
+        If shaderProg_球 < 0 Then
+            shaderProg_球 = GLSL.Initshader_球("球")
+            If shaderProg_球 = 0 Then
                 Return 0
             End If
         End If

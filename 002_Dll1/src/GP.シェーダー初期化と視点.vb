@@ -3,8 +3,8 @@ Imports OpenTK.Graphics.OpenGL
 Imports System.Windows
 
 Partial Public Class GP
-    Public Shared Sub MouseWheel_Move3()
-        Dim t = MouseWheel_Move()
+    Public Shared Sub カーソル基準ズーム()
+        Dim t = カーソル下の注視面座標()
         Dim po3 = t.Item2
         ' Only the direction from target to camera is kept. The distance is rebuilt as ズーム時距離初期値 ×
         ' 表示倍率, so 100 × 0.5 puts the camera 50 units from 注視点.
@@ -77,9 +77,9 @@ Partial Public Class GP
                 GL.PatchParameter(PatchParameterInt.PatchVertices, 8)
 
 
-            Case TestshaderProg_球
+            Case shaderProg_球
                 shader_init_球(i)
-                GL.UseProgram(TestshaderProg_球)
+                GL.UseProgram(shaderProg_球)
                 SetMatrix()
                 ' Each patch is a single vertex.
                 GL.PatchParameter(PatchParameterInt.PatchVertices, 1)
@@ -621,7 +621,7 @@ Partial Public Class GP
     ''' Rotates about an axis with direction 軸方向 through 注視点. The point is made relative to 注視点,
     ''' rotated, then moved back.
     ''' </summary>
-    Public Shared Function 任意方向の軸で回転2old(回転前座標 As Point3DUser, 軸方向 As Point3DUser, 回転角度 As Single, 注視点 As Point3DUser) As Point3DUser
+    Public Shared Function 任意方向の軸で回転_注視点中心(回転前座標 As Point3DUser, 軸方向 As Point3DUser, 回転角度 As Single, 注視点 As Point3DUser) As Point3DUser
 
         Dim matY As Matrix3
 

@@ -7,7 +7,7 @@ Partial Public Class GP
     ''' rebuilds the up and horizontal vectors from the new position.
     ''' </summary>
     Public Shared Sub カメラ位置上下回転_注視点中心(角度 As Single)
-        カメラ位置 = 任意方向の軸で回転2old(カメラ位置, 水平方向ベクトル, 角度, 注視点)
+        カメラ位置 = 任意方向の軸で回転_注視点中心(カメラ位置, 水平方向ベクトル, 角度, 注視点)
 
         Dim d1 As New Vector3d(GP.注視点.x - カメラ位置.x, 注視点.y - カメラ位置.y, GP.注視点.z - カメラ位置.z)
         Dim カメラ上方向仮 = New Point3DUser(注視点.x + 垂直方向ベクトル.x, 注視点.y + 垂直方向ベクトル.y, 注視点.z + 垂直方向ベクトル.z)
@@ -59,13 +59,13 @@ Partial Public Class GP
 
     End Function
     ''' <summary>
-    ''' Returns True only when id appears in no AR1 of 多角形表現list or Lips形表現list.
+    ''' Returns True only when id appears in no 辺list of 多角形表現list or Lips形表現list.
     ''' </summary>
     Public Shared Function Is孤立線(id As Integer) As Boolean
 
-        If 組み合わせテストClass.多角形表現list.Exists(Function(x2) x2.AR1.Exists(Function(x3) x3 = id)) Then
+        If 組み合わせテストClass.多角形表現list.Exists(Function(x2) x2.辺list.Exists(Function(x3) x3 = id)) Then
             Return False
-        ElseIf 組み合わせテストClass.Lips形表現list.Exists(Function(x2) x2.AR1.Exists(Function(x3) x3 = id)) Then
+        ElseIf 組み合わせテストClass.Lips形表現list.Exists(Function(x2) x2.辺list.Exists(Function(x3) x3 = id)) Then
             Return False
         Else
             Return True

@@ -138,7 +138,7 @@ Partial Public Class GP
                 transA = 0
                 ' transA is the face's position in the combined order of polygons first, then
                 ' Lips形表現 entries. It advances even for skipped faces, so it stays aligned with
-                ' 奥行きリスト and with the index read by vu調整_画面更新.
+                ' 奥行きリスト and with the index read by uv調整_画面更新.
                 For Each 多角形 In 組み合わせテストClass.多角形表現list
                     ' Outside SVG export, hidden and locked faces are skipped. In export they are
                     ' kept, and only faces whose normalized depth is below the slider value are
@@ -524,7 +524,7 @@ Partial Public Class GP
             Return -1
         Else
             If cl1.type1 = 線2DType1.ベジエ Then
-                If 線2D_arr.Exists(Function(cha1) cha1.ベジエ最適化(t0i, t1i, cpid)) Then Return -1
+                If 線2D_arr.Exists(Function(cha1) cha1.Is同じベジエ(t0i, t1i, cpid)) Then Return -1
             Else
                 ' A straight line duplicates an existing line with no control point and the same
                 ' endpoints.
@@ -573,7 +573,7 @@ Partial Public Class GP
             Exit Sub
         Else
             If cl1.type1 = 線2DType1.ベジエ Then
-                If 線2D_arr.Exists(Function(cha1) cha1.ベジエ最適化(t0i, t1i, cpid)) Then Exit Sub
+                If 線2D_arr.Exists(Function(cha1) cha1.Is同じベジエ(t0i, t1i, cpid)) Then Exit Sub
             Else
                 If 線2D_arr.Exists(Function(cha1) (Not cha1.制御点Index >= 0) AndAlso cha1.起点Index = t0i AndAlso cha1.終点Index = t1i) Then Exit Sub
             End If
@@ -590,7 +590,7 @@ Partial Public Class GP
             teL.Isテクスチャー選択中 = False
         Next
 
-        vu調整_画面更新(nselectId)
+        uv調整_画面更新(nselectId)
     End Sub
     Public Shared Sub キャンバス背景右クリック＿注視点解除()
         注視点 = New Point3DUser(0, 0, 0)
@@ -599,7 +599,7 @@ Partial Public Class GP
         視点移動()
         drawobj()
     End Sub
-    Public Shared Sub vu調整_画面更新(ByVal i As Integer)
+    Public Shared Sub uv調整_画面更新(ByVal i As Integer)
         ' i is the combined index, polygons first. With 5 polygons, i = 7 selects Lips形表現 entry 2.
         If i < 組み合わせテストClass.多角形表現list.Count Then
             組み合わせテストClass.多角形表現list(i).Isテクスチャー選択中 = True

@@ -471,7 +471,7 @@ Partial Public Class GP
         ' zooming the camera.
         If 背景画像TB IsNot Nothing Then
             If 背景画像TB.Visibility = System.Windows.Visibility.Visible AndAlso 背景テクスチャー番号 > 0 Then
-                MouseWheel_Move2(delta)
+                背景画像ホイール拡縮(delta)
                 GP.drawobj()
                 Exit Sub
             End If
@@ -486,13 +486,13 @@ Partial Public Class GP
             '拡大考慮あり
             GP.表示倍率 *= 1.0! / GP.const接近倍率変化度
         End If
-        ' MouseWheel_Move3 runs before 表示倍率反映 so the new magnification is applied last.
-        GP.MouseWheel_Move3()
+        ' カーソル基準ズーム runs before 表示倍率反映 so the new magnification is applied last.
+        GP.カーソル基準ズーム()
         GP.表示倍率反映()
     End Sub
 
 
-    Private Shared Function MouseWheel_Move() As Tuple(Of System.Windows.Point, Point3DUser)
+    Private Shared Function カーソル下の注視面座標() As Tuple(Of System.Windows.Point, Point3DUser)
         uprojectLIB.Mat4__viewProjection = GP.Mat4_viewProjection
         uprojectLIB.Mat4__Viewport = GP.Mat4_Viewport
         Dim p1 = uprojectLIB._2D投影(New Point3DUser(GP.注視点.x, GP.注視点.y, GP.注視点.z), GP.pan)
@@ -533,7 +533,7 @@ Partial Public Class GP
 
     End Function
 
-    Private Shared Sub MouseWheel_Move2(delta As Integer)
+    Private Shared Sub 背景画像ホイール拡縮(delta As Integer)
         Dim i As Integer
         Dim dx, dy As Double
 

@@ -13,7 +13,7 @@ Partial Public Class GP
         カメラ位置上下回転_注視点中心(0)
     End Sub
 
-    Public Shared Sub 線の選択モードchange1()
+    Public Shared Sub 範囲に掛かる線を選択()
 
         ' The drag must have left at least two points here, or Item(0) and Item(1) throw.
         Dim ax As Windows.Point = 破線描画用線座標.Item(0)
@@ -76,7 +76,7 @@ Partial Public Class GP
 
     End Sub
 
-    Public Shared Sub 線の選択モードchange2()
+    Public Shared Sub 範囲に含まれる線を選択()
 
         Dim ax As Windows.Point = 破線描画用線座標.Item(0)
         Dim bx As Windows.Point = 破線描画用線座標.Item(1)
@@ -130,7 +130,7 @@ Partial Public Class GP
     ''' <summary>
     ''' Cancels the drag without touching any selection flag.
     ''' </summary>
-    Public Shared Sub 線の選択モードchange3()
+    Public Shared Sub 範囲選択キャンセル()
 
         破線描画用線座標.Clear()
 

@@ -133,8 +133,8 @@ Partial Public Class GP
         Dim p_num As Integer = po.Length / 8
         ' The uniform lookups below query shaderProg, so the program switch must happen before
         ' them.
-        If shaderProg <> TestshaderProg_球 Then
-            UseProgram(TestshaderProg_球)
+        If shaderProg <> shaderProg_球 Then
+            UseProgram(shaderProg_球)
         End If
         Dim location_光源位置name = OpenTK.Graphics.OpenGL.GL.GetUniformLocation(shaderProg, “LightPosition”)
         OpenTK.Graphics.OpenGL.GL.Uniform3(location_光源位置name, 0, 0, 0)
@@ -177,7 +177,7 @@ Partial Public Class GP
         Dim 不透明度 As Integer = 7
         ' AndAlso binds tighter than OrElse, so this reads (ID埋め込み AndAlso mode 2) OrElse mode 1.
         ' Mode 1 gets 10 even without ID embedding.
-        If ID埋め込み AndAlso 操作モード = 2 OrElse 操作モード = 1 Then 不透明度 = 10
+        If ID埋め込み AndAlso 操作モード = 操作モードType.ベジエ曲線追加 OrElse 操作モード = 操作モードType.直線追加 Then 不透明度 = 10
         Dim r, g, b As Single
         Dim rh, gh, bh As Single
         r = 設定０.HP色.Color.R / 255

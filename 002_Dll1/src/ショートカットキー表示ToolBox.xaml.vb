@@ -1,7 +1,7 @@
 Imports System.Windows
 
 ''' <summary>
-''' MainWindow_PreviewKeyDown / PreviewKeyUp が扱うキーの一覧。
+''' MainWindow_KeyDown / KeyUp が扱うキーの一覧。
 ''' </summary>
 Public Class ショートカットキー表示ToolBox
 

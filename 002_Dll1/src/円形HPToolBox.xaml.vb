@@ -9,7 +9,7 @@ Public Class 円形HPToolBox
     ''' <summary>
     ''' 0:なし 1:前後移動スライダーにマウスが入った 2:undo記録済
     ''' </summary>
-    Public Property IsSli_HP前後移動valueChanged As Integer
+    Public Property HP前後移動状態 As Integer
     ''' <summary>
     ''' 円形HPTB_影響線initが設定する
     ''' </summary>
@@ -134,7 +134,7 @@ Public Class 円形HPToolBox
         If n < 0 OrElse n > 円形ハンドルポイント情報List.Count - 1 Then Return
         円形HPTB_影響線init(n)
         円形HP_ドラッグ開始点 = 円形ハンドルポイント情報List(n).point3D
-        IsSli_HP前後移動valueChanged = 1
+        HP前後移動状態 = 1
     End Sub
 
     ''' <summary>
@@ -143,9 +143,9 @@ Public Class 円形HPToolBox
     Private Sub sli_HP前後移動_ValueChanged(sender As Object, e As RoutedPropertyChangedEventArgs(Of Double)) Handles sli_HP前後移動.ValueChanged
         If sli_HP前後移動.ActualHeight < 1 Then Exit Sub
         If Disable_control_Change Then Exit Sub
-        If IsSli_HP前後移動valueChanged = 0 Then Exit Sub
+        If HP前後移動状態 = 0 Then Exit Sub
         Dim n As Integer = 最後にポイントした点
-        If IsSli_HP前後移動valueChanged = 1 Then undoRedoClass.addNew(0, 3) : IsSli_HP前後移動valueChanged = 2
+        If HP前後移動状態 = 1 Then undoRedoClass.addNew(0, 3) : HP前後移動状態 = 2
         Dim s As Point3DUser = 円形HP_ドラッグ開始点
         Dim c As Point3DUser = 円形HP中心
         Dim k As Single = 1 + sli_HP前後移動.Value
@@ -157,11 +157,11 @@ Public Class 円形HPToolBox
     End Sub
 
     Private Sub sli_HP前後移動_MouseLeave(sender As Object, e As System.Windows.Input.MouseEventArgs) Handles sli_HP前後移動.MouseLeave
-        If IsSli_HP前後移動valueChanged = 0 Then Return
+        If HP前後移動状態 = 0 Then Return
         Disable_control_Change = True
         sli_HP前後移動.Value = 0
         Disable_control_Change = False
-        IsSli_HP前後移動valueChanged = 0
+        HP前後移動状態 = 0
         移動影響線.Clear()
         GP.drawobj()
     End Sub

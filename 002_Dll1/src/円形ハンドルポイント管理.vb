@@ -316,7 +316,7 @@ Public Class 円形ハンドルポイント管理
 
             ' When the front-back slider has changed, the lines are cleared after drawing and show
             ' for one frame only.
-            If GP.円形HPTB IsNot Nothing Then If GP.円形HPTB.IsSli_HP前後移動valueChanged > 0 Then 移動影響線.Clear()
+            If GP.円形HPTB IsNot Nothing Then If GP.円形HPTB.HP前後移動状態 > 0 Then 移動影響線.Clear()
         End If
 
         ljk.Clear()
@@ -327,7 +327,7 @@ Public Class 円形ハンドルポイント管理
 
         GP.drawLine3D_col4(ljk, False, 0, False, System.Windows.Media.Brushes.Blue, 1, 0.3, False)
 
-        If GP.円形HPTB IsNot Nothing Then If GP.円形HPTB.IsSli_HP前後移動valueChanged > 0 Then 移動影響線.Clear()
+        If GP.円形HPTB IsNot Nothing Then If GP.円形HPTB.HP前後移動状態 > 0 Then 移動影響線.Clear()
 
     End Sub
     Public Shared Sub 円形HPTB_影響線init(id As Integer)

@@ -26,7 +26,7 @@ Public Class 多角形基本Class
     ''' <summary>
     ''' 辺(線2D_arrの位置)のリスト
     ''' </summary>
-    Public ReadOnly Property AR1 As List(Of Integer)
+    Public ReadOnly Property 辺list As List(Of Integer)
         Get
             Return 辺.ToList
         End Get

@@ -122,7 +122,7 @@ Public Class 線2D_class
     ''' <summary>
     ''' 同じ起点、終点、制御点のベジエ線である(追加済みの線と重なる)
     ''' </summary>
-    Public Function ベジエ最適化(起点 As Integer, 終点 As Integer, 制御点 As Integer) As Boolean
+    Public Function Is同じベジエ(起点 As Integer, 終点 As Integer, 制御点 As Integer) As Boolean
         Return Me.type1 = 線2DType1.ベジエ AndAlso Me.起点Index = 起点 AndAlso Me.終点Index = 終点 AndAlso Me.制御点Index = 制御点
     End Function
 

@@ -3,7 +3,7 @@ Imports System.Globalization
 ''' <summary>
 ''' 3Dファイルの入出力(.objの三角形の読み込み)
 ''' </summary>
-Public Class DXF入出力
+Public Class OBJ入出力
 
     Public Structure 三角形Structure
         Public point0 As Point3DUser
