@@ -18,9 +18,8 @@ Partial Public Class MainWindow
         Await Task.Delay(10)
 
         ' Read after the delay, so it may differ from e.NewValue.
-        Dim newval = slider_CamX.Value
         ' Turns by the change since the last stored angle, e.g. 30 to 45 turns 15.
-        Dim 動かす値 As Double = newval - GP.MainW_カメラ左右角度old
+        Dim 動かす値 As Double = slider_CamX.Value - GP.MainW_カメラ左右角度old
         GP.MainW_カメラ左右角度old = slider_CamX.Value
         カメラ位置左右回転22(動かす値)
     End Sub

@@ -4,12 +4,9 @@ Imports Microsoft.Win32
 Imports System.Runtime.Serialization.Formatters.Binary
 Imports System.ComponentModel
 Imports System.Windows.Controls.Primitives
-Imports System.Windows.Input.Manipulations
 Imports OpenTK.Graphics.OpenGL
 Imports OpenTK
 Imports System.Web
-Imports Dll_1.標準選択操作処理
-Imports Dll_1.Dll_1.GP
 Imports Dll_1.GP
 Imports System.Windows
 Imports System.Windows.Controls

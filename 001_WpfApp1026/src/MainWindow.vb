@@ -34,7 +34,7 @@ Partial Public Class MainWindow
 
             Catch ex As Exception
 
-                GoTo raakai
+                GoTo 規定値設定
             End Try
 
             設定obj = New SolidColorBrush(Windows.Media.Color.FromRgb(h_col.R, h_col.G, h_col.B))
@@ -42,7 +42,7 @@ Partial Public Class MainWindow
             ' Skips the fallback once a parsed colour has been set.
             Return
         End If
-raakai:
+規定値設定:
         設定obj = 規定値
 
 
@@ -72,7 +72,7 @@ raakai:
                     Dim num As Integer
 
                     If Integer.TryParse(ss(i), num) Then
-                        ii(i) = CInt(num)
+                        ii(i) = num
                     Else
                         Return retValue
                     End If
@@ -82,20 +82,20 @@ raakai:
                 Dim num2 As Integer
 
                 If Integer.TryParse(ss(4), num2) Then
-                    ii(4) = CInt(num2)
+                    ii(4) = num2
                 Else
                     Return retValue
                 End If
 
                 If ii(4) < 1 Then
-                    retValue = New Windowサイズ記憶(CInt(ii(0)), CInt(ii(1)), CInt(ii(2)), CInt(ii(3)))
+                    retValue = New Windowサイズ記憶(ii(0), ii(1), ii(2), ii(3))
                     Return retValue
                 End If
 
                 If ss(5).Trim = "" Then
-                    retValue = New Windowサイズ記憶(CInt(ii(0)), CInt(ii(1)), CInt(ii(2)), CInt(ii(3)), CInt(ii(4)))
+                    retValue = New Windowサイズ記憶(ii(0), ii(1), ii(2), ii(3), ii(4))
                 Else
-                    retValue = New Windowサイズ記憶(CInt(ii(0)), CInt(ii(1)), CInt(ii(2)), CInt(ii(3)), CInt(ii(4)), ss(5))
+                    retValue = New Windowサイズ記憶(ii(0), ii(1), ii(2), ii(3), ii(4), ss(5))
                 End If
 
 
@@ -207,9 +207,9 @@ raakai:
 
         Dim cd As New Forms.ColorDialog()
 
-        ' 1 is DialogResult.OK. On cancel the previous colour stays, but the fill display is still
+        ' On cancel the previous colour stays, but the fill display is still
         ' refreshed. Unlike colours read from the registry, alpha is kept here.
-        If cd.ShowDialog = 1 Then
+        If cd.ShowDialog = Forms.DialogResult.OK Then
             多角形単色 = New SolidColorBrush(Windows.Media.Color.FromArgb(cd.Color.A, cd.Color.R, cd.Color.G, cd.Color.B))
 
         End If
@@ -222,7 +222,7 @@ raakai:
         Dim retval As Integer = 0
 
 
-        Dim imageフォルダー以下のファイル一覧() As String
+        Dim フォルダー以下のファイル一覧() As String
 
         Dim target_path As String
         Dim ext As String
@@ -240,13 +240,13 @@ raakai:
             Return 1
         End If
 
-        imageフォルダー以下のファイル一覧 = Directory.GetFiles(GP.roamingフォルダー名, "*", SearchOption.AllDirectories)
+        フォルダー以下のファイル一覧 = Directory.GetFiles(GP.roamingフォルダー名, "*", SearchOption.AllDirectories)
 
-        If imageフォルダー以下のファイル一覧.Count < 1 Then
+        If フォルダー以下のファイル一覧.Count < 1 Then
             Return 1
         End If
 
-        For Each target_path In imageフォルダー以下のファイル一覧
+        For Each target_path In フォルダー以下のファイル一覧
 
             ext = IO.Path.GetExtension(target_path).ToLower
 
@@ -501,7 +501,7 @@ raakai:
     End Sub
 
 
-    Private Sub BT_t2_Click(sender As Object, e As RoutedEventArgs) Handles BT_Del選択.Click
+    Private Sub BT_Del選択_Click(sender As Object, e As RoutedEventArgs) Handles BT_Del選択.Click
         ' The 0.5 threshold tells the two opacity states, 0.3 and 1, apart.
         If BT_Del選択.Opacity < 0.5 Then
             BT_Del選択.Opacity = 1
@@ -576,7 +576,7 @@ raakai:
 
     End Sub
 
-    Private Sub BT_t6_Click(sender As Object, e As RoutedEventArgs) Handles BT_SelToBlk.Click
+    Private Sub BT_SelToBlk_Click(sender As Object, e As RoutedEventArgs) Handles BT_SelToBlk.Click
         Dim selected_tempDEL As List(Of 線2D_class) = 線2D_arr.FindAll(Function(c As 線2D_class) c.IsSelected)
 
         If selected_tempDEL IsNot Nothing Then
@@ -604,7 +604,7 @@ raakai:
 
     End Sub
 
-    Private Sub BT_t61_Click(sender As Object, e As RoutedEventArgs) Handles BT_BlkToSel.Click
+    Private Sub BT_BlkToSel_Click(sender As Object, e As RoutedEventArgs) Handles BT_BlkToSel.Click
         Dim selected_tempDEL As List(Of 線2D_class) = 線2D_arr.FindAll(Function(c As 線2D_class) c.IsBLKSelect)
 
         If selected_tempDEL IsNot Nothing Then

@@ -85,15 +85,15 @@ Partial Public Class MainWindow
             Next
             f.FG1 = 1  '自身
             組み合わせテストClass.多角形隣接探索_再帰処理(組み合わせテストClass.多角形情報統合, n, 組み合わせテストClass.面接続情報)
-            Dim FG1_1717 = 組み合わせテストClass.多角形情報統合.FindAll(Function(c As 多角形基本Class) As Boolean
+            Dim 連結面list = 組み合わせテストClass.多角形情報統合.FindAll(Function(c As 多角形基本Class) As Boolean
                                                                              Return c.FG1 = 1
                                                                          End Function)
             ' At most one recorded entry is removed, the first connected face found whose 頂点str
             ' matches a sorted key. The flipped face's new entry is added below.
-            For Each c As 多角形基本Class In FG1_1717
+            For Each c As 多角形基本Class In 連結面list
                 If dicA.ContainsKey(c.頂点str) Then
-                    Dim del0l As String = dicA(c.頂点str)
-                    多角形表裏反転Class.要素第一次.Remove(del0l)
+                    Dim 削除要素 As String = dicA(c.頂点str)
+                    多角形表裏反転Class.要素第一次.Remove(削除要素)
                     Exit For
                 End If
             Next
@@ -285,7 +285,7 @@ Partial Public Class MainWindow
 
             Case Key.F1
                 e.Handled = True
-                ' While this flag is set, slider_zoomX_ValueChanged returns at once, so a slider
+                ' While this flag is set, slider_zoom_ValueChanged returns at once, so a slider
                 ' change raised during the checkbox toggle does not move the camera.
                 Disable_slider_ValueChanged = True
 
@@ -345,7 +345,7 @@ Partial Public Class MainWindow
 
     End Function
 
-    Private Sub slider_zoomX_ValueChanged(sender As Object, e As RoutedPropertyChangedEventArgs(Of Double)) Handles slider_zoom.ValueChanged
+    Private Sub slider_zoom_ValueChanged(sender As Object, e As RoutedPropertyChangedEventArgs(Of Double)) Handles slider_zoom.ValueChanged
         If Disable_slider_ValueChanged = True Then
             Exit Sub
         End If

@@ -210,7 +210,6 @@ Partial Public Class MainWindow
             h_vector /= 水平scale
             点対応リスト前.Clear()
             点対応リスト後.Clear()
-            Dim ip = GP.ハンドルポイント
             選択範囲オブジェクトコピー2(v_vector, h_vector)
             ' New keys are gathered here and added only after the loop, so the collection being
             ' walked is not changed during the walk.
@@ -353,8 +352,7 @@ Partial Public Class MainWindow
                                 ' The copy's near-straight line is set before the texture
                                 ' attributes are copied onto it.
                                 p.直線に近い辺設定()
-                                Dim pp As 多角形基本Class = p
-                                pp.テクスチャー関連属性コピー(po1)
+                                p.テクスチャー関連属性コピー(po1)
                                 po1 = p
                             End If
                         End If

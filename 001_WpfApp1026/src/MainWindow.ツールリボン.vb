@@ -131,7 +131,7 @@ Partial Public Class MainWindow
             Dim 列ごと終わりすぎた現在地 As New List(Of Integer)
             Dim 左端からのx座標 As Integer = 0
             Dim 列の上端 As Integer = 0
-            Dim Asciiコード As Integer
+            Dim ボタン番号 As Integer
 
             ' The loop runs twice, once with a top of 0 and once with a top of one button plus SP.
             For 列の上端 = 0 To GP.コマンドボタンサイズ + SP Step GP.コマンドボタンサイズ + SP
@@ -171,12 +171,12 @@ Partial Public Class MainWindow
                         If objS1 <> "sp" Then
                             ' An unparseable token skips the x advance, so it leaves no gap. "sp"
                             ' does advance x.
-                            If Not Int32.TryParse(objS1, Asciiコード) Then Continue For
+                            If Not Int32.TryParse(objS1, ボタン番号) Then Continue For
                             ' A negative index still advances x, which leaves a blank slot.
-                            If Asciiコード >= 0 Then
+                            If ボタン番号 >= 0 Then
                                 Dim ボタンtooltip As String = ""
                                 ' The index must be below the list count, or this throws.
-                                Dim toolb As ボタン初期設定情報class = ボタン初期設定情報(Asciiコード)
+                                Dim toolb As ボタン初期設定情報class = ボタン初期設定情報(ボタン番号)
                                 ' Not Default sets every flag, including IgnoreCase and
                                 ' DeclaredOnly. The handler can have any access level but must be
                                 ' declared on MainWindow itself, and its name is matched
@@ -194,120 +194,120 @@ Partial Public Class MainWindow
                                 Dim ボタン名str As String = toolb.ボタン名
                                 ' The stripped name is used only when a p00–p37 prefix matches.
                                 ' Otherwise ボタン名str keeps the full name.
-                                Dim asd = ボタン名ヘッダー除去(toolb.ボタン名)
+                                Dim 除去後ボタン名 = ボタン名ヘッダー除去(toolb.ボタン名)
                                 If ボタン名str.StartsWith("p00") Then
-                                    ボタン名str = asd
+                                    ボタン名str = 除去後ボタン名
                                     ボタンtooltip = "新規モデル作成"
                                 ElseIf ボタン名str.StartsWith("p01") Then
-                                    ボタン名str = asd
+                                    ボタン名str = 除去後ボタン名
                                     ボタンtooltip = "SVG形式で出力"
                                 ElseIf ボタン名str.StartsWith("p02") Then
-                                    ボタン名str = asd
+                                    ボタン名str = 除去後ボタン名
                                     ボタンtooltip = "旧版形式で名前を付けて保存"
                                 ElseIf ボタン名str.StartsWith("p03") Then
-                                    ボタン名str = asd
+                                    ボタン名str = 除去後ボタン名
                                     ボタンtooltip = "上書き保存"
                                 ElseIf ボタン名str.StartsWith("p04") Then
-                                    ボタン名str = asd
+                                    ボタン名str = 除去後ボタン名
                                     ボタンtooltip = "名前を付けて保存"
                                 ElseIf ボタン名str.StartsWith("p05") Then
-                                    ボタン名str = asd
+                                    ボタン名str = 除去後ボタン名
                                     ボタンtooltip = "モデルファイルのロード"
                                 ElseIf ボタン名str.StartsWith("p06") Then
-                                    ボタン名str = asd
+                                    ボタン名str = 除去後ボタン名
                                     ボタンtooltip = "キャンバス画像をクリップボードにコピー"
                                 ElseIf ボタン名str.StartsWith("p07") Then
-                                    ボタン名str = asd
+                                    ボタン名str = 除去後ボタン名
                                     ボタンtooltip = "結合（旧版形式のみ)"
                                 ElseIf ボタン名str.StartsWith("p08") Then
-                                    ボタン名str = asd
+                                    ボタン名str = 除去後ボタン名
                                     ボタンtooltip = "商品モデルのロード"
                                 ElseIf ボタン名str.StartsWith("p09") Then
-                                    ボタン名str = asd
+                                    ボタン名str = 除去後ボタン名
                                     ボタンtooltip = "システムフォルダーを開く"
                                 ElseIf ボタン名str.StartsWith("p10") Then
-                                    ボタン名str = asd
+                                    ボタン名str = 除去後ボタン名
                                     ボタンtooltip = "商品モデルのインストール"
                                 ElseIf ボタン名str.StartsWith("p11") Then
-                                    ボタン名str = asd
+                                    ボタン名str = 除去後ボタン名
                                     ボタンtooltip = "線のロック切り替え"
                                 ElseIf ボタン名str.StartsWith("p12") Then
-                                    ボタン名str = asd
+                                    ボタン名str = 除去後ボタン名
                                     ボタンtooltip = "線表示切り替え"
                                 ElseIf ボタン名str.StartsWith("p13") Then
-                                    ボタン名str = asd
+                                    ボタン名str = 除去後ボタン名
                                     ボタンtooltip = "ハンドルポイントのロック切り替え"
                                 ElseIf ボタン名str.StartsWith("p14") Then
-                                    ボタン名str = asd
+                                    ボタン名str = 除去後ボタン名
                                     ボタンtooltip = "ハンドルポイント表示切り替え"
                                 ElseIf ボタン名str.StartsWith("p15") Then
-                                    ボタン名str = asd
+                                    ボタン名str = 除去後ボタン名
                                     ボタンtooltip = "ワイヤーフレーム表示切り替え"
                                 ElseIf ボタン名str.StartsWith("p16") Then
-                                    ボタン名str = asd
+                                    ボタン名str = 除去後ボタン名
                                     ボタンtooltip = "Y軸で回転切り替え"
                                 ElseIf ボタン名str.StartsWith("p17") Then
-                                    ボタン名str = asd
+                                    ボタン名str = 除去後ボタン名
                                     ボタンtooltip = "座標軸表示切り替え"
                                 ElseIf ボタン名str.StartsWith("p18") Then
-                                    ボタン名str = asd
+                                    ボタン名str = 除去後ボタン名
                                     ボタンtooltip = "ハイライト使用切り替え"
                                 ElseIf ボタン名str.StartsWith("p19") Then
-                                    ボタン名str = asd
+                                    ボタン名str = 除去後ボタン名
                                     ボタンtooltip = "裏面表示切り替え"
                                 ElseIf ボタン名str.StartsWith("p20") Then
-                                    ボタン名str = asd
+                                    ボタン名str = 除去後ボタン名
                                     ボタンtooltip = "平行投影/ 透視投影"
                                 ElseIf ボタン名str.StartsWith("p21") Then
-                                    ボタン名str = asd
+                                    ボタン名str = 除去後ボタン名
                                     ボタンtooltip = "操作を戻す(Undo)"
                                 ElseIf ボタン名str.StartsWith("p22") Then
-                                    ボタン名str = asd
+                                    ボタン名str = 除去後ボタン名
                                     ボタンtooltip = "操作をやり直す(Redo)"
                                 ElseIf ボタン名str.StartsWith("p23") Then
-                                    ボタン名str = asd
+                                    ボタン名str = 除去後ボタン名
                                     ボタンtooltip = "モデルを横から表示"
                                 ElseIf ボタン名str.StartsWith("p24") Then
-                                    ボタン名str = asd
+                                    ボタン名str = 除去後ボタン名
                                     ボタンtooltip = "モデルを上から表示"
                                 ElseIf ボタン名str.StartsWith("p25") Then
-                                    ボタン名str = asd
+                                    ボタン名str = 除去後ボタン名
                                     ボタンtooltip = "孤立ハンドルポイント削除"
                                 ElseIf ボタン名str.StartsWith("p26") Then
-                                    ボタン名str = asd
+                                    ボタン名str = 除去後ボタン名
                                     ボタンtooltip = "オプション設定"
                                 ElseIf ボタン名str.StartsWith("p27") Then
-                                    ボタン名str = asd
+                                    ボタン名str = 除去後ボタン名
                                     ボタンtooltip = "カメラ位置ロード"
                                 ElseIf ボタン名str.StartsWith("p28") Then
-                                    ボタン名str = asd
+                                    ボタン名str = 除去後ボタン名
                                     ボタンtooltip = "カメラ位置セーブ"
                                 ElseIf ボタン名str.StartsWith("p29") Then
-                                    ボタン名str = asd
+                                    ボタン名str = 除去後ボタン名
                                     ボタンtooltip = "全体表示"
                                 ElseIf ボタン名str.StartsWith("p30") Then
-                                    ボタン名str = asd
+                                    ボタン名str = 除去後ボタン名
                                     ボタンtooltip = "Y軸を縦にして表示"
                                 ElseIf ボタン名str.StartsWith("p31") Then
-                                    ボタン名str = asd
+                                    ボタン名str = 除去後ボタン名
                                     ボタンtooltip = "円形ハンドルポイントツールボックス"
                                 ElseIf ボタン名str.StartsWith("p32") Then
-                                    ボタン名str = asd
+                                    ボタン名str = 除去後ボタン名
                                     ボタンtooltip = "顔投影ツールボックス"
                                 ElseIf ボタン名str.StartsWith("p33") Then
-                                    ボタン名str = asd
+                                    ボタン名str = 除去後ボタン名
                                     ボタンtooltip = "除外多角形管理ツールボックス"
                                 ElseIf ボタン名str.StartsWith("p34") Then
-                                    ボタン名str = asd
+                                    ボタン名str = 除去後ボタン名
                                     ボタンtooltip = "多角形反転管理ツールボックス"
                                 ElseIf ボタン名str.StartsWith("p35") Then
-                                    ボタン名str = asd
+                                    ボタン名str = 除去後ボタン名
                                     ボタンtooltip = "背景画像ツールボックス"
                                 ElseIf ボタン名str.StartsWith("p36") Then
-                                    ボタン名str = asd
+                                    ボタン名str = 除去後ボタン名
                                     ボタンtooltip = "線のチューブ化ツールボックス"
                                 ElseIf ボタン名str.StartsWith("p37") Then
-                                    ボタン名str = asd
+                                    ボタン名str = 除去後ボタン名
                                     ボタンtooltip = "スポイトツール　画面から色を拾い単色に設定"
                                 End If
 

@@ -233,7 +233,7 @@ Partial Public Class MainWindow
         '---- ベクトル回転
         Dim v1 As OpenTK.Vector3
         v1 = GP.任意方向の軸で回転(New Point3DUser(GP.カメラ位置.x - GP.注視点.x, GP.カメラ位置.y - GP.注視点.y, GP.カメラ位置.z - GP.注視点.z), New OpenTK.Vector3(0, -1, 0), 角度)
-        GP.カメラ位置 = New Point3DUser(CSng(v1.X + GP.注視点.x), CSng(v1.Y + GP.注視点.y), CSng(v1.Z + GP.注視点.z))
+        GP.カメラ位置 = New Point3DUser(v1.X + GP.注視点.x, v1.Y + GP.注視点.y, v1.Z + GP.注視点.z)
 
 
         v1 = GP.任意方向の軸で回転(GP.垂直方向ベクトル, New OpenTK.Vector3(0, -1, 0), 角度)
@@ -284,7 +284,6 @@ Partial Public Class MainWindow
         p14 = uprojectLIB._2D投影(New Point3DUser(0 + GP.注視点.x, 10 + GP.注視点.y, 0 + GP.注視点.z), GP.pan)
         p15 = uprojectLIB._2D投影(GP.注視点, GP.pan)
         dbl = Math.Atan2(p15.Y - p14.Y, p14.X - p15.X)
-        dbl = Math.Atan2(p15.Y - p14.Y, p14.X - p15.X)
         If dbl < 0.0001 Then
             dbl = 0
         Else
@@ -295,7 +294,7 @@ Partial Public Class MainWindow
         '---- ベクトル回転
         Dim v1 As OpenTK.Vector3
         v1 = GP.任意方向の軸で回転(New Point3DUser(GP.カメラ位置.x - GP.注視点.x, GP.カメラ位置.y - GP.注視点.y, GP.カメラ位置.z - GP.注視点.z), New OpenTK.Vector3(0, -1, 0), 角度)
-        GP.カメラ位置 = New Point3DUser(CSng(v1.X + GP.注視点.x), CSng(v1.Y + GP.注視点.y), CSng(v1.Z + GP.注視点.z))
+        GP.カメラ位置 = New Point3DUser(v1.X + GP.注視点.x, v1.Y + GP.注視点.y, v1.Z + GP.注視点.z)
 
 
         v1 = GP.任意方向の軸で回転(GP.垂直方向ベクトル, New OpenTK.Vector3(0, -1, 0), 角度)
@@ -501,8 +500,8 @@ Partial Public Class MainWindow
     ''' </summary>
     Public Sub ブロック選択全解除()
         undoRedoClass.addNew(2)
-        For Each aa In GP.線2D_arr
-            aa.IsBLKSelect = False
+        For Each 線 In GP.線2D_arr
+            線.IsBLKSelect = False
         Next
         GP.ブロック選択された点.Clear()
 
@@ -527,8 +526,8 @@ Partial Public Class MainWindow
             n = 0
             ' The array is seeded with the current block flags, so lines already in a block count
             ' as visited and are not walked again.
-            For Each aa In GP.線2D_arr
-                一時辺検索済み(n) = aa.IsBLKSelect
+            For Each 線 In GP.線2D_arr
+                一時辺検索済み(n) = 線.IsBLKSelect
                 n = n + 1
             Next
             Dim f As Boolean = False
@@ -565,8 +564,8 @@ Partial Public Class MainWindow
                 Dim f As Boolean = False
                 ' f becomes True as soon as any vertex of the hovered polygon is not yet among the
                 ' block points.
-                For Each aaa In .頂点
-                    If GP.ブロック選択された点.Contains(aaa) = False Then
+                For Each 頂点idx In .頂点
+                    If GP.ブロック選択された点.Contains(頂点idx) = False Then
                         f = True
                         Exit For
                     End If
@@ -595,22 +594,22 @@ Partial Public Class MainWindow
                     ' Otherwise, adjacent polygons are flooded. All FG1 marks are reset to 0, the
                     ' hovered polygon is seeded with 1, and the recursive search marks its
                     ' neighbours.
-                    For Each aa In 組み合わせテストClass.多角形情報統合
-                        aa.FG1 = 0
+                    For Each 多角形 In 組み合わせテストClass.多角形情報統合
+                        多角形.FG1 = 0
                     Next
                     組み合わせテストClass.面接続情報設定()
                     組み合わせテストClass.多角形情報統合(n2).FG1 = 1
                     組み合わせテストClass.多角形隣接探索_再帰処理(組み合わせテストClass.多角形情報統合, n2, 組み合わせテストClass.面接続情報)
 
-                    For Each aa In 組み合わせテストClass.多角形情報統合
-                        If aa.FG1 = 1 Then
-                            For Each bb In aa.辺
+                    For Each 多角形 In 組み合わせテストClass.多角形情報統合
+                        If 多角形.FG1 = 1 Then
+                            For Each 辺idx In 多角形.辺
                                 ' Edge indices past the end of the line list stop the walk over
                                 ' this polygon's edges.
-                                If bb > GP.線2D_arr.Count - 1 Then
+                                If 辺idx > GP.線2D_arr.Count - 1 Then
                                     Exit For
                                 End If
-                                With GP.線2D_arr(bb)
+                                With GP.線2D_arr(辺idx)
                                     .IsBLKSelect = True
                                     GP.ブロック選択された点.Add(.起点Index)
                                     GP.ブロック選択された点.Add(.終点Index)
@@ -643,12 +642,12 @@ Partial Public Class MainWindow
 
             ' A line counts as connected when one of its end points is one of this line's end
             ' points.
-            Dim lisy As List(Of 線2D_class) = GP.線2D_arr.FindAll(Function(x) x.点index_共有している(.起点Index) OrElse x.点index_共有している(.終点Index))
-            lisy.Remove(GP.線2D_arr(対象線id))
-            For Each aa In lisy
-                With aa
+            Dim 接続線list As List(Of 線2D_class) = GP.線2D_arr.FindAll(Function(x) x.点index_共有している(.起点Index) OrElse x.点index_共有している(.終点Index))
+            接続線list.Remove(GP.線2D_arr(対象線id))
+            For Each 接続線 In 接続線list
+                With 接続線
                     ' The index is looked up by reference, so equal-looking lines do not collide.
-                    Dim n2 As Integer = GP.線2D_arr.FindIndex(Function(x) x Is aa)
+                    Dim n2 As Integer = GP.線2D_arr.FindIndex(Function(x) x Is 接続線)
                     If n2 >= 0 Then
                         If Is全選択 OrElse Not (GP.Is孤立線(n2)) Then
                             再帰的辺検索(辺検索済み, n2, Is全選択, IsReset)

@@ -324,9 +324,6 @@ Partial Public Class MainWindow
             mode = 1
         End If
 
-        Dim openDialog As New Microsoft.Win32.OpenFileDialog
-        openDialog.Title = "ぷりスカ３Ｄモデルファイル(Ver.1形式)の結合"
-        openDialog.Filter = "XMLファイル (*.xml)|*.xml"
         BT_マージ2(mode)
     End Sub
 
@@ -366,8 +363,8 @@ Partial Public Class MainWindow
         GP.ハンドルポイント_clear()
         ' A new model starts with one handle point at the origin, so 追加線起点HP = 0 below refers to
         ' it.
-        Dim hxo As New ハンドルポイントclass(New Point3DUser(0, 0, 0), 0)
-        GP.ハンドルポイント_add(hxo)
+        Dim 原点HP As New ハンドルポイントclass(New Point3DUser(0, 0, 0), 0)
+        GP.ハンドルポイント_add(原点HP)
 
         GP.追加線起点HP = 0
         GP.線2D_arr.Clear()
@@ -438,8 +435,7 @@ Partial Public Class MainWindow
 
     Public Sub カバーテクスチャー全復旧()
         Dim originTEarg As Tuple(Of Integer, String, Boolean, Single)
-        For Each ct0 In GP.登録テクスチャー_カバー
-            Dim ct = ct0
+        For Each ct In GP.登録テクスチャー_カバー
             ' The GL texture name is texturesArr(n - 1) + 1 for texture number n. Every cover's
             ' texture is deleted, including covers that have no original.
             GL.DeleteTexture(テクスチャー貼り付けClass.texturesArr(ct.Item1 - 1) + 1)

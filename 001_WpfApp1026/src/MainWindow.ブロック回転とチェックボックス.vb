@@ -159,8 +159,7 @@ Partial Public Class MainWindow
         Dim sInd3 As Integer
         ' Clones are collected here and added only after the loop over GP.線2D_arr. Adding to a
         ' List while it is being enumerated by For Each throws.
-        Dim 点対応リスト1 As New HashSet(Of Dll_1.線2D_class)
-        Dim hpArr As List(Of Dll_1.ハンドルポイントclass) = GP.ハンドルポイント
+        Dim 追加予定線 As New HashSet(Of Dll_1.線2D_class)
         For Each glPoint In GP.ブロック選択された点
             点対応リスト前.Add(glPoint)
             追加点 = GP.ハンドルポイント(glPoint).point_3D
@@ -207,7 +206,7 @@ Partial Public Class MainWindow
 
                 ' Locked copies are added but not selected.
                 If 追加線.IsLocked = False Then 追加線.IsBLKSelect = True
-                点対応リスト1.Add(追加線)
+                追加予定線.Add(追加線)
             End If
         Next
         ' When joining is on, each source point gets a straight line to its copy, unless a
@@ -218,14 +217,14 @@ Partial Public Class MainWindow
                 sInd2 = s1
                 sInd3 = 点対応リスト後(lInd)
                 If Not GP.線2D_arr.Exists(Function(x) (x.起点Index = sInd2 OrElse x.終点Index = sInd2) AndAlso (x.起点Index = sInd3 OrElse x.終点Index = sInd3)) Then
-                    Dim 連結線 As New Dll_1.線2D_class(sInd2, -1, sInd3, 1, 0)
+                    Dim 連結線 As New Dll_1.線2D_class(sInd2, -1, sInd3, Dll_1.線2DType1.直線, Dll_1.線2DType2.通常)
                     GP.線2D_arr_Add(連結線)
                 End If
                 lInd += 1
             Next
         End If
         '有効化
-        For Each gl In 点対応リスト1
+        For Each gl In 追加予定線
             GP.線2D_arr_Add(gl)
         Next
 

@@ -33,8 +33,8 @@ Partial Public Class MainWindow
     Private Sub sli_点前後_ValueChanged(sender As Object, e As RoutedPropertyChangedEventArgs(Of Double)) Handles sli_点前後.ValueChanged
         If Disable_slider_ValueChanged Then Return
         Dim 方向v As New Vector3
-        Dim 注視点 = GP.最後にクリックされた点
-        If 注視点 < 0 Or 注視点 > GP.ハンドルポイント.Count - 1 Then Return
+        Dim 点idx = GP.最後にクリックされた点
+        If 点idx < 0 Or 点idx > GP.ハンドルポイント.Count - 1 Then Return
         Dim 基点 = GP.ハンドルポイント(GP.最後にクリックされた点).point_3D
 
         If RB_sli方向光源.IsChecked Then
@@ -57,33 +57,33 @@ Partial Public Class MainWindow
 
         ' An undo entry is recorded only on the first change after the pointer enters the slider.
         ' The state goes to 2 so that one drag is undone as a single step.
-        If IsOnsli_点前後 = 1 Then undoRedoClass.addNew({0}) : IsOnsli_点前後 = 2
+        If sli_点前後状態 = 1 Then undoRedoClass.addNew({0}) : sli_点前後状態 = 2
         方向v = CSng((sli_点前後.Value - sli_点前後valueOLD) / 4) * 方向v
 
         Dim np = New Point3DUser(基点.x + 方向v.X, 基点.y + 方向v.Y, 基点.z + 方向v.Z)
-        GP.ハンドルポイント(注視点).point_3D = np
+        GP.ハンドルポイント(点idx).point_3D = np
         GP.点ハイライト表示集合.Clear()
         GP.点ハイライト表示集合.Add(Tuple.Create(np, 0))
         sli_点前後valueOLD = CSng(sli_点前後.Value)
         GP.drawobj()
     End Sub
     Private Sub sli_点前後_MouseEnter(sender As Object, e As MouseEventArgs) Handles sli_点前後.MouseEnter
-        Dim 注視点 = GP.最後にクリックされた点
+        Dim 点idx = GP.最後にクリックされた点
         Dim Nextv As New Vector3
-        If 注視点 < 0 Or 注視点 > GP.ハンドルポイント.Count - 1 Then Return
-        Dim 基点 = GP.ハンドルポイント(注視点).point_3D
+        If 点idx < 0 Or 点idx > GP.ハンドルポイント.Count - 1 Then Return
+        Dim 基点 = GP.ハンドルポイント(点idx).point_3D
         GP.点ハイライト表示集合.Add(Tuple.Create(基点, 0))
         GP.直線描画用端点座標.Clear()
-        Dim 光源移動座標 As Point3DUser
+        Dim 基準座標 As Point3DUser
         If RB_sli方向光源.IsChecked Then
-            光源移動座標 = GP.光源位置
+            基準座標 = GP.光源位置
             Nextv = New Vector3(GP.光源位置.x - 基点.x, GP.光源位置.y - 基点.y, GP.光源位置.z - 基点.z)
         ElseIf RB_sli方向中心.IsChecked Then
             If GP.線2D_arr.FindIndex(Function(c) c.IsBLKSelect) > -1 Then
-                光源移動座標 = GP.ブロック選択重心
+                基準座標 = GP.ブロック選択重心
                 Nextv = New Vector3(基点.x - GP.ブロック選択重心.x, 基点.y - GP.ブロック選択重心.y, 基点.z - GP.ブロック選択重心.z)
             Else
-                光源移動座標 = GP.注視点
+                基準座標 = GP.注視点
                 Nextv = New Vector3(基点.x - GP.注視点.x, 基点.y - GP.注視点.y, 基点.z - GP.注視点.z)
             End If
         ElseIf RB_sli方向注視点.IsChecked Then
@@ -93,18 +93,18 @@ Partial Public Class MainWindow
                 Nextv = New Vector3(基点.x - GP.カメラ位置.x, 基点.y - GP.カメラ位置.y, 基点.z - GP.カメラ位置.z)
             End If
             Nextv.NormalizeFast()
-            光源移動座標 = New Point3DUser(Nextv.X + 基点.x, Nextv.Y + 基点.y, Nextv.Z + 基点.z)
+            基準座標 = New Point3DUser(Nextv.X + 基点.x, Nextv.Y + 基点.y, Nextv.Z + 基点.z)
         Else
             Return
         End If
         ' State 1 makes the first ValueChanged push an undo entry.
-        IsOnsli_点前後 = 1
+        sli_点前後状態 = 1
         Nextv *= 4
         ' The guide is stored as endpoint pairs: two segments from the reference position to the
         ' point plus and minus four times the direction.
-        GP.直線描画用端点座標.Add(光源移動座標)
+        GP.直線描画用端点座標.Add(基準座標)
         GP.直線描画用端点座標.Add(New Point3DUser(基点.x + Nextv.X, 基点.y + Nextv.Y, 基点.z + Nextv.Z))
-        GP.直線描画用端点座標.Add(光源移動座標)
+        GP.直線描画用端点座標.Add(基準座標)
         GP.直線描画用端点座標.Add(New Point3DUser(基点.x - Nextv.X, 基点.y - Nextv.Y, 基点.z - Nextv.Z))
         GP.drawobj()
 
@@ -121,7 +121,7 @@ Partial Public Class MainWindow
         ' The old value and state are zeroed so the next hover starts from 0 and records a new
         ' undo entry.
         sli_点前後valueOLD = 0
-        IsOnsli_点前後 = 0
+        sli_点前後状態 = 0
         GP.drawobj()
     End Sub
 
@@ -243,7 +243,7 @@ Partial Public Class MainWindow
 
             GP.IsZoomKeyPushed = False
             GP.IsSpuitMode = False
-            CType(GP.glc, Forms.Control).Cursor = Forms.Cursors.Default
+            GP.glc.Cursor = Forms.Cursors.Default
             Return
         End If
 
@@ -400,10 +400,8 @@ Partial Public Class MainWindow
         undoRedoClass.addNew(0, 2, 4)
         Dim savedata As ぷりスカ保存用10
         Dim ser As XmlSerializer
-        Dim ser2 As XmlSerializer
         '読み込み
         Try
-            ser2 = New XmlSerializer(GetType(Integer))
             ser = New XmlSerializer(GetType(ぷりスカ保存用10))
             Using sr As New StreamReader(fileName, New UTF8Encoding(False))
                 savedata = CType(ser.Deserialize(sr), ぷりスカ保存用10)
@@ -469,7 +467,6 @@ Partial Public Class MainWindow
     Private Sub BT_load_Click_xml(fileName As String)
         Dim savedata As ぷりスカ保存用10 = Nothing
         Dim ser As XmlSerializer
-        Dim ser2 As XmlSerializer
         'ハンドルポイント初期サイズは0
         GP.ハンドルポイント_clear()
         GP.線2D_arr.Clear()
@@ -478,7 +475,6 @@ Partial Public Class MainWindow
 
         '読み込み
         Try
-            ser2 = New XmlSerializer(GetType(Integer))
             ser = New XmlSerializer(GetType(ぷりスカ保存用10))
             Using sr As New StreamReader(fileName, New UTF8Encoding(False))
                 Try
@@ -499,8 +495,7 @@ Partial Public Class MainWindow
         For Each p In savedata.po3D
             Dim p3dUser = New Point3DUser(CSng(p.p3.X), CSng(p.p3.Y), CSng(p.p3.Z))
             Dim addHP = New ハンドルポイントclass(p3dUser, 0)
-            Dim rhIndex = GP.ハンドルポイント_add(addHP)
-            読み替え配列(idx) = rhIndex
+            読み替え配列(idx) = GP.ハンドルポイント_add(addHP)
             idx += 1
         Next
         For Each p In savedata.線2D
@@ -513,8 +508,7 @@ Partial Public Class MainWindow
             Dim c As Integer = If(p.cix < 0, -1, 読み替え配列(p.cix))
             If 0 <= a AndAlso a <= GP.ハンドルポイント.Count - 1 AndAlso
            0 <= b AndAlso b <= GP.ハンドルポイント.Count - 1 Then
-                Dim l2daz = New 線2D_class(a, c, b, p.tp1, p.tp2)
-                GP.線2D_arr_Add(l2daz)
+                GP.線2D_arr_Add(New 線2D_class(a, c, b, p.tp1, p.tp2))
             End If
         Next
 
@@ -544,8 +538,6 @@ Partial Public Class MainWindow
         BT_視点セーブ(Nothing, Nothing)
 
         組み合わせテストClass.三角形四角形抽出(0)
-        Dim 多角形表現list_表用 = 組み合わせテストClass.多角形表現list
-        Dim Lips形表現list_表用 = 組み合わせテストClass.Lips形表現list
 
         GP.登録テクスチャー_カバー.Clear()
     End Sub

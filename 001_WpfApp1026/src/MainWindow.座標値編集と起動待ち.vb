@@ -76,14 +76,14 @@ Partial Public Class MainWindow
         'wgl拡張関数があるか動作テスト
         曲線Tess動作テストClass.曲線Tess動作テスト(New System.Windows.Point(GP.Mat4_Viewport(2), GP.Mat4_Viewport(3)), False)
 
-        Dim s_kkk As String
+        Dim 起動ファイルパス As String
 
         '引数にファイル名があるときとな時
         If 関連付け起動ファイルパス <> "" Then
-            s_kkk = 関連付け起動ファイルパス
+            起動ファイルパス = 関連付け起動ファイルパス
             ' A missing associated file falls back to a new drawing instead of an error.
-            If File.Exists(s_kkk) Then
-                BT_ロード0(s_kkk)
+            If File.Exists(起動ファイルパス) Then
+                BT_ロード0(起動ファイルパス)
             Else
                 BT_新規a()
             End If

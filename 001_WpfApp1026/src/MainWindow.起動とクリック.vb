@@ -128,13 +128,13 @@ Partial Public Class MainWindow
         ' it exists this never runs again.
         If Directory.Exists(GP.roamingフォルダー名 + GP.プリミティブフォルダー名) = False Then
 
-            Dim _ディレクトリponth_base As String = Path.GetDirectoryName(Reflection.Assembly.GetEntryAssembly.Location) '起動しているプログラムのパスとファイル名を取得する
+            Dim exeフォルダー As String = Path.GetDirectoryName(Reflection.Assembly.GetEntryAssembly.Location) '起動しているプログラムのパスとファイル名を取得する
 
-            If Directory.Exists(_ディレクトリponth_base + GP.プリミティブフォルダー名) Then
+            If Directory.Exists(exeフォルダー + GP.プリミティブフォルダー名) Then
                 '(roamingフォルダーに)「プリミティブ」フォルダーが見つかりません忘れがち
-                My.Computer.FileSystem.CopyDirectory(_ディレクトリponth_base + "\プリミティブ", GP.roamingフォルダー名 + GP.プリミティブフォルダー名, FileIO.UIOption.AllDialogs, FileIO.UICancelOption.DoNothing)
+                My.Computer.FileSystem.CopyDirectory(exeフォルダー + "\プリミティブ", GP.roamingフォルダー名 + GP.プリミティブフォルダー名, FileIO.UIOption.AllDialogs, FileIO.UICancelOption.DoNothing)
 
-                Dim diInfo As DirectoryInfo = New DirectoryInfo(_ディレクトリponth_base + GP.無料モデルフォルダー名)
+                Dim diInfo As DirectoryInfo = New DirectoryInfo(exeフォルダー + GP.無料モデルフォルダー名)
                 Dim files2 As FileInfo() = diInfo.GetFiles()
 
                 For Each fi In files2
@@ -145,7 +145,7 @@ Partial Public Class MainWindow
                     File.Copy(fi.FullName, path2)
                 Next
             Else
-                System.Windows.Forms.MessageBox.Show(String.Format("{0}フォルダーに「プリミティブ」フォルダーが見つかりません。", _ディレクトリponth_base))
+                System.Windows.Forms.MessageBox.Show(String.Format("{0}フォルダーに「プリミティブ」フォルダーが見つかりません。", exeフォルダー))
                 ' The empty folder is still created, so the message appears only on this launch.
                 Directory.CreateDirectory(GP.roamingフォルダー名 + GP.プリミティブフォルダー名)
 
@@ -240,7 +240,7 @@ Partial Public Class MainWindow
     Private Sub glHost_SizeChanged(sender As Object, e As EventArgs)
         IsGlHost_SizeChanged = True
     End Sub
-    Private Sub RB_g21_Checked(sender As Object, e As RoutedEventArgs) Handles RB_塗りつぶし選択1.Checked
+    Private Sub RB_塗りつぶし選択1_Checked(sender As Object, e As RoutedEventArgs) Handles RB_塗りつぶし選択1.Checked
         ' A Checked raised while the button has no laid-out height (0) changes neither the
         ' highlight nor 選択中TexOrPict.
         If RB_塗りつぶし選択1.ActualHeight >= 1 Then
@@ -251,7 +251,7 @@ Partial Public Class MainWindow
 
     End Sub
 
-    Private Sub RB_g22_Checked(sender As Object, e As RoutedEventArgs) Handles RB_塗りつぶし選択2.Checked
+    Private Sub RB_塗りつぶし選択2_Checked(sender As Object, e As RoutedEventArgs) Handles RB_塗りつぶし選択2.Checked
         If RB_塗りつぶし選択2.ActualHeight >= 1 Then
             WP_g21.Background = Nothing
             WP_g22.Background = New SolidColorBrush(CType(ColorConverter.ConvertFromString("#FFFDF9D2"), System.Windows.Media.Color))
@@ -359,9 +359,9 @@ Partial Public Class MainWindow
                 Dim MouseLocation = e.Location
                 'スクリーン座標の移動距離に対するオブジェクト座標の移動距離の比
                 Dim ab As Point = uprojectLIB._2D投影(GP.光源移動(1, 1, False), GP.pan)
-                Dim DX As Double = Math.Abs(1 / (ab.X - psts.X))
-                Dim new_x As Double = DX * (MouseLocation.X - psts.X)
-                Dim new_y As Double = DX * (MouseLocation.Y - psts.Y)
+                Dim 比 As Double = Math.Abs(1 / (ab.X - psts.X))
+                Dim new_x As Double = 比 * (MouseLocation.X - psts.X)
+                Dim new_y As Double = 比 * (MouseLocation.Y - psts.Y)
                 GP.光源移動距離 = New Point(new_x, new_y)
             ElseIf GP.IsSpuitMode Then
                 RB_塗りつぶし選択2.IsChecked = True
@@ -419,8 +419,7 @@ Partial Public Class MainWindow
                 list.Add(Tuple.Create(Of String, ListBox_Custom.MyDelegate)("範囲に掛かる線を選択", AddressOf Dll_1.GP.範囲に掛かる線を選択))
                 list.Add(Tuple.Create(Of String, ListBox_Custom.MyDelegate)("範囲に含まれる線を選択", AddressOf Dll_1.GP.範囲に含まれる線を選択))
                 list.Add(Tuple.Create(Of String, ListBox_Custom.MyDelegate)("キャンセル", AddressOf Dll_1.GP.範囲選択キャンセル))
-                Dim items = list.ToArray
-                Dll_1.ListBox_Custom.init(items, e.Location, 180)
+                Dll_1.ListBox_Custom.init(list.ToArray, e.Location, 180)
             End If
         End If
 
@@ -487,6 +486,6 @@ Partial Public Class MainWindow
         End If
     End Sub 'glc_MouseLeftButtonUp
 
-    Private Property IsOnsli_点前後 As Integer
+    Private Property sli_点前後状態 As Integer
 
 End Class

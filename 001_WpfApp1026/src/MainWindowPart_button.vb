@@ -73,8 +73,7 @@ Partial Public Class MainWindow
             ' {2,5,9}.
             Dim zz As Integer() = 多角形表裏反転Class.頂点文字列配列化(多角形表裏反転Class.頂点配列toString(k1.頂点))
             Array.Sort(zz)
-            Dim zs As String = 多角形表裏反転Class.頂点配列toString(zz)
-            組み合わせテストClass.多角形テクスチャー保存情報2s.Add(zs)
+            組み合わせテストClass.多角形テクスチャー保存情報2s.Add(多角形表裏反転Class.頂点配列toString(zz))
         Next
         ' Records the state before any vertex is removed, so undo can bring the removed points
         ' back.
@@ -125,7 +124,6 @@ Partial Public Class MainWindow
                 If k1.制御点Index > -1 AndAlso k1.制御点Index <= dm2.Length - 1 Then dm2(k1.制御点Index) = 1
             End If
         Next
-        Dim tempPoint1 = GP.ハンドルポイント
         Dim temp1 As New List(Of Integer)
 
         Dim cnt1 As Integer = 0 '配列Add数()
@@ -163,7 +161,6 @@ Partial Public Class MainWindow
         For i1 As Integer = 0 To GP.除外多角形hash.Count - 1 '除外多角形hash()
             Dim temps As String = GP.除外多角形hash(i1)
             Dim tempd() As Integer = 多角形表裏反転Class.頂点文字列配列化(temps)
-            GP.除外多角形hash(i1) = temps
             ' Two numbers are the lines of a Lips shape, not points.
             If tempd.Length = 2 Then Continue For
             For i2 As Integer = 0 To tempd.Length - 1
@@ -432,8 +429,7 @@ Partial Public Class MainWindow
         ' A value of -1 means nothing was chosen. The chosen entry is looked up by its index
         ' rather than by its list position.
         If GP.char選択TB.選択された番号 > -1 Then
-            Dim tempc As List(Of grid_user2) = GP.char選択TB.childrenCopy
-            Dim x2 As grid_user2 = tempc.Find(Function(c) c.index = GP.char選択TB.選択された番号)
+            Dim x2 As grid_user2 = GP.char選択TB.childrenCopy.Find(Function(c) c.index = GP.char選択TB.選択された番号)
             If x2 IsNot Nothing Then
                 BT_ロード0(x2.モデルファイル名)
             End If
@@ -467,55 +463,55 @@ Partial Public Class MainWindow
 
         Dim ds() As String
         ds = System.IO.Directory.GetFiles(System.IO.Path.GetDirectoryName(fs), "*", System.IO.SearchOption.TopDirectoryOnly)
-        Dim exe2 As String
-        Dim exe_base As String
-        Dim exe3 As String = ""
+        Dim モデル名 As String
+        Dim 拡張子 As String
+        Dim 画像ファイルパス As String = ""
 
-        exe2 = System.IO.Path.GetFileNameWithoutExtension(fs)
+        モデル名 = System.IO.Path.GetFileNameWithoutExtension(fs)
         ' The preview image is the first jpg, png, bmp or gif file in the same folder with the
         ' same base name as the model file.
-        For Each exe1 As String In ds
-            exe_base = System.IO.Path.GetExtension(exe1).ToLower
-            If exe_base = ".jpg" OrElse exe_base = ".png" OrElse exe_base = ".bmp" OrElse exe_base = ".gif" Then
-                If exe2 = System.IO.Path.GetFileNameWithoutExtension(exe1) Then
-                    exe3 = (System.IO.Path.GetDirectoryName(fs)) & "\" & exe2 & exe_base
+        For Each フォルダー内ファイル As String In ds
+            拡張子 = System.IO.Path.GetExtension(フォルダー内ファイル).ToLower
+            If 拡張子 = ".jpg" OrElse 拡張子 = ".png" OrElse 拡張子 = ".bmp" OrElse 拡張子 = ".gif" Then
+                If モデル名 = System.IO.Path.GetFileNameWithoutExtension(フォルダー内ファイル) Then
+                    画像ファイルパス = (System.IO.Path.GetDirectoryName(fs)) & "\" & モデル名 & 拡張子
                     Exit For
                 End If
             End If
         Next
 
         ' A model with no preview image is installed only if the user agrees.
-        If exe3 = "" Then
-            If MessageBox.Show(String.Format("モデルの画像ファイルが見つかりませんが、取り込みを行いますか?" & vbCrLf & exe2), "", MessageBoxButton.YesNo) = MessageBoxResult.No Then
+        If 画像ファイルパス = "" Then
+            If MessageBox.Show(String.Format("モデルの画像ファイルが見つかりませんが、取り込みを行いますか?" & vbCrLf & モデル名), "", MessageBoxButton.YesNo) = MessageBoxResult.No Then
                 Exit Sub
             End If
         End If
 
-        Dim exe5 As String
-        If exe3 = "" Then
-            exe5 = ""
+        Dim インストール先画像パス As String
+        If 画像ファイルパス = "" Then
+            インストール先画像パス = ""
         Else
-            exe5 = GP.roamingフォルダー名 & "\" & (System.IO.Path.GetFileNameWithoutExtension(fs)) & (System.IO.Path.GetExtension(exe3))
+            インストール先画像パス = GP.roamingフォルダー名 & "\" & (System.IO.Path.GetFileNameWithoutExtension(fs)) & (System.IO.Path.GetExtension(画像ファイルパス))
         End If
 
         ' The model and its image are copied under the model's base name into the install
         ' folder, and existing files are overwritten.
-        Dim exe4 As String = GP.roamingフォルダー名 & "\" & (System.IO.Path.GetFileNameWithoutExtension(fs)) & (System.IO.Path.GetExtension(fs))
-        If System.IO.File.Exists(exe4) = True Then
-            If MessageBox.Show(String.Format("インストール済みのファイルが上書きされます。よろしいですか？" & vbCrLf & exe4), "", MessageBoxButton.YesNo) = MessageBoxResult.No Then
+        Dim インストール先パス As String = GP.roamingフォルダー名 & "\" & (System.IO.Path.GetFileNameWithoutExtension(fs)) & (System.IO.Path.GetExtension(fs))
+        If System.IO.File.Exists(インストール先パス) = True Then
+            If MessageBox.Show(String.Format("インストール済みのファイルが上書きされます。よろしいですか？" & vbCrLf & インストール先パス), "", MessageBoxButton.YesNo) = MessageBoxResult.No Then
                 Exit Sub
             End If
         End If
 
         Try
-            System.IO.File.Copy(fs, exe4, True)
-            If exe5 <> "" Then System.IO.File.Copy(exe3, exe5, True)
+            System.IO.File.Copy(fs, インストール先パス, True)
+            If インストール先画像パス <> "" Then System.IO.File.Copy(画像ファイルパス, インストール先画像パス, True)
         Catch ex As Exception
             MessageBox.Show("ファイルのコピー時に異常が発生しました。")
             Exit Sub
         End Try
 
-        MessageBox.Show("ファイルが正常にインストールされました。" & exe4)
+        MessageBox.Show("ファイルが正常にインストールされました。" & インストール先パス)
 
         ' Opens model selection again so the newly installed model can be chosen.
         BT_モデル選択(Nothing, Nothing)
@@ -532,12 +528,12 @@ Partial Public Class MainWindow
     End Property
 
     Private Sub BT_SVscllL_Click(sender As Object, e As RoutedEventArgs) Handles BT_SVscllL.Click
-        Dim dm1 As Single = CV1.ActualWidth - SV1.ActualWidth
+        Dim dW As Single = CV1.ActualWidth - SV1.ActualWidth
 
-        If dm1 < GP.コマンドボタンサイズ * 5 Then
+        If dW < GP.コマンドボタンサイズ * 5 Then
             SV1Offset -= GP.コマンドボタンサイズ * 5
         Else
-            SV1Offset -= dm1 / 3
+            SV1Offset -= dW / 3
         End If
 
         ' Offsets below 1 are set to 0, so the bar never scrolls past its left edge.
