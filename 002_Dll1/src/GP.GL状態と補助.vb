@@ -815,9 +815,7 @@ Partial Public Class GP
     Public Shared Function get色名16進数(ByVal br As System.Windows.Media.SolidColorBrush) As String
         ' Alpha is dropped: a brush of ARGB 80,FF,00,00 gives "#FF0000". X2 pads each channel to
         ' two uppercase hex digits.
-        Dim s As System.Windows.Media.Color = System.Windows.Media.Color.FromArgb(br.Color.A, br.Color.R, br.Color.G, br.Color.B)
-        Dim ss = String.Format("#{0:X2}{1:X2}{2:X2}", s.R, s.G, s.B)
-        Return ss
+        Return String.Format("#{0:X2}{1:X2}{2:X2}", br.Color.R, br.Color.G, br.Color.B)
     End Function
 
     ''' <summary>

@@ -33,7 +33,6 @@ Partial Public Class GP
                 性能限界Mstr = ""
         End Select
 
-        Dim V0__線2D_arr As List(Of Point3DUser) = New List(Of Point3DUser)
         Dim sw2 As New Stopwatch
         sw2.Reset()
         sw2.Start()
@@ -44,8 +43,8 @@ Partial Public Class GP
                                              設定０.背景色.Color.R, 設定０.背景色.Color.G, 設定０.背景色.Color.B)
         GL.ClearColor(CC1)
         GL.Clear(ClearBufferMask.ColorBufferBit Or ClearBufferMask.DepthBufferBit)
-        ' Always lets the background pass draw regardless of depth. 148 and 149 restore depth
-        ' writes and Less for the model.
+        ' Always lets the background pass draw regardless of depth. The DepthMask/DepthFunc calls
+        ' after this pass restore depth writes and Less for the model.
         GL.DepthFunc(DepthFunction.Always)
 
         'キャンバス移動量・拡大率を一旦クリア
@@ -199,15 +198,15 @@ Partial Public Class GP
         If MainW_CB_Is線表示.IsChecked = False Then GoTo 画面移動後の再描画
         Dim p限定除外obj As New List(Of Single)
         Dim p限定obj As New List(Of Single)
-        Dim p非表示obj As New List(Of Single)
         Dim p通常obj As New List(Of Single)
-        Dim p限定除外obj_補助 As New List(Of Single)
-        Dim p限定obj_補助 As New List(Of Single)
-        Dim p非表示obj_補助 As New List(Of Single)
-        Dim p通常obj_補助 As New List(Of Single)
+        Dim pマウスオーバーobj As New List(Of Single)
+        Dim p限定除外obj_ベジエ As New List(Of Single)
+        Dim p限定obj_ベジエ As New List(Of Single)
+        Dim p通常obj_ベジエ As New List(Of Single)
+        Dim pマウスオーバーobj_ベジエ As New List(Of Single)
         Dim bufp As List(Of Single) = Nothing
-        Dim p2D As Point3DUser
-        Dim p2Dkaiten As Point3DUser
+        Dim p始点 As Point3DUser
+        Dim p終点 As Point3DUser
         Dim Col As SolidColorBrush
         '背景色解除   
         Dim bgc As Color
@@ -221,8 +220,8 @@ Partial Public Class GP
             If l.終点Index < 0 OrElse l.終点Index > ハンドルポイント.Count - 1 Then GoTo 次の線
             If l.type1 = 線2DType1.ベジエ AndAlso
                (l.制御点Index < 0 OrElse l.制御点Index > ハンドルポイント.Count - 1) Then GoTo 次の線
-            p2D = ハンドルポイント(l.起点Index).point_3D
-            p2Dkaiten = ハンドルポイント(l.終点Index).point_3D
+            p始点 = ハンドルポイント(l.起点Index).point_3D
+            p終点 = ハンドルポイント(l.終点Index).point_3D
 
             If l.IsLocked Then
                 Col = Brushes.Gray
@@ -238,9 +237,9 @@ Partial Public Class GP
             ' and keeps its base colour.
             If (マウスが乗ったObj.IsValid AndAlso マウスが乗ったObj.選択要素種別 = マウスが乗ったObj.マウスが乗ったObj種別.線) And マウスが乗ったObj.ID = i1 Then '線カーソルが乗ってる時
                 If l.type1 = 線2DType1.直線 Then
-                    bufp = p通常obj
+                    bufp = pマウスオーバーobj
                 Else
-                    bufp = p通常obj_補助
+                    bufp = pマウスオーバーobj_ベジエ
                 End If
             Else
                 ' Later assignments win: selection red overrides delete green, and pink below
@@ -254,7 +253,7 @@ Partial Public Class GP
                         If l.type1 = 線2DType1.直線 Then
                             bufp = p限定obj
                         Else
-                            bufp = p限定obj_補助
+                            bufp = p限定obj_ベジエ
                         End If
                     End If
                 End If
@@ -265,20 +264,20 @@ Partial Public Class GP
                     If l.type1 = 線2DType1.直線 Then
                         bufp = p限定除外obj
                     Else
-                        bufp = p限定除外obj_補助
+                        bufp = p限定除外obj_ベジエ
                     End If
                 Else
                     If l.IsSelected OrElse l.IsBLKSelect Then
                         If l.type1 = 線2DType1.直線 Then
                             bufp = p限定obj
                         Else
-                            bufp = p限定obj_補助
+                            bufp = p限定obj_ベジエ
                         End If
                     Else
                         If l.type1 = 線2DType1.直線 Then
-                            bufp = p非表示obj
+                            bufp = p通常obj
                         Else
-                            bufp = p非表示obj_補助
+                            bufp = p通常obj_ベジエ
                         End If
                     End If
                 End If
@@ -293,19 +292,19 @@ Partial Public Class GP
             End If
             If l.type1 = 線2DType1.直線 Then
                 If bufp Is p限定除外obj Then
-                    bufp.AddRange(makeLineData_直線破線(p2D, p2Dkaiten, Col))
+                    bufp.AddRange(makeLineData_直線破線(p始点, p終点, Col))
                 Else
-                    bufp.AddRange(makeLineData_直線(p2D, p2Dkaiten, Col, 1, 0, False))
+                    bufp.AddRange(makeLineData_直線(p始点, p終点, Col, 1, 0, False))
                 End If
             Else
                 If l.制御点Index < 0 OrElse l.制御点Index > ハンドルポイント.Count - 1 Then GoTo 次の線
                 Dim p2D制御点 As Point3DUser = ハンドルポイント(l.制御点Index).point_3D
                 ' Both branches build the same data. Excluded curves get their dashed look from
-                ' the True passed to drawLineTess at 287.
-                If bufp Is p限定除外obj_補助 Then
-                    bufp.AddRange(makeLineData_ベジエ(p2D, p2D制御点, p2Dkaiten, Col, 1, 0, False))
+                ' the True passed to drawLineTess for p限定除外obj_ベジエ below.
+                If bufp Is p限定除外obj_ベジエ Then
+                    bufp.AddRange(makeLineData_ベジエ(p始点, p2D制御点, p終点, Col, 1, 0, False))
                 Else
-                    bufp.AddRange(makeLineData_ベジエ(p2D, p2D制御点, p2Dkaiten, Col, 1, 0, False))
+                    bufp.AddRange(makeLineData_ベジエ(p始点, p2D制御点, p終点, Col, 1, 0, False))
                 End If
             End If
 次の線:
@@ -313,14 +312,14 @@ Partial Public Class GP
         Next
         ' Widths are 1 for plain lines, 3 for selected and excluded lines, and 7 for the hovered
         ' line. Straight lines and curves are drawn by different routines.
-        draw3D直線(p非表示obj.ToArray, 1)
+        draw3D直線(p通常obj.ToArray, 1)
         draw3D直線(p限定obj.ToArray, 3)
-        draw3D直線(p通常obj.ToArray, 7)
+        draw3D直線(pマウスオーバーobj.ToArray, 7)
         draw3D直線破線(p限定除外obj.ToArray, 3)
-        drawLineTess(p非表示obj_補助.ToArray, 1, False)
-        drawLineTess(p限定obj_補助.ToArray, 3, False)
-        drawLineTess(p通常obj_補助.ToArray, 7, False)
-        drawLineTess(p限定除外obj_補助.ToArray, 3, True)
+        drawLineTess(p通常obj_ベジエ.ToArray, 1, False)
+        drawLineTess(p限定obj_ベジエ.ToArray, 3, False)
+        drawLineTess(pマウスオーバーobj_ベジエ.ToArray, 7, False)
+        drawLineTess(p限定除外obj_ベジエ.ToArray, 3, True)
 
 画面移動後の再描画:
 
@@ -396,7 +395,6 @@ Partial Public Class GP
         Dim 限定多角形表示 As New List(Of Single)
         Dim 限定多角形表示補助 As New List(Of Single)
 
-        Dim rand1 As Random = New Random
         Dim 色1 As Integer
         Dim i3 As Integer
 
@@ -825,8 +823,7 @@ ScreenShot描画前:
                 If l.起点Index < 0 OrElse l.起点Index > ハンドルポイント.Count - 1 Then Continue For
                 If l.終点Index < 0 OrElse l.終点Index > ハンドルポイント.Count - 1 Then Continue For
                 If l.制御点Index < 0 OrElse l.制御点Index > ハンドルポイント.Count - 1 Then Continue For
-                p2D = get中間点3D(ハンドルポイント(l.起点Index).point_3D, ハンドルポイント(l.終点Index).point_3D)
-                linedata.Add(p2D)
+                linedata.Add(get中間点3D(ハンドルポイント(l.起点Index).point_3D, ハンドルポイント(l.終点Index).point_3D))
                 linedata.Add(ハンドルポイント(l.制御点Index).point_3D)
             Next
             drawLine3D_col4(linedata, False, 0, True, Brushes.OrangeRed, 1, 0.8, False)
@@ -907,8 +904,7 @@ ScreenShot描画前:
         If MainW_CB_IsOrtho.IsChecked Then bfl1 = True
         drawCircle3D_col4(nhi, False, 10, bfl1, False)
 
-        Dim 三角形ポリゴンarr = 組み合わせテストClass.三角形ポリゴンarr
-        If 三角形ポリゴンarr.Count > 0 Then
+        If 組み合わせテストClass.三角形ポリゴンarr.Count > 0 Then
             draw三角形ポリゴン(組み合わせテストClass.三角形ポリゴンarr)
         End If
         ' A second identity pass lets the selection rectangle be given in screen-space

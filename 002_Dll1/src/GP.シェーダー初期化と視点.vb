@@ -22,22 +22,18 @@ Partial Public Class GP
         ' the projections below use the pre-zoom camera.
         uprojectLIB.Mat4__viewProjection = Mat4_viewProjection
         uprojectLIB.Mat4__Viewport = Mat4_Viewport
-        Dim 注視点座標 = uprojectLIB._2D投影(New Point3DUser(注視点.x, 注視点.y, 注視点.z), pan)
 
-        Dim 拡大率 = getPan座標(New Windows.Point(マウスポイント_前.X, マウスポイント_前.Y))
+        Dim マウスPan座標 = getPan座標(New Windows.Point(マウスポイント_前.X, マウスポイント_前.Y))
 
-        Dim t1 = uprojectLIB._2D投影(ハンドルポイント移動(1, 1, -1, isPoint移動:=False), pan)
-        Dim t2 = getPan座標(t1)
-        Dim t3 As Windows.Point = uprojectLIB._2D投影(po3, pan)
-        Dim tt3 = getPan座標(t3)
+        Dim tt3 = getPan座標(uprojectLIB._2D投影(po3, pan))
 
 
         ' Shifts pan by the gap between the earlier mouse position and where po3 now projects, so
         ' the point under the cursor stays under it after the zoom. Y is applied with the opposite
         ' sign to X.
         Dim rr As New Windows.Point(pan.X, pan.Y)
-        Dim dx = 拡大率.X - tt3.X
-        Dim dy = 拡大率.Y - tt3.Y
+        Dim dx = マウスPan座標.X - tt3.X
+        Dim dy = マウスPan座標.Y - tt3.Y
 
         rr.X += dx
         rr.Y -= dy
@@ -486,7 +482,6 @@ Partial Public Class GP
         Mat4_viewProjection = Matrix4.LookAt(カメラ位置.x, カメラ位置.y, カメラ位置.z,
                             注視点.x, 注視点.y, 注視点.z,
                             垂直方向ベクトル.x, 垂直方向ベクトル.y, 垂直方向ベクトル.z) * projectionMatrix
-        Dim s = String.Format(" Pan:{0:#0.00} , {1:#0.00}", pan.X, pan.Y)
 
         MainW_TB_視点.Text = "表示画面幅 " & CInt(w) & "  表示画面高さ " & CInt(h)
     End Sub
@@ -546,7 +541,6 @@ Partial Public Class GP
         Dim x = Xp3(0)
         Dim y = Xp3(1)
         Dim z = Xp3(2)
-        Dim w = Xp3(3)
         Dim xx As Single
         xx = 1.0F - cos
         matY.M11 = x * x * xx + cos
@@ -595,7 +589,6 @@ Partial Public Class GP
         Dim x = Xp3(0)
         Dim y = Xp3(1)
         Dim z = Xp3(2)
-        Dim w = Xp3(3)
         Dim xx As Single
         xx = 1.0F - cos
         matY.M11 = x * x * xx + cos
@@ -647,7 +640,6 @@ Partial Public Class GP
         Dim x = Xp3(0)
         Dim y = Xp3(1)
         Dim z = Xp3(2)
-        Dim w = Xp3(3)
         Dim xx As Single
         xx = 1.0F - cos
         matY.M11 = x * x * xx + cos
@@ -698,7 +690,6 @@ Partial Public Class GP
         Dim x = Xp3(0)
         Dim y = Xp3(1)
         Dim z = Xp3(2)
-        Dim w = Xp3(3)
         Dim xx As Single
         xx = 1.0F - cos
         matY.M11 = x * x * xx + cos

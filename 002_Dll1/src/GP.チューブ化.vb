@@ -86,10 +86,8 @@ Partial Public Class GP
     End Sub
     Private Shared Sub 軸描画()
         Dim ar1 = New List(Of Point3DUser)
-        Dim ori = New Point3DUser(注視点.x, 注視点.y, 注視点.z)
         Dim x軸 = New Vector3(水平方向ベクトル.x, 水平方向ベクトル.y, 水平方向ベクトル.z)
         x軸.NormalizeFast()
-        Dim y軸 As Vector3
 
         Dim v1 = uprojectLIB._2D投影(New Point3DUser(0.0F, 0.0F, 0.0F), pan)
         Dim w As Single = getlength2D(v1, uprojectLIB._2D投影(New Point3DUser(x軸.X * 2, x軸.Y * 2, x軸.Z * 2), pan))
@@ -531,7 +529,6 @@ Partial Public Class GP
     Public Shared Function 除外多角形_toarray(ByRef s As String) As Byte()
         Dim v1 = s.Split(","c)
         Dim l1 As New List(Of Integer)
-        l1.Clear()
         Dim temp1 As Integer
         Dim ar1(16 - 1) As Byte
         If v1.Length < 2 Then Return ar1

@@ -12,8 +12,6 @@ Partial Public Class GP
     ''' </summary>
     Public Shared Sub drawobj_pre0()
 
-        Dim overwrite As Boolean = False
-
         Dim 奥行きリスト As List(Of Single) = New List(Of Single)
 
         GL.ClearColor(OpenTK.Graphics.Color4.Black)
@@ -21,7 +19,7 @@ Partial Public Class GP
 
         GL.DepthFunc(DepthFunction.Less)
 
-        Dim transA As Integer
+        Dim 埋め込みID As Integer
 
         Dim SVG出力flag As Boolean = False
         If SVG出力TB IsNot Nothing Then
@@ -47,26 +45,26 @@ Partial Public Class GP
 
                 ' Each edge gets the base plus one bit: p1-p0 is 8, p2-p3 is 4, p1-p2 is 2 and
                 ' p0-p3 is 1.
-                transA = &HFF0000
+                埋め込みID = &HFF0000
 
                 Dim p0 As System.Windows.Point = New System.Windows.Point(GP.v_position_g(0), GP.v_position_g(1))
                 Dim p1 As System.Windows.Point = New System.Windows.Point(GP.v_position_g(2), GP.v_position_g(3))
                 Dim p2 As System.Windows.Point = New System.Windows.Point(GP.v_position_g(4), GP.v_position_g(5))
                 Dim p3 As System.Windows.Point = New System.Windows.Point(GP.v_position_g(6), GP.v_position_g(7))
                 Dim et0 As List(Of Single) = New List(Of Single)
-                et0.AddRange(makeLineData_直線(New Point3DUser(p1.X, p1.Y, 0), New Point3DUser(p0.X, p0.Y, 0), System.Windows.Media.Brushes.Black, 1.0!, transA + 8, True))
-                et0.AddRange(makeLineData_直線(New Point3DUser(p2.X, p2.Y, 0), New Point3DUser(p3.X, p3.Y, 0), System.Windows.Media.Brushes.Black, 1.0!, transA + 4, True))
-                et0.AddRange(makeLineData_直線(New Point3DUser(p1.X, p1.Y, 0), New Point3DUser(p2.X, p2.Y, 0), System.Windows.Media.Brushes.Black, 1.0!, transA + 2, True))
-                et0.AddRange(makeLineData_直線(New Point3DUser(p0.X, p0.Y, 0), New Point3DUser(p3.X, p3.Y, 0), System.Windows.Media.Brushes.Black, 1.0!, transA + 1, True))
+                et0.AddRange(makeLineData_直線(New Point3DUser(p1.X, p1.Y, 0), New Point3DUser(p0.X, p0.Y, 0), System.Windows.Media.Brushes.Black, 1.0!, 埋め込みID + 8, True))
+                et0.AddRange(makeLineData_直線(New Point3DUser(p2.X, p2.Y, 0), New Point3DUser(p3.X, p3.Y, 0), System.Windows.Media.Brushes.Black, 1.0!, 埋め込みID + 4, True))
+                et0.AddRange(makeLineData_直線(New Point3DUser(p1.X, p1.Y, 0), New Point3DUser(p2.X, p2.Y, 0), System.Windows.Media.Brushes.Black, 1.0!, 埋め込みID + 2, True))
+                et0.AddRange(makeLineData_直線(New Point3DUser(p0.X, p0.Y, 0), New Point3DUser(p3.X, p3.Y, 0), System.Windows.Media.Brushes.Black, 1.0!, 埋め込みID + 1, True))
                 draw3D直線(et0.ToArray, 7.0!)
 
                 ' A corner's value is the sum of the two edges meeting there; for example, p1 lies
                 ' on p1-p0 (8) and p1-p2 (2), giving base + 10.
                 et0.Clear()
-                背景画像ハンドルポイント座標設定2(p1, et0, transA + 8 + 2)
-                背景画像ハンドルポイント座標設定2(p0, et0, transA + 8 + 1)
-                背景画像ハンドルポイント座標設定2(p2, et0, transA + 4 + 2)
-                背景画像ハンドルポイント座標設定2(p3, et0, transA + 4 + 1)
+                背景画像ハンドルポイント座標設定2(p1, et0, 埋め込みID + 8 + 2)
+                背景画像ハンドルポイント座標設定2(p0, et0, 埋め込みID + 8 + 1)
+                背景画像ハンドルポイント座標設定2(p2, et0, 埋め込みID + 4 + 2)
+                背景画像ハンドルポイント座標設定2(p3, et0, 埋め込みID + 4 + 1)
                 drawCircle3D_col4(et0.ToArray, True, 12, True, True)
 
                 Mat4_viewProjection = Mat4_viewProjection_
@@ -135,8 +133,8 @@ Partial Public Class GP
             If 線2D_arr.Count >= 1 Then
                 Dim ar3 As List(Of Single) = New List(Of Single)
                 Dim ar4 As List(Of Single) = New List(Of Single)
-                transA = 0
-                ' transA is the face's position in the combined order of polygons first, then
+                埋め込みID = 0
+                ' 埋め込みID is the face's position in the combined order of polygons first, then
                 ' Lips形表現 entries. It advances even for skipped faces, so it stays aligned with
                 ' 奥行きリスト and with the index read by uv調整_画面更新.
                 For Each 多角形 In 組み合わせテストClass.多角形表現list
@@ -145,27 +143,27 @@ Partial Public Class GP
                     ' dropped.
                     If Not SVG出力flag AndAlso Not 多角形.Is表示 Then
                     ElseIf Not SVG出力flag AndAlso 多角形.IsLocked Then
-                    ElseIf SVG出力flag AndAlso 奥行きリスト.Count > 0 AndAlso 奥行きリスト(transA) < getSli_多角形前後Value Then
+                    ElseIf SVG出力flag AndAlso 奥行きリスト.Count > 0 AndAlso 奥行きリスト(埋め込みID) < getSli_多角形前後Value Then
                     Else
                         If 多角形.角数 = 3 Then
-                            Dim ary As List(Of Single) = 多角形から頂点配列に(多角形, transA, True, False, True)
+                            Dim ary As List(Of Single) = 多角形から頂点配列に(多角形, 埋め込みID, True, False, True)
                             If ary IsNot Nothing Then ar3.AddRange(ary)
                         End If
                         If 多角形.角数 = 4 Then
-                            Dim ary As List(Of Single) = 多角形から頂点配列に(多角形, transA, True, False, True)
+                            Dim ary As List(Of Single) = 多角形から頂点配列に(多角形, 埋め込みID, True, False, True)
                             If ary IsNot Nothing Then ar4.AddRange(ary)
                         End If
                     End If
-                    transA += 1
+                    埋め込みID += 1
                 Next
                 For Each teList In 組み合わせテストClass.Lips形表現list
                     If Not SVG出力flag AndAlso Not teList.Is表示 Then
                     ElseIf Not SVG出力flag AndAlso teList.IsLocked Then
-                    ElseIf SVG出力flag AndAlso 奥行きリスト.Count > 0 AndAlso 奥行きリスト(transA) < getSli_多角形前後Value Then
+                    ElseIf SVG出力flag AndAlso 奥行きリスト.Count > 0 AndAlso 奥行きリスト(埋め込みID) < getSli_多角形前後Value Then
                     Else
-                        ar4.AddRange(Lipsから頂点配列に(teList, transA, True, False, True))
+                        ar4.AddRange(Lipsから頂点配列に(teList, 埋め込みID, True, False, True))
                     End If
-                    transA += 1
+                    埋め込みID += 1
                 Next
 
                 drawtri(ar3.ToArray, 1.0!)
@@ -184,9 +182,9 @@ Partial Public Class GP
         Dim ar2 As List(Of Single) = New List(Of Single)
         If MainW_CB_Is線をつかむ.IsChecked = False AndAlso Not SVG出力flag Then
         Else
-            ' Line values are &H100000 plus the line's index in 線2D_arr, because transA also
+            ' Line values are &H100000 plus the line's index in 線2D_arr, because 埋め込みID also
             ' advances for skipped lines.
-            transA = &H100000
+            埋め込みID = &H100000
 
             For Each l2d In 線2D_arr
                 If Not SVG出力flag AndAlso l2d.IsLocked Then
@@ -199,29 +197,29 @@ Partial Public Class GP
                     Dim c3dp As Point3DUser
 
                     If l2d.type1 = 線2DType1.直線 Then
-                        ar.AddRange(makeLineData_直線(s3dp, e3dp, Nothing, 1.0!, transA, True))
+                        ar.AddRange(makeLineData_直線(s3dp, e3dp, Nothing, 1.0!, 埋め込みID, True))
                     Else
                         c3dp = ハンドルポイント(l2d.制御点Index).point_3D
 
-                        ar2.AddRange(makeLineData_ベジエ(s3dp, c3dp, e3dp, Nothing, 1.0!, transA, True))
+                        ar2.AddRange(makeLineData_ベジエ(s3dp, c3dp, e3dp, Nothing, 1.0!, 埋め込みID, True))
                     End If
                 End If
-                transA = transA + 1
+                埋め込みID = 埋め込みID + 1
             Next
         End If
         If MainW_CB_Is点をつかむ.IsChecked = False OrElse SVG出力flag Then
         Else
             Dim tra As List(Of System.Tuple(Of Point3DUser, Byte, Integer)) = New List(Of Tuple(Of Point3DUser, Byte, Integer))()
-            Dim cameraToObjV As OpenTK.Vector3
+            Dim toCameraV As OpenTK.Vector3
 
             ' In orthographic view each drawn point is moved toward the camera by 1% of the camera
             ' distance along the focus-to-camera direction. Perspective view gets no offset.
             If MainW_CB_IsOrtho.IsChecked Then
-                cameraToObjV = New OpenTK.Vector3(カメラ位置.x - 注視点.x, カメラ位置.y - 注視点.y, カメラ位置.z - 注視点.z)
-                cameraToObjV.NormalizeFast()
-                cameraToObjV *= カメラ距離() * 0.01
+                toCameraV = New OpenTK.Vector3(カメラ位置.x - 注視点.x, カメラ位置.y - 注視点.y, カメラ位置.z - 注視点.z)
+                toCameraV.NormalizeFast()
+                toCameraV *= カメラ距離() * 0.01
             Else
-                cameraToObjV = New OpenTK.Vector3(0!, 0!, 0!)
+                toCameraV = New OpenTK.Vector3(0!, 0!, 0!)
             End If
 
             ' This rewrites Isマーク on every handle point while drawing. Only the endpoints and
@@ -242,8 +240,7 @@ Partial Public Class GP
                     If hp.IsLocked > 0 OrElse Not hp.Isマーク Then
                     Else
                         Dim point As Point3DUser = hp.point_3D
-                        Dim t1 As Tuple(Of Point3DUser, Byte, Integer) = Tuple.Create(New Point3DUser(point.x + cameraToObjV.X, point.y + cameraToObjV.Y, point.z + cameraToObjV.Z), CByte(hp.IsLocked), c)
-                        tra.Add(t1)
+                        tra.Add(Tuple.Create(New Point3DUser(point.x + toCameraV.X, point.y + toCameraV.Y, point.z + toCameraV.Z), CByte(hp.IsLocked), c))
                     End If
                     ' c counts every handle point, skipped or not, so each tuple carries the
                     ' point's index in ハンドルポイント.
@@ -256,8 +253,7 @@ Partial Public Class GP
                     If hp.IsLocked > 0 Then
                     Else
                         Dim point As Point3DUser = hp.point_3D
-                        Dim t1 As Tuple(Of Point3DUser, Byte, Integer) = Tuple.Create(New Point3DUser(point.x + cameraToObjV.X, point.y + cameraToObjV.Y, point.z + cameraToObjV.Z), CByte(hp.IsLocked), c)
-                        tra.Add(t1)
+                        tra.Add(Tuple.Create(New Point3DUser(point.x + toCameraV.X, point.y + toCameraV.Y, point.z + toCameraV.Z), CByte(hp.IsLocked), c))
                     End If
                     c += 1
                 Next
@@ -284,8 +280,7 @@ Partial Public Class GP
         Else
             limit = get限界性能()
             If limit = 2 Then
-                Dim msg As String = "点登録数が限界に達しています。"
-                System.Windows.Forms.MessageBox.Show(msg)
+                System.Windows.Forms.MessageBox.Show("点登録数が限界に達しています。")
                 Exit Sub
             End If
         End If
@@ -354,15 +349,15 @@ Partial Public Class GP
         For Each ter In tequad
             ' This is the key of the face expected after the split: the first three vertices plus
             ' the new point, sorted. A Lips形表現 entry becomes the two endpoints plus the new point.
-            Dim favri() As Integer = {ter.頂点(0), ter.頂点(1), ter.頂点(2), newPointIndex}
-            Array.Sort(favri)
+            Dim sortedVerts() As Integer = {ter.頂点(0), ter.頂点(1), ter.頂点(2), newPointIndex}
+            Array.Sort(sortedVerts)
 
-            tequad_copy_str.Add(Tuple.Create(多角形表裏反転Class.頂点配列toString(favri), ter))
+            tequad_copy_str.Add(Tuple.Create(多角形表裏反転Class.頂点配列toString(sortedVerts), ter))
         Next
         For Each telip In telips
-            Dim favri() As Integer = {l2d.起点Index, l2d.終点Index, newPointIndex}
-            Array.Sort(favri)
-            telip_copy_str.Add(Tuple.Create(多角形表裏反転Class.頂点配列toString(favri), telip))
+            Dim sortedVerts() As Integer = {l2d.起点Index, l2d.終点Index, newPointIndex}
+            Array.Sort(sortedVerts)
+            telip_copy_str.Add(Tuple.Create(多角形表裏反転Class.頂点配列toString(sortedVerts), telip))
         Next
         線分割(theID, マウスポイント0)
 
@@ -374,15 +369,15 @@ Partial Public Class GP
             ' faces keep what extraction gave them.
             Dim oldter = tequad_copy_str.Find(Function(a) 多角形表裏反転Class.頂点配列toString(ter.頂点) = a.Item1)
             If oldter IsNot Nothing Then
-                Dim teraClone As 多角形表現Class = oldter.Item2
-                ter.テクスチャー関連属性コピー(teraClone)
-                ter.Is全て直線 = teraClone.Is全て直線
+                Dim sourceFace As 多角形表現Class = oldter.Item2
+                ter.テクスチャー関連属性コピー(sourceFace)
+                ter.Is全て直線 = sourceFace.Is全て直線
                 組み合わせテストClass.多角形表現list(tc) = ter
             Else
-                Dim newertel = telip_copy_str.Find(Function(a) 多角形表裏反転Class.頂点配列toString(ter.頂点) = a.Item1)
-                If newertel IsNot Nothing Then
-                    Dim teraClone As Lips型表現Class = newertel.Item2
-                    ter.テクスチャー関連属性コピー(teraClone)
+                Dim oldtel = telip_copy_str.Find(Function(a) 多角形表裏反転Class.頂点配列toString(ter.頂点) = a.Item1)
+                If oldtel IsNot Nothing Then
+                    Dim sourceFace As Lips型表現Class = oldtel.Item2
+                    ter.テクスチャー関連属性コピー(sourceFace)
                     組み合わせテストClass.多角形表現list(tc) = ter
                 End If
             End If
@@ -422,7 +417,7 @@ Partial Public Class GP
             Dim p3 As System.Drawing.Point = New System.Drawing.Point(n2DCP.X, n2DCP.Y)
             Dim vp1c As System.Windows.Vector = New System.Windows.Vector(p3.X - p1.X, p3.Y - p1.Y)
             Dim vcp2 As System.Windows.Vector = New System.Windows.Vector(p2.X - p3.X, p2.Y - p3.Y)
-            Dim temp As Integer = 0
+            Dim sampleNo As Integer = 0
             Dim minI As Integer = -1
             Dim mindist As Single = Single.MaxValue
             ' This samples the projected quadratic Bezier at t = 0, 0.01 ... 1 by nested
@@ -432,13 +427,13 @@ Partial Public Class GP
                 Dim bp1 As System.Drawing.Point = New System.Drawing.Point(p1.X + (vp1c * i).X, p1.Y + (vp1c * i).Y)
                 Dim bp2 As System.Drawing.Point = New System.Drawing.Point(p3.X + (vcp2 * i).X, p3.Y + (vcp2 * i).Y)
                 Dim lv As System.Windows.Vector = New System.Windows.Vector(bp2.X - bp1.X, bp2.Y - bp1.Y)
-                Dim jtenn As System.Drawing.Point = New System.Drawing.Point(bp1.X + (lv * i).X, bp1.Y + (lv * i).Y)
-                Dim temp2 As Single = GetDistance2D(分割ポイント, jtenn)
-                If temp2 < mindist Then
-                    mindist = temp2
-                    minI = temp
+                Dim curvePoint As System.Drawing.Point = New System.Drawing.Point(bp1.X + (lv * i).X, bp1.Y + (lv * i).Y)
+                Dim sampleDist As Single = GetDistance2D(分割ポイント, curvePoint)
+                If sampleDist < mindist Then
+                    mindist = sampleDist
+                    minI = sampleNo
                 End If
-                temp += 1
+                sampleNo += 1
             Next
             線分割割合 = minI / 100.0
             Dim vs As Point3DUser = ハンドルポイント(l2d.起点Index).point_3D
@@ -540,23 +535,23 @@ Partial Public Class GP
     ''' (Bezier control).
     ''' </summary>
     Public Shared Sub 線2D_arr_Add(ByRef cl1 As 線2D_class)
-        Dim line As Integer = 0
+        Dim errNo As Integer = 0
         If 線2D_arr.Count > 線最大数 Then
             Exit Sub
         End If
         Dim ERRflag As Boolean = False
         If cl1.起点Index < 0 OrElse cl1.起点Index > ハンドルポイント.Count - 1 Then
             ERRflag = True
-            line = 1
+            errNo = 1
         ElseIf cl1.終点Index < 0 OrElse cl1.終点Index > ハンドルポイント.Count - 1 Then
             ERRflag = True
-            line = 2
+            errNo = 2
         ElseIf cl1.type1 = 線2DType1.ベジエ AndAlso (cl1.制御点Index < 0 OrElse cl1.制御点Index > ハンドルポイント.Count - 1) Then
             ERRflag = True
-            line = 3
+            errNo = 3
         End If
         If ERRflag Then
-            System.Windows.Forms.MessageBox.Show($"線2D_arr_Add Error {line}")
+            System.Windows.Forms.MessageBox.Show($"線2D_arr_Add Error {errNo}")
             Exit Sub
         End If
         If cl1.起点Index > cl1.終点Index Then

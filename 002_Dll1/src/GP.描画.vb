@@ -19,7 +19,6 @@ Partial Public Class GP
     '==############################################
 #Region "描画"
     Public Shared Sub drawCircle3D_col4(ByRef po2 As Single(), ID埋め込み As Boolean, size As Integer, Is平行透視 As Boolean, Is2D As Boolean)
-        Dim a = ハンドルポイント
         ' Each vertex holds 8 floats: xyz at offset 0, rgba at 3 and radius at 7. Example: 24
         ' floats give 3 points.
         Dim 頂点Count = CInt(po2.Length / (1 + 3 + 4))
@@ -93,7 +92,6 @@ Partial Public Class GP
             i += 3
         Next
         Dim vertices(7 * 頂点Count - 1) As Single
-        Dim stride = 3
         For i = 0 To 頂点Count - 1
             vertices(i * 7 + 0) = v(i * 3 + 0)
             vertices(i * 7 + 1) = v(i * 3 + 1)
@@ -186,7 +184,6 @@ Partial Public Class GP
             i += 3
         Next
         Dim vertices(7 * 頂点Count - 1) As Single
-        Dim stride = 3
         For i = 0 To 頂点Count - 1
             vertices(i * 7 + 0) = v(i * 3 + 0)
             vertices(i * 7 + 1) = v(i * 3 + 1)
@@ -252,11 +249,11 @@ Partial Public Class GP
         GL.DepthMask(False)
 
         If shaderProg <> shaderProg_2DTexture Then UseProgram(shaderProg_2DTexture)
-        Dim ブレンドTF As Single = 0
+        Dim UseTexture値 As Single = 0
         ' A negative number draws without a texture (UseTexture -1, sampler 0). Zero, or a number
         ' at or above OpenGL_最大テクスチャー数, draws nothing.
         If テクスチャー番号 < 0 Then
-            ブレンドTF = -1
+            UseTexture値 = -1
             テクスチャー番号 = 0
         ElseIf テクスチャー番号 >= 1 AndAlso テクスチャー番号 < OpenGL_最大テクスチャー数 Then
             ActiveTexture(テクスチャー番号)
@@ -267,7 +264,7 @@ Partial Public Class GP
         'Texture使用処理
         Dim u1 As Integer
         u1 = GetUniformLocation(shaderProg, "UseTexture")
-        Uniform1(u1, ブレンドTF)
+        Uniform1(u1, UseTexture値)
 
         'UseTextureタイプのuniformセット
         u1 = GetUniformLocation(shaderProg, "texture0")

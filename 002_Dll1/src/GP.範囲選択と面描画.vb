@@ -168,8 +168,7 @@ Partial Public Class GP
     ''' Integer pixel distance returned as Single. For example, (0,0) to (3,4) gives 5.
     ''' </summary>
     Public Shared Function GetDistance2D(p1 As System.Drawing.Point, p2 As System.Drawing.Point) As Single
-        Dim a As Double = Math.Sqrt((Math.Pow(p2.X - p1.X, 2) + Math.Pow(p2.Y - p1.Y, 2)))
-        Return CType(a, Single)
+        Return CType(Math.Sqrt((Math.Pow(p2.X - p1.X, 2) + Math.Pow(p2.Y - p1.Y, 2))), Single)
     End Function
 
     Public Shared Function GetDistance3D(p1 As Point3DUser, p2 As Point3DUser) As Single
@@ -244,29 +243,27 @@ Partial Public Class GP
     Public Shared Function drawエルミート2(p1 As Point3DUser, p2 As Point3DUser, v1 As Vector3, v2 As Vector3, size As Integer, 分割数 As Integer) As List(Of Single)
         Dim nx As Integer = 6 * 3
 
-        Dim backup1 As Single() = New Single(nx - 1) {}
-        backup1(0 + 0) = p1.x
-        backup1(0 + 1) = p1.y
-        backup1(0 + 2) = p1.z
-        backup1(3 + 0) = p2.x
-        backup1(3 + 1) = p2.y
-        backup1(3 + 2) = p2.z
-        backup1(6 + 0) = v1.X
-        backup1(6 + 1) = v1.Y
-        backup1(6 + 2) = v1.Z
-        backup1(9 + 0) = v2.X
-        backup1(9 + 1) = v2.Y
-        backup1(9 + 2) = v2.Z
-        backup1(12 + 0) = 0.9F
-        backup1(12 + 1) = 1.0F
-        backup1(12 + 2) = 0.2F
-        backup1(12 + 3) = 0.6F
-        backup1(16) = size
-        backup1(17) = 分割数
+        Dim rec As Single() = New Single(nx - 1) {}
+        rec(0 + 0) = p1.x
+        rec(0 + 1) = p1.y
+        rec(0 + 2) = p1.z
+        rec(3 + 0) = p2.x
+        rec(3 + 1) = p2.y
+        rec(3 + 2) = p2.z
+        rec(6 + 0) = v1.X
+        rec(6 + 1) = v1.Y
+        rec(6 + 2) = v1.Z
+        rec(9 + 0) = v2.X
+        rec(9 + 1) = v2.Y
+        rec(9 + 2) = v2.Z
+        rec(12 + 0) = 0.9F
+        rec(12 + 1) = 1.0F
+        rec(12 + 2) = 0.2F
+        rec(12 + 3) = 0.6F
+        rec(16) = size
+        rec(17) = 分割数
 
-        Dim backup6 As List(Of Single) = New List(Of Single)(backup1)
-
-        Return backup6
+        Return New List(Of Single)(rec)
     End Function
 
     Public Shared Sub drawtri( _
@@ -285,7 +282,7 @@ Partial Public Class GP
         Dim num As Integer = CType(po.Length / 72 * 6, Integer)
         If shaderProg <> shaderProg_三角形曲面 Then GP.UseProgram(shaderProg_三角形曲面)
 
-        GL.Uniform3(GL.GetUniformLocation(shaderProg, "LightPosition"), CType(光源位置.x, Single), CType(光源位置.y, Single), CType(光源位置.z, Single))
+        GL.Uniform3(GL.GetUniformLocation(shaderProg, "LightPosition"), 光源位置.x, 光源位置.y, 光源位置.z)
         GL.Uniform3(GL.GetUniformLocation(shaderProg, "HighLightColor"), 1.0F, 1.0F, 1.0F)
 
         Dim loc_裏面表示フラグ As Integer = GL.GetUniformLocation(shaderProg, "P_uramen")
@@ -295,14 +292,14 @@ Partial Public Class GP
         GL.Uniform1(loc_IsHighlightOnフラグ, CSng(If(GP.MainW_CB_IsHighlightOn.IsChecked.GetValueOrDefault(), 1, 0)))
 
         Dim 倍率 As Single = CSng(1 / 255)
-        Dim IntValue1 As Integer = 0
+        Dim 顔投影モード As Integer = 0
 
         Dim Location_brushcolor As Integer = GL.GetUniformLocation(Dll_1.GP.shaderProg, "brushcolor")
         ' Comparing a Nullable(Of Boolean) with True gives Nothing when the box is indeterminate,
         ' and If treats that as False, so the -1 branch runs. Colour bytes are scaled by 1/255, so
         ' R = 255 becomes 1.0.
         If 顔投影TB.CB_Is単色有効.IsChecked = True Then
-            GL.Uniform3(Location_brushcolor, CType(倍率 * 顔投影TB.対象背景色.Color.R, Single), CType(倍率 * 顔投影TB.対象背景色.Color.G, Single), CType(倍率 * 顔投影TB.対象背景色.Color.B, Single))
+            GL.Uniform3(Location_brushcolor, 倍率 * 顔投影TB.対象背景色.Color.R, 倍率 * 顔投影TB.対象背景色.Color.G, 倍率 * 顔投影TB.対象背景色.Color.B)
         Else
             GL.Uniform3(Location_brushcolor, -1.0F, -1.0F, -1.0F)
         End If
@@ -311,16 +308,16 @@ Partial Public Class GP
         ' Nothing. So mode 1 needs the box checked and this texture to be the background texture.
         If 顔投影TB.CB_Is背景Tex有効.IsChecked = True OrElse (顔投影TB.CB_Is背景Tex有効.IsChecked Is Nothing) Then
             If 顔投影TB.対象背景texNum = テクスチャー番号 AndAlso (顔投影TB.CB_Is背景Tex有効.IsChecked Is Nothing = False) Then
-                IntValue1 = 1
+                顔投影モード = 1
             End If
         End If
 
         ' When 全多角形 is checked, mode 2 overrides mode 1. The shader receives 0, 1 or 2 as a float.
         If 顔投影TB.CB_Is全多角形.IsChecked = True Then
-            IntValue1 = 2
+            顔投影モード = 2
         End If
         Dim loc_IsUseKaotouei As Integer = GL.GetUniformLocation(shaderProg, "IsUseKaotouei")
-        GL.Uniform1(loc_IsUseKaotouei, CType(IntValue1, Single))
+        GL.Uniform1(loc_IsUseKaotouei, CType(顔投影モード, Single))
 
         GP.ActiveTexture(テクスチャー番号)
         GP.BindTexture(テクスチャー番号)
@@ -328,17 +325,17 @@ Partial Public Class GP
         Dim Location_pict00 As Integer = GL.GetUniformLocation(Dll_1.GP.shaderProg, "pict00")
         ' The sampler gets テクスチャー番号 as its unit index, so it has to match the unit that
         ' GP.ActiveTexture selected just above. The same rule applies to tex0 below.
-        GL.Uniform1(Location_pict00, CType(テクスチャー番号, Integer))
+        GL.Uniform1(Location_pict00, テクスチャー番号)
 
         GP.ActiveTexture(顔投影TB.顔画像texNum)
         GP.BindTexture(顔投影TB.顔画像texNum)
 
         Dim Location_tex0 As Integer = GL.GetUniformLocation(Dll_1.GP.shaderProg, "tex0")
-        GL.Uniform1(Location_tex0, CType(顔投影TB.顔画像texNum, Integer))
+        GL.Uniform1(Location_tex0, 顔投影TB.顔画像texNum)
 
         Dim LocationWH1 As Integer = GL.GetUniformLocation(Dll_1.GP.shaderProg, "pict2d_wh")
 
-        GL.Uniform4(LocationWH1, CType(-顔投影TB.顔画像サイズL, Single), CType(-顔投影TB.顔画像サイズR, Single), CType(顔投影TB.顔画像サイズB, Single), CType(顔投影TB.顔画像サイズT, Single))   ' テクスチャの幅と高さを渡す
+        GL.Uniform4(LocationWH1, -顔投影TB.顔画像サイズL, -顔投影TB.顔画像サイズR, 顔投影TB.顔画像サイズB, 顔投影TB.顔画像サイズT)   ' テクスチャの幅と高さを渡す
 
         Dim vao1 As Integer
         GL.GenVertexArrays(1, vao1)
@@ -383,7 +380,7 @@ Partial Public Class GP
         Dim num As Integer = CType(po.Length / 96 * 8, Integer)
         If shaderProg <> shaderProg_四角形曲面 Then GP.UseProgram(shaderProg_四角形曲面)
 
-        GL.Uniform3(GL.GetUniformLocation(shaderProg, "LightPosition"), CType(光源位置.x, Single), CType(光源位置.y, Single), CType(光源位置.z, Single))
+        GL.Uniform3(GL.GetUniformLocation(shaderProg, "LightPosition"), 光源位置.x, 光源位置.y, 光源位置.z)
         GL.Uniform3(GL.GetUniformLocation(shaderProg, "HighLightColor"), 1.0F, 1.0F, 1.0F)
 
         Dim loc_裏面表示フラグ As Integer = GL.GetUniformLocation(shaderProg, "P_uramen")
@@ -393,42 +390,42 @@ Partial Public Class GP
         GL.Uniform1(loc_IsHighlightOnフラグ, CSng(If(GP.MainW_CB_IsHighlightOn.IsChecked.GetValueOrDefault(), 1, 0)))
 
         Dim 倍率 As Single = CSng(1 / 255)
-        Dim IntValue1 As Integer = 0
+        Dim 顔投影モード As Integer = 0
 
         Dim Location_brushcolor As Integer = GL.GetUniformLocation(Dll_1.GP.shaderProg, "brushcolor")
         If 顔投影TB.CB_Is単色有効.IsChecked = True Then
-            GL.Uniform3(Location_brushcolor, CType(倍率 * 顔投影TB.対象背景色.Color.R, Single), CType(倍率 * 顔投影TB.対象背景色.Color.G, Single), CType(倍率 * 顔投影TB.対象背景色.Color.B, Single))
+            GL.Uniform3(Location_brushcolor, 倍率 * 顔投影TB.対象背景色.Color.R, 倍率 * 顔投影TB.対象背景色.Color.G, 倍率 * 顔投影TB.対象背景色.Color.B)
         Else
             GL.Uniform3(Location_brushcolor, -1.0F, -1.0F, -1.0F)
         End If
 
         If 顔投影TB.CB_Is背景Tex有効.IsChecked = True OrElse (顔投影TB.CB_Is背景Tex有効.IsChecked Is Nothing) Then
             If 顔投影TB.対象背景texNum = テクスチャー番号 AndAlso (顔投影TB.CB_Is背景Tex有効.IsChecked Is Nothing = False) Then
-                IntValue1 = 1
+                顔投影モード = 1
             End If
         End If
 
         If 顔投影TB.CB_Is全多角形.IsChecked = True Then
-            IntValue1 = 2
+            顔投影モード = 2
         End If
         Dim loc_IsUseKaotouei As Integer = GL.GetUniformLocation(shaderProg, "IsUseKaotouei")
-        GL.Uniform1(loc_IsUseKaotouei, CType(IntValue1, Single))
+        GL.Uniform1(loc_IsUseKaotouei, CType(顔投影モード, Single))
 
         GP.ActiveTexture(テクスチャー番号)
         GP.BindTexture(テクスチャー番号)
 
         Dim Location_pict00 As Integer = GL.GetUniformLocation(Dll_1.GP.shaderProg, "pict00")
-        GL.Uniform1(Location_pict00, CType(テクスチャー番号, Integer))
+        GL.Uniform1(Location_pict00, テクスチャー番号)
 
         GP.ActiveTexture(顔投影TB.顔画像texNum)
         GP.BindTexture(顔投影TB.顔画像texNum)
 
         Dim Location_tex0 As Integer = GL.GetUniformLocation(Dll_1.GP.shaderProg, "tex0")
-        GL.Uniform1(Location_tex0, CType(顔投影TB.顔画像texNum, Integer))
+        GL.Uniform1(Location_tex0, 顔投影TB.顔画像texNum)
 
         Dim LocationWH1 As Integer = GL.GetUniformLocation(Dll_1.GP.shaderProg, "pict2d_wh")
 
-        GL.Uniform4(LocationWH1, CType(-顔投影TB.顔画像サイズL, Single), CType(-顔投影TB.顔画像サイズR, Single), CType(顔投影TB.顔画像サイズB, Single), CType(顔投影TB.顔画像サイズT, Single))   ' テクスチャの幅と高さを渡す
+        GL.Uniform4(LocationWH1, -顔投影TB.顔画像サイズL, -顔投影TB.顔画像サイズR, 顔投影TB.顔画像サイズB, 顔投影TB.顔画像サイズT)   ' テクスチャの幅と高さを渡す
 
         Dim vao1 As Integer
         GL.GenVertexArrays(1, vao1)
@@ -485,7 +482,7 @@ Partial Public Class GP
         ' Each vertex is 10 floats (40 bytes): position, pos2, then RGBA. For example, 20 floats
         ' give 2 vertices and one line. Lines uses vertices in pairs, so an odd last vertex is not
         ' drawn.
-        Dim longtai As Integer = CInt(po1.Count / 10)
+        Dim 頂点数 As Integer = CInt(po1.Count / 10)
         If GP.shaderProg <> GP.shaderProg_直線破線3d Then GP.UseProgram(GP.shaderProg_直線破線3d)
 
         Dim vao1 As Integer
@@ -507,7 +504,7 @@ Partial Public Class GP
 
         GL.LineWidth(CType(wd, Single))
 
-        GL.DrawArrays(BeginMode.Lines, 0, longtai)
+        GL.DrawArrays(BeginMode.Lines, 0, 頂点数)
 
         GL.DeleteBuffers(1, vbo1)
         GL.DeleteVertexArrays(1, vao1)
@@ -517,7 +514,7 @@ Partial Public Class GP
     Public Shared Sub draw3D直線破線2(ByRef po1 As Single(), wd As Integer)
         ' Each vertex is 6 floats (24 bytes): position and pos2, with no colour attribute. For
         ' example, 12 floats give one line.
-        Dim longtai As Integer = CInt(po1.Count / 6)
+        Dim 頂点数 As Integer = CInt(po1.Count / 6)
         If GP.shaderProg <> GP.shaderProg_直線破線3d Then GP.UseProgram(GP.shaderProg_直線破線3d)
 
         Dim vao1 As Integer
@@ -536,7 +533,7 @@ Partial Public Class GP
 
         GL.LineWidth(CType(wd, Single))
 
-        GL.DrawArrays(BeginMode.Lines, 0, longtai)
+        GL.DrawArrays(BeginMode.Lines, 0, 頂点数)
 
         GL.DeleteBuffers(1, vbo1)
         GL.DeleteVertexArrays(1, vao1)
@@ -548,14 +545,14 @@ Partial Public Class GP
     ''' </summary>
     Public Shared Sub draw三角形ポリゴン(po As List(Of Point3DUser))
         Dim a As Integer
-        Dim longtai As Integer = po.Count
+        Dim 頂点数 As Integer = po.Count
         If GP.shaderProg <> GP.shaderProg_三角形ポリゴン Then GP.UseProgram(GP.shaderProg_三角形ポリゴン)
-        Dim vertices1(longtai * 3 - 1) As Single
+        Dim vertices1(頂点数 * 3 - 1) As Single
         a = 0
         For Each p1 As Point3DUser In po
-            vertices1(a + 0) = CType(p1.x, Single)
-            vertices1(a + 1) = CType(p1.y, Single)
-            vertices1(a + 2) = CType(p1.z, Single)
+            vertices1(a + 0) = p1.x
+            vertices1(a + 1) = p1.y
+            vertices1(a + 2) = p1.z
             a += 3
         Next
 
@@ -570,7 +567,7 @@ Partial Public Class GP
         GL.VertexAttribPointer(AttribLocation_頂点, 3, VertexAttribPointerType.Float, False, 3 * 4, 0)
         GL.EnableVertexAttribArray(AttribLocation_頂点)    ' 属性インデックスを有効にする）
 
-        GL.DrawArrays(BeginMode.Triangles, 0, longtai)
+        GL.DrawArrays(BeginMode.Triangles, 0, 頂点数)
 
         GL.DeleteBuffers(1, vbo1)
         GL.DeleteVertexArrays(1, vao1)

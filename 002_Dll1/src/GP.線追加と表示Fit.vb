@@ -399,7 +399,7 @@ Partial Public Class GP
 
     End Sub
 
-    Private Shared Function Key_z_KeyDown2() As String
+    Private Shared Function 垂直方向ベクトル直交化() As String
 
         Dim vec3 As New Vector3(垂直方向ベクトル.x, 垂直方向ベクトル.y, 垂直方向ベクトル.z)
         vec3.Normalize()
@@ -433,7 +433,6 @@ Partial Public Class GP
         Dim p1 = New Point3DUser(注視点.x - カメラ位置.x, 注視点.y - カメラ位置.y, 注視点.z - カメラ位置.z).normalizeFast
         水平方向ベクトル = 任意方向の軸で回転(垂直方向ベクトル, p1, 90).normalizeFast
 
-        Dim i1 = 0
         Dim v3 As New Vector3(カメラ位置.x - 注視点.x, カメラ位置.y - 注視点.y, カメラ位置.z - 注視点.z) '注視点方向
         Dim v4 As New Vector3(垂直方向ベクトル.x, 垂直方向ベクトル.y, 垂直方向ベクトル.z) '垂直方向
         Dim v5 As New Vector3(水平方向ベクトル.x, 水平方向ベクトル.y, 水平方向ベクトル.z) '水平方向

@@ -1,12 +1,6 @@
-Imports Dll_1.ShareLib.オブジェの知識
-Imports Dll_1.JimakuClass.Share
-Imports Dll_1.JimakuClass
-Imports Dll_1.GP_ShareLib.Share
 
-Imports Dll_1.CursolClass.ShareCursol
 Imports System.Windows.Controls
 Imports System.Runtime.CompilerServices
-Imports ClassLibrary1
 Imports OpenTK.Graphics.OpenGL
 
 Partial Public Class GP
@@ -138,9 +132,9 @@ Partial Public Class GP
         End If
         Dim location_光源位置name = OpenTK.Graphics.OpenGL.GL.GetUniformLocation(shaderProg, “LightPosition”)
         OpenTK.Graphics.OpenGL.GL.Uniform3(location_光源位置name, 0, 0, 0)
-        Dim handleppidp, vbo_p As Integer
-        OpenTK.Graphics.OpenGL.GL.GenVertexArrays(1, handleppidp)
-        OpenTK.Graphics.OpenGL.GL.BindVertexArray(handleppidp)
+        Dim vao, vbo_p As Integer
+        OpenTK.Graphics.OpenGL.GL.GenVertexArrays(1, vao)
+        OpenTK.Graphics.OpenGL.GL.BindVertexArray(vao)
         OpenTK.Graphics.OpenGL.GL.GenBuffers(1, vbo_p)
         OpenTK.Graphics.OpenGL.GL.BindBuffer(BufferTarget.ArrayBuffer, vbo_p)
         OpenTK.Graphics.OpenGL.GL.BufferData(Of Single)(BufferTarget.ArrayBuffer, po.Length * 4, po, BufferUsageHint.StaticDraw)
@@ -155,13 +149,12 @@ Partial Public Class GP
         OpenTK.Graphics.OpenGL.GL.DrawArrays(OpenTK.Graphics.OpenGL.PrimitiveType.Patches, 0, p_num)
         OpenTK.Graphics.OpenGL.GL.DeleteBuffers(1, vbo_p)
 
-        OpenTK.Graphics.OpenGL.GL.DeleteVertexArrays(1, handleppidp)
+        OpenTK.Graphics.OpenGL.GL.DeleteVertexArrays(1, vao)
 
     End Sub
     Public Shared Sub drawハンドルポイント(po As List(Of Tuple(Of Point3DUser, Byte, Integer)), ID埋め込み As Boolean, size As Integer)
         Dim n As Integer = po.Count
         Dim ii As Integer
-        Dim p人物名頂点cnt As Integer
         Dim tagid_col As Integer
 
         If ID埋め込み Then
@@ -172,7 +165,6 @@ Partial Public Class GP
             If マウスが乗ったObj.IsValid And マウスが乗ったObj.選択要素種別 = マウスが乗ったObj.マウスが乗ったObj種別.ハンドルポイント Then tagid_col = &H200000 + マウスが乗ったObj.ID
         End If
         Dim po_array(0 To 8 * n - 1) As Single 'お描きになったハンドルポイント
-        p人物名頂点cnt = &H200000
 
         Dim 不透明度 As Integer = 7
         ' AndAlso binds tighter than OrElse, so this reads (ID埋め込み AndAlso mode 2) OrElse mode 1.
@@ -216,7 +208,6 @@ Partial Public Class GP
                     po_array(ii * 8 + 7) = 2
                 End If
 
-                p人物名頂点cnt += 1
             End If
         Next
         Dim ortho = False
@@ -379,7 +370,6 @@ Partial Public Class GP
     ''' Matches only lines running exactly from 点1 to 点2. The reversed direction is not found.
     ''' </summary>
     Public Shared Function 探索2DLine(点1 As Integer, 点2 As Integer) As List(Of 線2D_class)
-        Dim ret As New List(Of 線2D_class)
         Dim ret2 = 線2D_arr.FindAll(Function(x As 線2D_class)
                                        If x.起点Index = 点1 AndAlso x.終点Index = 点2 Then
                                            Return True
@@ -411,23 +401,23 @@ Partial Public Class GP
     ''' holds 0 in the ID pass and -1 otherwise.
     ''' </summary>
     Public Shared Function 球表現配列に(球中心 As Point3DUser, 半径 As Single, IsHit As Integer, ID埋め込み As Boolean) As List(Of Single)
-        Dim rrr As Single '当たり判定ON時のみ利用
-        If ID埋め込み Then rrr = 0 Else rrr = -1
+        Dim ID描画値 As Single '当たり判定ON時のみ利用
+        If ID埋め込み Then ID描画値 = 0 Else ID描画値 = -1
         Dim ret As New List(Of Single)
         ret.Add(球中心.x)
         ret.Add(球中心.y)
         ret.Add(球中心.z)
         ret.Add(半径)
         ret.Add(IsHit)
-        ret.Add(rrr)
+        ret.Add(ID描画値)
         ret.Add(0)
         ret.Add(0)
         Return ret
     End Function
 
     Public Shared Function 直線多角形から頂点配列に(ByRef 多角形情報 As 多角形表現Class, id As Integer, IsID埋め込み As Boolean, IsHit As Boolean, IsUseTexture As Boolean) As List(Of Single)
-        Dim 直線 As Boolean = False
-        If 多角形情報.角数 = 4 Then 直線 = True
+        Dim Is四角形 As Boolean = False
+        If 多角形情報.角数 = 4 Then Is四角形 = True
         Dim 倍率 As Windows.Point
         倍率 = 多角形情報.tex倍率
         Dim 傾斜 As Single
@@ -447,7 +437,7 @@ Partial Public Class GP
             tyouten(i) = ハンドルポイント(多角形情報.頂点(i)).point_3D
         Next
         Dim 法線ベクトル As OpenTK.Vector3
-        If 直線 Then
+        If Is四角形 Then
             法線ベクトル = get四角形法線(tyouten(0), tyouten(1), tyouten(2), tyouten(3))
         Else
             法線ベクトル = get三角形法線(tyouten(0), tyouten(1), tyouten(2))
@@ -461,9 +451,9 @@ Partial Public Class GP
 
         角頂点data(12) = tyouten(1).x : 角頂点data(13) = tyouten(1).y : 角頂点data(14) = tyouten(1).z
         角頂点data(24) = tyouten(2).x : 角頂点data(25) = tyouten(2).y : 角頂点data(26) = tyouten(2).z
-        If 直線 Then 角頂点data(36) = tyouten(3).x : 角頂点data(37) = tyouten(3).y : 角頂点data(38) = tyouten(3).z
+        If Is四角形 Then 角頂点data(36) = tyouten(3).x : 角頂点data(37) = tyouten(3).y : 角頂点data(38) = tyouten(3).z
         '▲① ,① ,▲②  移動後
-        If 直線 Then  '左上
+        If Is四角形 Then  '左上
             角頂点data(3) = 1.0 : 角頂点data(4) = 0
             角頂点data(15) = 0 : 角頂点data(16) = 0
             角頂点data(27) = 0 : 角頂点data(28) = 1.0
@@ -501,7 +491,7 @@ Partial Public Class GP
             角頂点data(3) = -10
             角頂点data(15) = -10
             角頂点data(27) = -10
-            If 直線 Then 角頂点data(39) = -10
+            If Is四角形 Then 角頂点data(39) = -10
         End If
 
 
@@ -514,14 +504,14 @@ Partial Public Class GP
         角頂点data(5) = ri1 : 角頂点data(6) = gi1 : 角頂点data(7) = bi1
         角頂点data(17) = ri1 : 角頂点data(18) = gi1 : 角頂点data(19) = bi1
         角頂点data(29) = ri1 : 角頂点data(30) = gi1 : 角頂点data(31) = bi1
-        If 直線 Then
+        If Is四角形 Then
             角頂点data(41) = ri1 : 角頂点data(42) = gi1 : 角頂点data(43) = bi1
         End If
 
 
         Dim hit As Single = 0 : If IsHit Then hit = 1 Else If IsID埋め込み Then hit = -1
         角頂点data(8) = hit : 角頂点data(20) = hit : 角頂点data(32) = hit
-        If 直線 Then 角頂点data(44) = hit
+        If Is四角形 Then 角頂点data(44) = hit
         '法線
         角頂点data(9) = 法線ベクトル.X
         角頂点data(10) = 法線ベクトル.Y
@@ -532,7 +522,7 @@ Partial Public Class GP
         角頂点data(33) = 法線ベクトル.X
         角頂点data(34) = 法線ベクトル.Y
         角頂点data(35) = 法線ベクトル.Z
-        If 直線 Then
+        If Is四角形 Then
             角頂点data(45) = 法線ベクトル.X
             角頂点data(46) = 法線ベクトル.Y
             角頂点data(47) = 法線ベクトル.Z
@@ -577,23 +567,23 @@ Partial Public Class GP
             UseProgram(shaderProg_三四角形1)
         End If
         Dim p_num As Integer = po.Length / 12
-        Dim location_光源位置name = OpenTK.Graphics.OpenGL.GL.GetUniformLocation(shaderProg, “LightPosition”)
-        OpenTK.Graphics.OpenGL.GL.Uniform3(location_光源位置name, CSng(光源位置.x), CSng(光源位置.y), CSng(光源位置.z))
+        Dim uniformLoc = OpenTK.Graphics.OpenGL.GL.GetUniformLocation(shaderProg, “LightPosition”)
+        OpenTK.Graphics.OpenGL.GL.Uniform3(uniformLoc, 光源位置.x, 光源位置.y, 光源位置.z)
         '勝手に_ishighlighten
-        location_光源位置name = OpenTK.Graphics.OpenGL.GL.GetUniformLocation(shaderProg, “HighLightColor”)
-        OpenTK.Graphics.OpenGL.GL.Uniform3(location_光源位置name, CSng(1), CSng(1), CSng(1))
-        location_光源位置name = OpenTK.Graphics.OpenGL.GL.GetUniformLocation(shaderProg, “P_uramen”)
-        OpenTK.Graphics.OpenGL.GL.Uniform1(location_光源位置name, CSng(If(MainW_CB_Is裏面表示.IsChecked, 1, 0)))
-        location_光源位置name = OpenTK.Graphics.OpenGL.GL.GetUniformLocation(shaderProg, “IsHighlightOn”)
-        OpenTK.Graphics.OpenGL.GL.Uniform1(location_光源位置name, CSng(If(MainW_CB_IsHighlightOn.IsChecked, 1, 0)))
+        uniformLoc = OpenTK.Graphics.OpenGL.GL.GetUniformLocation(shaderProg, “HighLightColor”)
+        OpenTK.Graphics.OpenGL.GL.Uniform3(uniformLoc, CSng(1), CSng(1), CSng(1))
+        uniformLoc = OpenTK.Graphics.OpenGL.GL.GetUniformLocation(shaderProg, “P_uramen”)
+        OpenTK.Graphics.OpenGL.GL.Uniform1(uniformLoc, CSng(If(MainW_CB_Is裏面表示.IsChecked, 1, 0)))
+        uniformLoc = OpenTK.Graphics.OpenGL.GL.GetUniformLocation(shaderProg, “IsHighlightOn”)
+        OpenTK.Graphics.OpenGL.GL.Uniform1(uniformLoc, CSng(If(MainW_CB_IsHighlightOn.IsChecked, 1, 0)))
         Dim 単色カラー As Single = 1 / 255
         Dim 顔投影のUV修正の有効状態 As Integer = 0
-        location_光源位置name = OpenTK.Graphics.OpenGL.GL.GetUniformLocation(shaderProg, “brushcolor”)
+        uniformLoc = OpenTK.Graphics.OpenGL.GL.GetUniformLocation(shaderProg, “brushcolor”)
         If 顔投影TB.CB_Is単色有効.IsChecked Then
-            OpenTK.Graphics.OpenGL.GL.Uniform3(location_光源位置name, 単色カラー * 顔投影TB.対象背景色.Color.R, 単色カラー * 顔投影TB.対象背景色.Color.G, 単色カラー * 顔投影TB.対象背景色.Color.B)
+            OpenTK.Graphics.OpenGL.GL.Uniform3(uniformLoc, 単色カラー * 顔投影TB.対象背景色.Color.R, 単色カラー * 顔投影TB.対象背景色.Color.G, 単色カラー * 顔投影TB.対象背景色.Color.B)
         Else
             ' -1 in every channel is sent when single colour is off.
-            OpenTK.Graphics.OpenGL.GL.Uniform3(location_光源位置name, -1, -1, -1)
+            OpenTK.Graphics.OpenGL.GL.Uniform3(uniformLoc, -1, -1, -1)
         End If
 
         ' The mode is 0 when off, and 1 when the background texture is enabled and is this
@@ -601,8 +591,8 @@ Partial Public Class GP
         If 顔投影TB.CB_Is背景Tex有効.IsChecked AndAlso 顔投影TB.対象背景texNum = テクスチャー番号 Then 顔投影のUV修正の有効状態 = 1
         If 顔投影TB.CB_Is全多角形.IsChecked Then 顔投影のUV修正の有効状態 = 2
 
-        location_光源位置name = OpenTK.Graphics.OpenGL.GL.GetUniformLocation(shaderProg, “IsUseKaotouei”)
-        OpenTK.Graphics.OpenGL.GL.Uniform1(location_光源位置name, CSng(顔投影のUV修正の有効状態))
+        uniformLoc = OpenTK.Graphics.OpenGL.GL.GetUniformLocation(shaderProg, “IsUseKaotouei”)
+        OpenTK.Graphics.OpenGL.GL.Uniform1(uniformLoc, CSng(顔投影のUV修正の有効状態))
 
         ActiveTexture(テクスチャー番号)
         BindTexture(テクスチャー番号)
@@ -616,15 +606,15 @@ Partial Public Class GP
         OpenTK.Graphics.OpenGL.GL.Uniform1(tex2loc, 顔投影TB.顔画像texNum)
 
 
-        location_光源位置name = OpenTK.Graphics.OpenGL.GL.GetUniformLocation(shaderProg, “pict2d_wh")
-        OpenTK.Graphics.OpenGL.GL.Uniform4(location_光源位置name, CSng(-顔投影TB.顔画像サイズL), CSng(-顔投影TB.顔画像サイズR), CSng(顔投影TB.顔画像サイズB), CSng(顔投影TB.顔画像サイズT))
+        uniformLoc = OpenTK.Graphics.OpenGL.GL.GetUniformLocation(shaderProg, “pict2d_wh")
+        OpenTK.Graphics.OpenGL.GL.Uniform4(uniformLoc, -顔投影TB.顔画像サイズL, -顔投影TB.顔画像サイズR, 顔投影TB.顔画像サイズB, 顔投影TB.顔画像サイズT)
 
-        Dim handleppidp, vbo_p As Integer
+        Dim vao, vbo_p As Integer
 
         ' A new vertex array and buffer are created for every call and deleted after the draw, so
         ' nothing is kept between draws.
-        OpenTK.Graphics.OpenGL.GL.GenVertexArrays(1, handleppidp)
-        OpenTK.Graphics.OpenGL.GL.BindVertexArray(handleppidp)
+        OpenTK.Graphics.OpenGL.GL.GenVertexArrays(1, vao)
+        OpenTK.Graphics.OpenGL.GL.BindVertexArray(vao)
         OpenTK.Graphics.OpenGL.GL.GenBuffers(1, vbo_p)
         OpenTK.Graphics.OpenGL.GL.BindBuffer(BufferTarget.ArrayBuffer, vbo_p)
         OpenTK.Graphics.OpenGL.GL.BufferData(Of Single)(BufferTarget.ArrayBuffer, po.Length * 4, po, BufferUsageHint.StaticDraw)
@@ -649,7 +639,7 @@ Partial Public Class GP
 
         OpenTK.Graphics.OpenGL.GL.DeleteBuffers(1, vbo_p)
 
-        OpenTK.Graphics.OpenGL.GL.DeleteVertexArrays(1, handleppidp)
+        OpenTK.Graphics.OpenGL.GL.DeleteVertexArrays(1, vao)
 
     End Sub
 
