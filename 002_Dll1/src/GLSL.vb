@@ -189,7 +189,7 @@ Public Class GLSL
         Vert_source += "bunkatu2 = bunkatu;" & vbCrLf
         Vert_source += "}" & vbCrLf
 
-        Dim g_source As Object
+        Dim g_source As String
 
         g_source = "#version 400 core" & vbCrLf
 
@@ -274,7 +274,7 @@ Public Class GLSL
         Frag_source += "if (l>circleRadius2 ) FragColor =vec4(0.64,0.55,0.0,0.4);" & vbCrLf
         Frag_source += "}" & vbCrLf
 
-        Dim No As Integer = MakeShader2(Vert_source, Frag_source, tcs_source, tes_source, CStr(g_source), st)
+        Dim No As Integer = MakeShader2(Vert_source, Frag_source, tcs_source, tes_source, g_source, st)
 
         If No <> 0 Then
             GP.shaderProg = No

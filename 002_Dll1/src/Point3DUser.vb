@@ -49,9 +49,7 @@ Public Class Point3DUser
 
     End Sub
     Public Function convertto() As System.Windows.Media.Media3D.Point3D
-        Dim pt As New System.Windows.Media.Media3D.Point3D(x, y, z)
-
-        Return pt
+        Return New System.Windows.Media.Media3D.Point3D(x, y, z)
     End Function
     Public Function normalizeFast() As Point3DUser
         Dim v3a As New Vector3(x, y, z)
@@ -81,11 +79,10 @@ Public Class uprojectLIB
 
         ' Pan is in normalized units, where 1 equals half the viewport. With a width of 800, pan.X
         ' = 0.5 shifts the point 200 pixels. Y is subtracted because of the flip.
-        Dim pout As New System.Windows.Point(po_GL.X + _pan.X * Mat4__Viewport(2) / 2.0, po_GL.Y - _pan.Y * Mat4__Viewport(3) / 2.0)
-        Return pout
+        Return New System.Windows.Point(po_GL.X + _pan.X * Mat4__Viewport(2) / 2.0, po_GL.Y - _pan.Y * Mat4__Viewport(3) / 2.0)
     End Function
 
-    Public Shared Function Is_error(si As Single) As Boolean
+    Public Shared Function Isゼロ近傍(si As Single) As Boolean
 
         If Math.Abs(si) < 10 ^ -7 Then
             Return True
@@ -139,7 +136,7 @@ Public Class uprojectLIB
         Dim out_vec4 As Single() = mult_matrix43a(Mat4__viewProjection, in_vec4)
         ' A w near zero cannot be divided by, so (-1,-1) is returned to mark the point as not
         ' projectable.
-        If Is_error(out_vec4(3)) Then
+        If Isゼロ近傍(out_vec4(3)) Then
             Return New System.Windows.Point(-1, -1)
         End If
 
@@ -155,9 +152,7 @@ Public Class uprojectLIB
 
         ' Flips Y so that the screen origin is at the top.
         winY = Mat4__Viewport(3) - winY
-        Dim po = New System.Windows.Point(winX, winY)
-
-        Return po
+        Return New System.Windows.Point(winX, winY)
 
     End Function
 End Class
@@ -189,8 +184,7 @@ Public Class 円形ハンドルポイント管理_0
         Dim a As Single = BitConverter.ToSingle(c, 0)
         Dim b As Single = BitConverter.ToSingle(c, 4)
         Dim cc As Single = BitConverter.ToSingle(c, 8)
-        Dim vout = New 円形ハンドルポイント管理_0(New Point3DUser(a, b, cc))
-        Return vout
+        Return New 円形ハンドルポイント管理_0(New Point3DUser(a, b, cc))
 
     End Function
 
@@ -222,8 +216,8 @@ Public Class 除外多角形処理Class
         s = s.Trim()
 
         Dim i As Integer
-        For Each s111 As String In s.Split(","c)
-            If Integer.TryParse(s111, i) Then
+        For Each 項目 As String In s.Split(","c)
+            If Integer.TryParse(項目, i) Then
                 a1.Add(i)
             End If
         Next

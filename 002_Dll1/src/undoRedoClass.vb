@@ -568,17 +568,14 @@ Public Class undoRedoClass
         Dim size As Double
         Dim 描画フラグ1 As Boolean
         Dim tourokuMagnif As Single
-        Dim 登録テクスチャーpos As Integer
         Dim temparr2 As New List(Of Byte)
         Dim tourokunamae As String
-        登録テクスチャーpos = 0
 
         登録テクスチャー_カバー.Clear()
         登録テクスチャー_カバー非表示要素.Clear()
         While position < savedata.Length - 1
             テクスチャー番号 = savedata(position) - 32 + 1
             position = position + 1
-            Dim p1 As Tuple(Of Integer, String, Boolean, Single)
             temparr2.Clear()
             While savedata(position) <> 0
                 temparr2.Add(savedata(position))
@@ -612,10 +609,7 @@ Public Class undoRedoClass
 
             End Try
 
-            p1 = Tuple.Create(テクスチャー番号, tourokunamae, 描画フラグ1, tourokuMagnif)
-            登録テクスチャー_カバー.Add(p1)
-
-            登録テクスチャーpos = 登録テクスチャーpos + 1
+            登録テクスチャー_カバー.Add(Tuple.Create(テクスチャー番号, tourokunamae, 描画フラグ1, tourokuMagnif))
         End While
 
     End Sub
@@ -626,7 +620,7 @@ Public Class undoRedoClass
         'テクスチャー番号32～と画像ファイル名、描画フラグ、倍率、0終端で1セット
 
         Dim テクスチャー番号 As Integer
-        Dim p1 As Boolean
+        Dim 描画フラグ As Boolean
         Dim magnif As Single
         Dim 登録テクスチャーw, 登録テクスチャーh As Integer
         Dim resizerate As Single
@@ -637,7 +631,7 @@ Public Class undoRedoClass
             ' zero-width images and any exception skip the entry.
             If テクスチャー番号 < 1 Then Continue For
             If テクスチャー番号 > OpenGL_最大テクスチャー数 - 1 Then Continue For
-            p1 = p.Item3
+            描画フラグ = p.Item3
             magnif = p.Item4
             Try
                 If Not IO.File.Exists(p.Item2) Then Continue For
@@ -663,8 +657,8 @@ Public Class undoRedoClass
                 result.AddRange(文字列からbyte配列に(p.Item2))
                 ' The name ends with a zero byte, which the reader uses to find its end.
                 result.Add(0)
-                result.Add(CByte(p1))
-                result.AddRange(BitConverter.GetBytes(CSng(magnif)))
+                result.Add(CByte(描画フラグ))
+                result.AddRange(BitConverter.GetBytes(magnif))
                 result.AddRange(BitConverter.GetBytes(CDbl(arr1.Length)))
                 result.AddRange(arr1)
             Catch ex As Exception
@@ -685,8 +679,7 @@ Public Class undoRedoClass
     End Function
     Public Shared Function ImageToByteArray(img As Bitmap) As Byte()
         Dim imgConverter As New System.Drawing.ImageConverter
-        Dim byteArray As Byte() = DirectCast(imgConverter.ConvertTo(img, GetType(Byte())), Byte())
-        Return byteArray
+        Return DirectCast(imgConverter.ConvertTo(img, GetType(Byte())), Byte())
     End Function
 
 End Class

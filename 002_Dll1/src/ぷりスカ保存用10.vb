@@ -84,9 +84,7 @@ Public Class myStopWatch
         ' Example: checks at 100 and 300 ticks give 2 and then 8.
         s = sw1.ElapsedTicks / 50
         累計 += s
-        Dim s2 As String
-        s2 = st & "  " & 累計 & "　50T  " & sw1.ElapsedMilliseconds & "mS"
-        サーマリー.Add(s2)
+        サーマリー.Add(st & "  " & 累計 & "　50T  " & sw1.ElapsedMilliseconds & "mS")
     End Sub
 
     Public Shared Sub Dispサーマリー(ByVal s As String)

@@ -75,9 +75,9 @@ Public Class 円形ハンドルポイント管理
 
             Dim v3移動 = New OpenTK.Vector3(v3全体移動.X * n影響度, v3全体移動.Y * n影響度, v3全体移動.Z * n影響度)
 
-            Dim po3く = New Point3DUser(Po3キャッシュhp移動前.x + v3移動.X, Po3キャッシュhp移動前.y + v3移動.Y, Po3キャッシュhp移動前.z + v3移動.Z)
+            Dim po3新座標 = New Point3DUser(Po3キャッシュhp移動前.x + v3移動.X, Po3キャッシュhp移動前.y + v3移動.Y, Po3キャッシュhp移動前.z + v3移動.Z)
 
-            GP.ハンドルポイント(HP).point_3D = po3く
+            GP.ハンドルポイント(HP).point_3D = po3新座標
         Next
 
     End Sub
@@ -190,9 +190,6 @@ Public Class 円形ハンドルポイント管理
 
         Dim PointCL As New List(Of Point3DUser)
 
-        Dim ldx As New List(Of Double)
-        Dim ldy As New List(Of Double)
-        Dim ldz As New List(Of Double)
         Dim lv3hermite As New List(Of OpenTK.Vector3)
 
         Dim po3中心点 As Point3DUser = get円形HP中心()
@@ -258,7 +255,6 @@ Public Class 円形ハンドルポイント管理
             Dim nz As Single = po3中心点.z + v3_1.Z
 
             Dim v3hermite0 = New OpenTK.Vector3(nx - po0.x, ny - po0.y, nz - po0.z)
-            Dim dlength As Single = GP.getlength3D(po0, po1)
             v3hermite0.NormalizeFast()
 
             lv3hermite.Add(v3hermite0)
@@ -301,31 +297,31 @@ Public Class 円形ハンドルポイント管理
             End If
         End If
 
-        Dim ljk As New List(Of Point3DUser)
-        ljk.Clear()
+        Dim 影響線点 As New List(Of Point3DUser)
+        影響線点.Clear()
 
         If 移動影響線.Count > 0 Then
 
             ' Entries are start/end pairs, so the count must be even.
             For li = 0 To 移動影響線.Count - 1 Step 2
-                ljk.Add(移動影響線(li))
-                ljk.Add(移動影響線(li + 1))
+                影響線点.Add(移動影響線(li))
+                影響線点.Add(移動影響線(li + 1))
             Next
 
-            GP.drawLine3D_col4(ljk, False, 0, False, 設定０.円形HP連結線色, 2, 設定０.getブロックto不透明度(設定０.ブロックctrl_不透明度5分割値), False)
+            GP.drawLine3D_col4(影響線点, False, 0, False, 設定０.円形HP連結線色, 2, 設定０.getブロックto不透明度(設定０.ブロックctrl_不透明度5分割値), False)
 
             ' When the front-back slider has changed, the lines are cleared after drawing and show
             ' for one frame only.
             If GP.円形HPTB IsNot Nothing Then If GP.円形HPTB.HP前後移動状態 > 0 Then 移動影響線.Clear()
         End If
 
-        ljk.Clear()
+        影響線点.Clear()
         For li = 0 To 移動影響線2.Count - 1 Step 2
-            ljk.Add(移動影響線2(li))
-            ljk.Add(移動影響線2(li + 1))
+            影響線点.Add(移動影響線2(li))
+            影響線点.Add(移動影響線2(li + 1))
         Next
 
-        GP.drawLine3D_col4(ljk, False, 0, False, System.Windows.Media.Brushes.Blue, 1, 0.3, False)
+        GP.drawLine3D_col4(影響線点, False, 0, False, System.Windows.Media.Brushes.Blue, 1, 0.3, False)
 
         If GP.円形HPTB IsNot Nothing Then If GP.円形HPTB.HP前後移動状態 > 0 Then 移動影響線.Clear()
 
@@ -347,19 +343,12 @@ Public Class 円形ハンドルポイント管理
         GP.円形HPTB.円形HP中心 = get円形HP中心()
         po3中心 = GP.円形HPTB.円形HP中心
 
-        Dim v3 As New OpenTK.Vector3(po3click.x - po3中心.x, po3click.y - po3中心.y, po3click.z - po3中心.z)
-
-        '円形展開上でのclick点の座標
-        Dim po3enkeiClick = New Point3DUser(po3中心.x + v3.X, po3中心.y + v3.Y, po3中心.z + v3.Z)
-
-        po3enkeiClick = po3click
-
         ' The projection matrices must be set before _2D投影 is called.
         uprojectLIB.Mat4__viewProjection = GP.Mat4_viewProjection
         uprojectLIB.Mat4__Viewport = GP.Mat4_Viewport
 
         Dim poO As System.Windows.Point = uprojectLIB._2D投影(po3中心, GP.pan)
-        Dim pO1 As System.Windows.Point = uprojectLIB._2D投影(po3enkeiClick, GP.pan)
+        Dim pO1 As System.Windows.Point = uprojectLIB._2D投影(po3click, GP.pan)
 
         ' Pixel-based range. Example: centre and click 50 px apart give ±200/50 = ±4.
         Dim n1pixel生成D = Math.Abs(1 / GP.getlength2D(poO, pO1))
@@ -373,14 +362,14 @@ Public Class 円形ハンドルポイント管理
         Dim maxlen As Single = Single.MinValue
         Dim i = 0
 
-        Dim CB線の距離 = CSng(GP.円形HPTB.sli_選択線の距離.Value)
+        Dim 選択線の距離 = CSng(GP.円形HPTB.sli_選択線の距離.Value)
 
         For Each po In GP.ハンドルポイント
 
             If po.IsLocked > 0 Then
             Else
                 lenD = GP.getlength3D(po3click, po.point_3D)
-                If lenD > CB線の距離 Then
+                If lenD > 選択線の距離 Then
                     ' The counter also advances for skipped and locked points, so stored indexes
                     ' stay positions in GP.ハンドルポイント.
                     i += 1
@@ -454,14 +443,12 @@ Public Class 円形ハンドルポイント管理
         If i < ハンドル分割数min Then i = ハンドル分割数min
         If i > ハンドル分割数max Then i = ハンドル分割数max
 
-        Dim c = i
-
         最後にポイントした点 = -1
 
         最大値最小値格納()
 
         'dt+1分割数
-        Dim dt As Single = (2 * Math.PI) / c
+        Dim dt As Single = (2 * Math.PI) / i
         円形ハンドルポイント情報List.Clear()
         Dim x As Single
         Dim y As Single
@@ -477,7 +464,7 @@ Public Class 円形ハンドルポイント管理
         Next
 
         ' Fewer handles leave wider gaps, so the tangent scale is larger.
-        Select Case c
+        Select Case i
             Case 3
                 円広がり具合 = 4.8
             Case 4
@@ -505,13 +492,13 @@ Public Class 円形ハンドルポイント管理
 
         ' Padding uses the larger of height span and radius. Example: y 0..10, R 4 gives sli_y
         ' −20..30 and a distance range of 0..50.
-        Dim sing As Single = Math.Abs(ハンドルymax - ハンドルymin)
+        Dim 余白基準 As Single = Math.Abs(ハンドルymax - ハンドルymin)
 
-        If ハンドルR > sing Then sing = ハンドルR
+        If ハンドルR > 余白基準 Then 余白基準 = ハンドルR
 
         GP.円形HPTB.Disable_control_Change = True
-        GP.円形HPTB.sli_y.Minimum = ハンドルymin - sing * 2
-        GP.円形HPTB.sli_y.Maximum = ハンドルymax + sing * 2
+        GP.円形HPTB.sli_y.Minimum = ハンドルymin - 余白基準 * 2
+        GP.円形HPTB.sli_y.Maximum = ハンドルymax + 余白基準 * 2
         GP.円形HPTB.sli_選択線の距離.Minimum = 0
         GP.円形HPTB.sli_選択線の距離.Maximum = Math.Abs(GP.円形HPTB.sli_y.Maximum - GP.円形HPTB.sli_y.Minimum)
         GP.円形HPTB.sli_k.Value = 0
@@ -528,9 +515,8 @@ Public Class 円形ハンドルポイント管理
 
     End Sub
     Public Shared Sub 最大値最小値格納()
-        Dim ly As Single
-        Dim lymax As Single = Single.MaxValue
-        Dim lymin As Single = Single.MinValue
+        Dim ly最小 As Single = Single.MaxValue
+        Dim ly最大 As Single = Single.MinValue
         Dim lrmax As Single = Single.MinValue
         Dim lr As Single
 
@@ -538,20 +524,18 @@ Public Class 円形ハンドルポイント管理
         ' ignored.
         If GP.ハンドルポイント.Count < 1 Then
             lr = 2
-            lymin = 2
-            lymax = 0
+            ly最大 = 2
+            ly最小 = 0
         ElseIf GP.ハンドルポイント.Count = 1 Then
             lr = 5
-            lymin = 2
-            lymax = 0.5
+            ly最大 = 2
+            ly最小 = 0.5
         Else
 
             For Each HP In GP.ハンドルポイント
 
-                ' The names are reversed here: lymin collects the largest y and lymax the
-                ' smallest, and the assignments below swap them back.
-                If HP.point_3D.y > lymin Then lymin = HP.point_3D.y
-                If HP.point_3D.y < lymax Then lymax = HP.point_3D.y
+                If HP.point_3D.y > ly最大 Then ly最大 = HP.point_3D.y
+                If HP.point_3D.y < ly最小 Then ly最小 = HP.point_3D.y
 
                 lr = Math.Sqrt(HP.point_3D.x ^ 2 + HP.point_3D.z ^ 2)
                 If lr > lrmax Then lrmax = lr
@@ -563,8 +547,8 @@ Public Class 円形ハンドルポイント管理
         ハンドルR = lr
         ハンドル仮想R = lr
 
-        ハンドルymax = lymin
-        ハンドルymin = lymax
+        ハンドルymax = ly最大
+        ハンドルymin = ly最小
 
     End Sub
 

@@ -7,7 +7,7 @@ Imports OpenTK.Graphics.OpenGL
 ''' depth buffer back. サーマリー collects the measured heights of every pass.
 ''' </summary>
 Public Class 曲線Tess動作テストClass
-    Private Shared Property me_Mat4_Viewport As System.Windows.Point                'glcSize
+    Private Shared Property me_glcSize As System.Windows.Point                'glcSize
     Public Shared Property サーマリー As String = ""
     Public Shared Property Is曲線Tess動作テスト実施済 As Boolean = False
 
@@ -21,7 +21,7 @@ Public Class 曲線Tess動作テストClass
         If Is曲線Tess動作テスト実施済 = True Then Return -2  'すでに実施済み
         If glcSize.X < 100 OrElse glcSize.Y < 40 Then Return -1  'glcSize異常
 
-        me_Mat4_Viewport = glcSize
+        me_glcSize = glcSize
 
         GP.shader_init_Tess曲線(GP.shaderProg_Tess曲線)
         GL.UseProgram(GP.shaderProg_Tess曲線)
@@ -87,10 +87,10 @@ Public Class 曲線Tess動作テストClass
         ' Any depth below this counts as drawn, so the cleared depth must stay at or above 0.9999.
         Dim EPS As Single = 0.9999
         Dim pixel As Single
-        Dim HH As Integer = me_Mat4_Viewport.X / 2
+        Dim 中央列x As Integer = me_glcSize.X / 2
         GL.Clear(ClearBufferMask.ColorBufferBit Or ClearBufferMask.DepthBufferBit)
-        For y As Integer = 0 To me_Mat4_Viewport.Y
-            GL.ReadPixels(HH, y, 1, 1, PixelFormat.DepthComponent, PixelType.Float, pixel)
+        For y As Integer = 0 To me_glcSize.Y
+            GL.ReadPixels(中央列x, y, 1, 1, PixelFormat.DepthComponent, PixelType.Float, pixel)
             If pixel < EPS Then
                 Return -1
             End If
@@ -101,7 +101,7 @@ Public Class 曲線Tess動作テストClass
         ' IsTest copies the whole depth buffer into a bitmap, white for drawn pixels and pink
         ' otherwise. It makes one ReadPixels call per pixel.
         If IsTest = True Then
-            Dim myBitmap As New System.Drawing.Bitmap(CInt(me_Mat4_Viewport.X), CInt(me_Mat4_Viewport.Y))
+            Dim myBitmap As New System.Drawing.Bitmap(CInt(me_glcSize.X), CInt(me_glcSize.Y))
             For y As Integer = 0 To myBitmap.Height - 1
                 For x As Integer = 0 To myBitmap.Width - 1
                     GL.ReadPixels(x, y, 1, 1, PixelFormat.DepthComponent, PixelType.Float, pixel)
@@ -116,11 +116,11 @@ Public Class 曲線Tess動作テストClass
             Next
             myBitmap.Dispose()
         End If
-        For y As Integer = 0 To me_Mat4_Viewport.Y
-            GL.ReadPixels(HH, y, 1, 1, PixelFormat.DepthComponent, PixelType.Float, pixel)
+        For y As Integer = 0 To me_glcSize.Y
+            GL.ReadPixels(中央列x, y, 1, 1, PixelFormat.DepthComponent, PixelType.Float, pixel)
             If pixel < EPS Then
                 ' Example: a first hit at y=120 in a viewport 400 high returns 0.3.
-                Return CSng(y / me_Mat4_Viewport.Y)
+                Return CSng(y / me_glcSize.Y)
             End If
         Next
         Return -2
@@ -137,17 +137,16 @@ Public Class 曲線Tess動作テストClass
         pp3.Add(頂点座標) : pp3.Add(0) : pp3.Add(0) : pp3.Add(0.0F) : pp3.Add(0.0F)
         pp3.Add(0) : pp3.Add(1) : pp3.Add(0)
         pp3.Add(0) : pp3.Add(0) : pp3.Add(0) : pp3.Add(0) : pp3.Add(0)
-        Dim p3 As Single() = pp3.ToArray
-        drawLineTessa(p3, TessTCS_p1)
+        drawLineTessa(pp3.ToArray, TessTCS_p1)
     End Sub
     Public Shared Sub drawLineTessa(ByRef po1 As Single(), TessTCS_p1 As Integer)
         GL.Uniform1(GL.GetUniformLocation(GP.shaderProg, "TessTCS_p1"), CSng(TessTCS_p1))
         '-- 修正 2023/1/17 START
-        Dim 頂点数 As Integer = po1.Length
-        Dim v1 As Integer = CInt(頂点数 / 3)
+        Dim 要素数 As Integer = po1.Length
+        Dim 頂点数 As Integer
         ' Each 3-vertex patch takes 21 floats, so 21 floats give 3 vertices. This must agree with
         ' PatchVertices = 3 and the 7-float stride below.
-        v1 = CInt(頂点数 / 21 * 3)
+        頂点数 = CInt(要素数 / 21 * 3)
         '-- 修正 2023/1/17 END
         Dim VertexArrayObject As Integer
         GL.GenVertexArrays(1, VertexArrayObject)
@@ -161,7 +160,7 @@ Public Class 曲線Tess動作テストClass
         GL.VertexAttribPointer(GP.AttribLocation_color, 4, VertexAttribPointerType.Float, False, 7 * 4, 3 * 4)
         GL.EnableVertexAttribArray(GP.AttribLocation_color)
         GL.LineWidth(2.0F)
-        GL.DrawArrays(PrimitiveType.Patches, 0, v1)
+        GL.DrawArrays(PrimitiveType.Patches, 0, 頂点数)
         GL.DeleteBuffers(1, VertexBufferObject)
         GL.DeleteVertexArrays(1, VertexArrayObject)
     End Sub

@@ -29,11 +29,10 @@ Public Class 組み合わせテストClass
             頂点小 = i2
             頂点大 = i1
         End If
-        Dim 線種類 As Lips型表現Class = Lips形表現list.Find(Function(ByVal c As Lips型表現Class) c.頂点(0) = 頂点小 AndAlso c.頂点(1) = 頂点大)
-        If 線種類 IsNot Nothing Then Return 線種類.直線に近い辺
+        Dim Lips型面 As Lips型表現Class = Lips形表現list.Find(Function(ByVal c As Lips型表現Class) c.頂点(0) = 頂点小 AndAlso c.頂点(1) = 頂点大)
+        If Lips型面 IsNot Nothing Then Return Lips型面.直線に近い辺
 
-        Dim 線番号 As Integer = GP.線2D_arr.FindIndex(Function(ByVal c As 線2D_class) c.起点Index = 頂点小 AndAlso c.終点Index = 頂点大)
-        Return 線番号
+        Return GP.線2D_arr.FindIndex(Function(ByVal c As 線2D_class) c.起点Index = 頂点小 AndAlso c.終点Index = 頂点大)
     End Function
     ''' <summary>
     ''' Same lookup through the adjacency lists, which hold each line at both ends, so line
@@ -49,8 +48,8 @@ Public Class 組み合わせテストClass
             頂点小 = i2
             頂点大 = i1
         End If
-        Dim 線種類 As Lips型表現Class = Lips形表現list.Find(Function(ByVal c As Lips型表現Class) c.頂点(0) = 頂点小 AndAlso c.頂点(1) = 頂点大)
-        If 線種類 IsNot Nothing Then Return 線種類.直線に近い辺
+        Dim Lips型面 As Lips型表現Class = Lips形表現list.Find(Function(ByVal c As Lips型表現Class) c.頂点(0) = 頂点小 AndAlso c.頂点(1) = 頂点大)
+        If Lips型面 IsNot Nothing Then Return Lips型面.直線に近い辺
 
         Dim c_線番号 As Tuple(Of Integer, Integer)
         c_線番号 = 線接続情報0(頂点小).Find(Function(ByVal c As Tuple(Of Integer, Integer)) c.Item1 = 頂点大)
@@ -72,8 +71,7 @@ Public Class 組み合わせテストClass
     Public Shared Sub 三角形四角形抽出(mode As Integer)
 
         If mode = 1 Then
-            Dim tmp1() As Integer = Nothing
-            三角形四角形抽出0_状態保存(tmp1)
+            三角形四角形抽出0_状態保存(Nothing)
         Else
             三角形四角形抽出0()
         End If
@@ -86,14 +84,12 @@ Public Class 組み合わせテストClass
     ''' texture settings are copied back onto faces whose sorted-point key matches.
     ''' </summary>
     Public Shared Sub 三角形四角形抽出0_状態保存(ByRef cs1() As Integer)
-        Dim b_diff_flg As Boolean
+        Dim Is一致 As Boolean
         Dim tmp3 As String
         Dim tmp2 As String
-        Dim tmp1si As Integer
+        Dim 一致idx As Integer
         Dim tmpFG As Boolean = False
         If cs1 IsNot Nothing Then tmpFG = True
-        Dim no_diff_ss0 As List(Of String) = GP.除外多角形hash
-        Dim 線上物 As List(Of 線2D_class) = GP.線2D_arr
         If tmpFG Then
             Dim 多角形表現0tmp As 多角形表現Class
             Dim tmpia() As Integer
@@ -184,8 +180,8 @@ Public Class 組み合わせテストClass
         ' length and order.
         For Each ss1 In 多角形テクスチャー保存情報2s
 
-            b_diff_flg = False
-            tmp1si = 0
+            Is一致 = False
+            一致idx = 0
             For Each just In Lips形表現list
                 ' Only the first three points are compared (start, end and control point), and the
                 ' first match wins.
@@ -194,15 +190,15 @@ Public Class 組み合わせテストClass
                 diffss = 多角形表裏反転Class.頂点配列toString(tmpia3)
 
                 If ss1 = diffss Then
-                    b_diff_flg = True
+                    Is一致 = True
                     Exit For
                 Else
-                    tmp1si = tmp1si + 1
+                    一致idx = 一致idx + 1
                 End If
             Next
-            If b_diff_flg Then
-                Lips形表現list(tmp1si).テクスチャー関連属性コピー(多角形テクスチャー保存情報2(ss))
-                Lips形表現list(tmp1si).直線に近い辺設定()
+            If Is一致 Then
+                Lips形表現list(一致idx).テクスチャー関連属性コピー(多角形テクスチャー保存情報2(ss))
+                Lips形表現list(一致idx).直線に近い辺設定()
             End If
             ss = ss + 1
         Next
@@ -248,24 +244,24 @@ Public Class 組み合わせテストClass
         多角形HashList.Clear()
         多角形表現list.Clear()
 
-        ' mode_kaku is the lowest point of the faces found from it, and only neighbours above it
+        ' n0 is the lowest point of the faces found from it, and only neighbours above it
         ' start a face, so the last point never starts one.
-        For mode_kaku As Integer = 0 To GP.ハンドルポイント.Count - 2
+        For n0 As Integer = 0 To GP.ハンドルポイント.Count - 2
 
             Dim reg_kaku As New List(Of Integer)
 
-            For Each lc1 As Tuple(Of Integer, Integer) In 線接続情報00(mode_kaku)
-                If lc1.Item1 > mode_kaku Then reg_kaku.Add(lc1.Item1)
+            For Each lc1 As Tuple(Of Integer, Integer) In 線接続情報00(n0)
+                If lc1.Item1 > n0 Then reg_kaku.Add(lc1.Item1)
             Next
 
             For Each n1 In reg_kaku
                 Dim reg_kaku2 As New List(Of Integer)
                 For Each lc2 As Tuple(Of Integer, Integer) In 線接続情報00(n1)
-                    If lc2.Item1 <> mode_kaku Then
-                        ' n2 must not be joined to mode_kaku, so a quadrilateral with a drawn
+                    If lc2.Item1 <> n0 Then
+                        ' n2 must not be joined to n0, so a quadrilateral with a drawn
                         ' diagonal is not listed here; its two triangles are found by the triangle
                         ' search below.
-                        If 線接続情報00(lc2.Item1).Exists(Function(ByVal c As Tuple(Of Integer, Integer)) c.Item1 = mode_kaku) = False Then
+                        If 線接続情報00(lc2.Item1).Exists(Function(ByVal c As Tuple(Of Integer, Integer)) c.Item1 = n0) = False Then
                             reg_kaku2.Add(lc2.Item1)
                         End If
                     End If
@@ -277,7 +273,7 @@ Public Class 組み合わせテストClass
 
                     For Each lc3 As Tuple(Of Integer, Integer) In 線接続情報00(n2)
                         If lc3.Item1 <> n1 AndAlso lc3.Item1 <> n2 Then
-                            If 線接続情報00(lc3.Item1).Exists(Function(ByVal c As Tuple(Of Integer, Integer)) c.Item1 = mode_kaku) Then
+                            If 線接続情報00(lc3.Item1).Exists(Function(ByVal c As Tuple(Of Integer, Integer)) c.Item1 = n0) Then
                                 reg_kaku3.Add(lc3.Item1)
                             End If
                         End If
@@ -287,7 +283,7 @@ Public Class 組み合わせテストClass
                     ' other start points, so the HashSet check is what keeps repeats out of
                     ' 多角形表現list.
                     For Each n3 In reg_kaku3
-                        要素 = New 多角形要素001(mode_kaku, n1, n2, n3)
+                        要素 = New 多角形要素001(n0, n1, n2, n3)
                         If 多角形HashList.Contains(要素) = False Then
                             多角形表現list.Add(多角形表現list作成(要素, 線接続情報00))
                         End If
@@ -300,15 +296,15 @@ Public Class 組み合わせテストClass
 
                 For Each lc1 As Tuple(Of Integer, Integer) In 線接続情報00(n1)
                     If lc1.Item1 > n1 Then
-                        ' Requiring lc1.Item1 > n1 > mode_kaku means each triangle is found once,
+                        ' Requiring lc1.Item1 > n1 > n0 means each triangle is found once,
                         ' from its lowest point, with its points in ascending order.
-                        If 線接続情報00(lc1.Item1).Exists(Function(ByVal c As Tuple(Of Integer, Integer)) c.Item1 = mode_kaku) = True Then
+                        If 線接続情報00(lc1.Item1).Exists(Function(ByVal c As Tuple(Of Integer, Integer)) c.Item1 = n0) = True Then
                             reg_kaku7.Add(lc1.Item1)
                         End If
                     End If
                 Next
                 For Each n2 In reg_kaku7
-                    要素 = New 多角形要素001(mode_kaku, n1, n2)
+                    要素 = New 多角形要素001(n0, n1, n2)
                     If 多角形HashList.Contains(要素) = False Then
                         多角形表現list.Add(多角形表現list作成(要素, 線接続情報00))
                     End If
@@ -448,17 +444,15 @@ Public Class 組み合わせテストClass
 
                     ' Any nonzero status counts as True here, so every positive value reverses the
                     ' face; 0 leaves it as it is.
-                    If b_hantenn_status Then GoTo a224
+                    If b_hantenn_status Then GoTo 逆周り
 
                     If b_hantenn_status = 0 Then '以降の処理はスキップ
-                        GoTo a231
+                        GoTo 逆周り後
                     End If
-a224:
-                    Dim t1 As 多角形基本Class = 多角形情報統合(idx)
-                    t1.逆周り処理()
-                    多角形情報統合(idx) = t1
+逆周り:
+                    多角形情報統合(idx).逆周り処理()
                 End If
-a231:
+逆周り後:
 
                 多角形情報統合(idx).FG1 = 1
                 多角形隣接探索_再帰処理(多角形情報統合, idx, 面接続情報)
@@ -521,10 +515,10 @@ a231:
         ' Edge indices past the end of GP.線2D_arr are skipped; any Bézier edge makes the face not
         ' all straight.
         Dim flg As Boolean = True
-        For mode As Integer = 0 To kaku - 1
-            If GP.線2D_arr.Count - 1 < ret.辺(mode) Then Continue For
+        For i As Integer = 0 To kaku - 1
+            If GP.線2D_arr.Count - 1 < ret.辺(i) Then Continue For
 
-            If GP.線2D_arr(ret.辺(mode)).type1 = 線2DType1.ベジエ Then
+            If GP.線2D_arr(ret.辺(i)).type1 = 線2DType1.ベジエ Then
                 flg = False : Exit For
             End If
 
@@ -542,7 +536,7 @@ a231:
         Dim s2 As Integer
 
         indexListList = New List(Of List(Of Integer))
-        For commented_item As Integer = 0 To GP.線2D_arr.Count - 1
+        For i As Integer = 0 To GP.線2D_arr.Count - 1
             indexListList.Add(New List(Of Integer))
         Next
 
@@ -611,10 +605,10 @@ a231:
             v1.z = v1.z + c_重心.z
         Next
 
-        Dim v3 As Integer
-        v3 = 多角形表現list1.Count
+        Dim 面数 As Integer
+        面数 = 多角形表現list1.Count
 
-        v1 = New Point3DUser(v1.x / v3, v1.y / v3, v1.z / v3)
+        v1 = New Point3DUser(v1.x / 面数, v1.y / 面数, v1.z / 面数)
 
         Dim x_point As Point3DUser
         Dim ll As OpenTK.Vector3
@@ -669,12 +663,12 @@ a231:
     ''' </summary>
     Public Shared Function get三角形法線2(ByVal a1() As Integer) As Vector3
 
-        Dim p2 As Point3DUser = GP.ハンドルポイント(a1(0)).point_3D
-        Dim p3 As Point3DUser = GP.ハンドルポイント(a1(1)).point_3D
-        Dim p4 As Point3DUser = GP.ハンドルポイント(a1(2)).point_3D
+        Dim p1 As Point3DUser = GP.ハンドルポイント(a1(0)).point_3D
+        Dim p2 As Point3DUser = GP.ハンドルポイント(a1(1)).point_3D
+        Dim p3 As Point3DUser = GP.ハンドルポイント(a1(2)).point_3D
 
-        Dim vs01 As Vector3 = New Vector3(p4.x - p2.x, p4.y - p2.y, p4.z - p2.z)
-        Dim vs02 As Vector3 = New Vector3(p3.x - p2.x, p3.y - p2.y, p3.z - p2.z)
+        Dim vs01 As Vector3 = New Vector3(p3.x - p1.x, p3.y - p1.y, p3.z - p1.z)
+        Dim vs02 As Vector3 = New Vector3(p2.x - p1.x, p2.y - p1.y, p2.z - p1.z)
 
         Dim vs03 As Vector3 = Vector3.Cross(vs01, vs02)
 
@@ -793,9 +787,7 @@ a231:
                         ' The "i,j" key stops the same pair from being added again when its second
                         ' line is visited.
                         Dim s1 As String = index1.ToString + "," + index2.ToString
-                        Dim fg1 As Boolean
-                        fg1 = tmpL3.Contains(s1)
-                        If fg1 = False Then tmpL3.Add(s1)
+                        If tmpL3.Contains(s1) = False Then tmpL3.Add(s1)
                     End If
                 Case Else
                     ' As a side effect, non-Bézier lines have their control index reset to -1.
