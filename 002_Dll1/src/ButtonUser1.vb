@@ -36,7 +36,7 @@ Public Class ButtonUser1
     Public Sub New()
     End Sub
 
-    Public Sub New(ByRef ボタンファイル名 As String, ByRef ボタン名 As String, ByRef r1 As RoutedEventHandler)
+    Public Sub New(ByRef ボタンファイル名 As String, ByRef ボタン名 As String, ByRef clickHandler As RoutedEventHandler)
 
         With DropShadowEffect_user11
             .BlurRadius = 4
@@ -70,7 +70,7 @@ Public Class ButtonUser1
 
         Content = (SP)
 
-        AddHandler Click, r1
+        AddHandler Click, clickHandler
 
         AddHandler MouseEnter, AddressOf Me_MouseEnter
         AddHandler MouseLeave, AddressOf Me_MouseLeave

@@ -162,7 +162,7 @@ Public Class Lips型表現Class
         Dim counter As Integer
 
         Dim s1 As String
-        Dim s2, s3 As String
+        Dim s2 As String
         counter = 0
         s1 = "Lips形"
         s2 = ""

@@ -8,9 +8,6 @@ Imports System.Windows.Forms.Integration
 Public Class ListBox_Custom
 
 #Enable Warning BC42105 ' 関数が値をすべての制御パスで返すわけではない ため、 関数の結果値は使用できない可能性があります
-#Enable Warning BC42105 ' 関数が値をすべての制御パスで返すわけではない ため、 関数の結果値は使用できない可能性があります
-#Enable Warning BC42105 ' 関数が値をすべての制御パスで返すわけではない ため、 関数の結果値は使用できない可能性があります
-#Enable Warning BC42105 ' 関数が値をすべての制御パスで返すわけではない ため、 関数の結果値は使用できない可能性があります
     Public Shared Property MenuArr
     Private Shared Property Const_height As Integer = 18
     Private Shared Property ListBoxItem識別名 As String = "ListBoxPicture"
@@ -39,7 +36,7 @@ Public Class ListBox_Custom
         Dim y As Integer
         Dim x As Integer
         Dim wfh As WindowsFormsHost
-        Dim lastetwhheight = 0
+        Dim itemOffsetY = 0
         For i = 0 To MenuArr.Length - 1
             wfh = New WindowsFormsHost
             wfh.HorizontalAlignment = System.Windows.HorizontalAlignment.Left
@@ -81,8 +78,7 @@ Public Class ListBox_Custom
             wfh.Visibility = Windows.Visibility.Visible
 
 
-            Dim th As New System.Windows.Thickness
-            th = wfh.Margin
+            Dim th As System.Windows.Thickness = wfh.Margin
             x = マウスポインター.X
             If x > Mat4_Viewport(2) Then x = Mat4_Viewport(2) - 30
             If x < 10 Then x = 30
@@ -93,8 +89,8 @@ Public Class ListBox_Custom
             th.Left = MainW_glHost.Margin.Left + x
             ' Items stack Const_height + 1 = 19 pixels apart, so the third item sits 38 below the
             ' first.
-            th.Top = MainW_glHost.Margin.Top + y + lastetwhheight
-            lastetwhheight += Const_height + 1
+            th.Top = MainW_glHost.Margin.Top + y + itemOffsetY
+            itemOffsetY += Const_height + 1
 
             wfh.Margin = th
         Next
@@ -150,8 +146,7 @@ Public Class ListBox_Custom
     ''' </summary>
     Private Shared Sub ListBox_Custom_Click(sender As Object, e As EventArgs)
         Dim _PictureBox As PictureBox = sender
-        Dim key As Integer = -1
-        key = GetFormsHostNum(_PictureBox)
+        Dim key As Integer = GetFormsHostNum(_PictureBox)
         delete()
         Dim _MyDelegate As MyDelegate = MenuArr(key).Item2
         If _MyDelegate Is Nothing Then Exit Sub

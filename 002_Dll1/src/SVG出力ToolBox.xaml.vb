@@ -145,25 +145,24 @@ Public Class SVG出力ToolBox
 
     End Sub
     Private Sub thisToolBox_LocationChanged(ByVal sender As Object, ByVal e As EventArgs) Handles Me.LocationChanged
-        If TryCast(Me, Window) Is Nothing Then Exit Sub
         ToolBox移動制限(Me)
     End Sub
 
     Private Sub BT_SVG作成_Click(sender As Object, e As RoutedEventArgs) Handles BT_SVG作成.Click
 
 
-        Dim Openfiledialog1 As New Microsoft.Win32.SaveFileDialog
+        Dim saveFileDialog1 As New Microsoft.Win32.SaveFileDialog
 
-        With Openfiledialog1
+        With saveFileDialog1
             .OverwritePrompt = True '上書き保存するとき警告メッセージを表示する
             .Title = "ＳＶＧベクター画像ファイルのセーブ"
             .Filter = "SVGファイル (*.svg)|*.svg"
         End With
 
-        Openfiledialog1.ShowDialog()
+        saveFileDialog1.ShowDialog()
 
 
-        Dim fs As String = Openfiledialog1.FileName
+        Dim fs As String = saveFileDialog1.FileName
 
         ' A cancelled dialog leaves FileName empty.
         If fs = "" Then Exit Sub
@@ -176,11 +175,11 @@ Public Class SVG出力ToolBox
         SVG_save(fs)
 
         If (CB_IsPreView.IsChecked) Then
-            Dim p1 As System.Diagnostics.Process = System.Diagnostics.Process.Start(fs)
+            System.Diagnostics.Process.Start(fs)
         End If
 
     End Sub
-    Private Sub BT_SVG作成_Copy_Click(sender As Object, e As RoutedEventArgs) Handles BT_preview.Click
+    Private Sub BT_preview_Click(sender As Object, e As RoutedEventArgs) Handles BT_preview.Click
 
         SVG_PreView(False, True)
 
@@ -264,9 +263,8 @@ Public Class SVG出力ToolBox
             Dim maskBuffer2 As Byte() = New Byte(width * 3 * height - 1) {}
             GL.ReadPixels(0, 0, width, height, OpenTK.Graphics.OpenGL.PixelFormat.Rgb, PixelType.UnsignedByte, maskBuffer2)
 
-            ' Option Strict Off lets these Double counters index the arrays.
+            ' Option Strict Off lets this Double counter index the arrays.
             Dim buf_s As Double = 0 'maskBufferカウント用
-            Dim buf4_s As Double = 0 'maskBuffer4カウント用
             For y = 0 To height - 2
                 For x = 0 To width - 1
                     Dim col As System.Drawing.Color = System.Drawing.Color.FromArgb(255, maskBuffer2(buf_s + 0), maskBuffer2(buf_s + 1), maskBuffer2(buf_s + 2))
@@ -277,7 +275,6 @@ Public Class SVG出力ToolBox
             Next
 
             buf_s = 0 'maskBufferカウント用 初期化
-            buf4_s = 0 'maskBuffer4カウント用 初期化
             For y = 0 To height - 2
                 For x = 0 To width - 1
                     Dim highchar As Byte = maskBuffer(buf_s + 0) And &HF0
@@ -301,14 +298,13 @@ Public Class SVG出力ToolBox
                     bmp.SetPixel(x, height - 1 - y, col)
 skip1:
                     buf_s = buf_s + 3
-                    buf4_s = buf4_s + 1
                 Next
             Next
 
             bmp.Save(maskedPictName, ImageFormat.Png)
             bmp.Dispose()
             bmp2.Dispose()
-            Dim p1 As System.Diagnostics.Process = System.Diagnostics.Process.Start(maskedPictName)
+            System.Diagnostics.Process.Start(maskedPictName)
 
 
         End If
@@ -328,10 +324,10 @@ skip1:
         Dim t2dc As Point
         Dim 連続区間 As List(Of Integer) = New List(Of Integer)
         Dim 不連続区間 As List(Of Integer) = New List(Of Integer)
-        ' Lines are identified in the mask by their position in 線2D_arr. IsMasknothing starts at 0
+        ' Lines are identified in the mask by their position in 線2D_arr. 線マスクID starts at 0
         ' and rises by one per line, so the order the lines were drawn into the mask must match
         ' this loop's order.
-        Dim IsMasknothing As Integer = 0
+        Dim 線マスクID As Integer = 0
         For Each tsen As 線2D_class In 線2D_arr
             t3ds = ハンドルポイント(tsen.起点Index).point_3D
             t3de = ハンドルポイント(tsen.終点Index).point_3D
@@ -363,7 +359,7 @@ skip1:
 
 
                 Dim msk As List(Of Integer) = マスクパターンread(maskX, maskY, width, height)
-                Dim isIs_s As Boolean = msk.Exists(Function(c) c = IsMasknothing)
+                Dim Is始点側可視 As Boolean = msk.Exists(Function(c) c = 線マスクID)
 
 
                 Dim 検査点_e As Point = uprojectLIB._2D投影(pt2(2), pan)
@@ -371,15 +367,15 @@ skip1:
                 maskY = CInt(height - 検査点_e.Y)
 
                 msk = マスクパターンread(maskX, maskY, width, height)
-                Dim isIs_e As Boolean = msk.Exists(Function(c) c = IsMasknothing)
+                Dim Is終点側可視 As Boolean = msk.Exists(Function(c) c = 線マスクID)
 
                 ' A segment counts as visible only when the line's own ID is found around both
                 ' sample points.
-                Dim Is水平垂直 As Boolean = isIs_e And isIs_s
+                Dim Is可視 As Boolean = Is終点側可視 And Is始点側可視
 
                 ' Consecutive visible segment indices build one run. When visibility flips, the
                 ' other kind of run is flushed as a single solid or dashed piece.
-                If Is水平垂直 Then
+                If Is可視 Then
 
                     連続区間.Add(i) '追加
 
@@ -416,7 +412,7 @@ skip1:
                 '不連続区間吐き出し
                 Buf吐き出し(False, 不連続区間, hosei分割数, tsen.type1, tsen.type2, Tuple.Create(t3ds, t3dc, t3de), Tuple.Create(t2ds, t2dc, t2de), tpstack, IsOutToSVG)
             End If
-            IsMasknothing += 1
+            線マスクID += 1
         Next
         drawobj()
 
@@ -469,7 +465,6 @@ skip1:
     Private Function マスクパターンread(x As Integer, y As Integer, xmax As Integer, ymax As Integer) As List(Of Integer)
 
         Dim cBuf(2) As Byte
-        Dim cBuf1(2) As Byte
         Dim maskID As New List(Of Integer)
         For yy = y - 1 To y + 1
             If (yy < 0) Then Continue For
@@ -530,7 +525,6 @@ skip1:
         Dim hColor As SolidColorBrush = Nothing
         Dim hColor2 As SolidColorBrush = Nothing
 
-        Dim Isスルー As Boolean
 
         Dim w As Integer = Mat4_Viewport(2)
         Dim h As Integer = Mat4_Viewport(3)
@@ -570,7 +564,6 @@ skip1:
                 Exit Sub '３ピクセル以下ならスルー
             End If
 
-            Isスルー = (線type2 <> 線2DType2.通常)
 
             SVG出力Str_直線(Is実線, New Point(s.X, s.Y), New Point(e.X, e.Y), hColor2, hSVG_base)
 
@@ -754,18 +747,15 @@ skip1:
         Dim v2 As Vector3 = New Vector3(直線2終点.X - 直線2始点.X, 直線2終点.Y - 直線2始点.Y, 0)
 
 
-        Dim crossProduct_känez As Single = Vector3.Cross(New Vector3(v1.X, v1.Y, 0), New Vector3(v2.X, v2.Y, 0)).Z
+        Dim crossProduct As Single = Vector3.Cross(New Vector3(v1.X, v1.Y, 0), New Vector3(v2.X, v2.Y, 0)).Z
 
-        If crossProduct_känez = 0 Then
+        If crossProduct = 0 Then
             Return New Point(Single.MinValue, Single.MinValue)
         End If
         Dim v3 As Vector3 = New Vector3(直線2始点.X - 直線1始点.X, 直線2始点.Y - 直線1始点.Y, 0)
         Dim v4 As Vector3 = New Vector3(直線2終点.X - 直線2始点.X, 直線2終点.Y - 直線2始点.Y, 0)
-        Dim v5 As Vector3 = New Vector3(直線1終点.X - 直線1始点.X, 直線1終点.Y - 直線1始点.Y, 0)
-        Dim v6 As Vector3 = New Vector3(直線1始点.X - 直線2始点.X, 直線1始点.Y - 直線2始点.Y, 0)
 
-        Dim t2 As Single = Vector3.Cross(v3, v4).Z / crossProduct_känez
-        Dim t1 As Single = Vector3.Cross(v5, v6).Z / crossProduct_känez
+        Dim t2 As Single = Vector3.Cross(v3, v4).Z / crossProduct
         Return New Point(直線1始点.X + (t2 * (直線1終点.X - 直線1始点.X)), 直線1始点.Y + (t2 * (直線1終点.Y - 直線1始点.Y)))
     End Function
 
@@ -864,8 +854,7 @@ skip1:
 
         ' Formats with up to three decimals and drops trailing zeros: 3.14159 → "3.142", 2.0 →
         ' "2". The decimal separator is always a point, as SVG requires.
-        Dim si2 As String = String.Format(Globalization.CultureInfo.InvariantCulture, "{0:0.###}", si)
-        Return si2
+        Return String.Format(Globalization.CultureInfo.InvariantCulture, "{0:0.###}", si)
 
     End Function
 
@@ -913,7 +902,7 @@ skip1:
 
     End Sub
 
-    Private Async Sub MainWindow_PreviewKeyDown(sender As Object, e As Input.KeyEventArgs) Handles Me.PreviewKeyDown
+    Private Async Sub SVG出力ToolBox_PreviewKeyDown(sender As Object, e As Input.KeyEventArgs) Handles Me.PreviewKeyDown
         Await Task.Delay(4)
 
         Select Case e.Key
@@ -930,7 +919,7 @@ skip1:
 
     End Sub
 
-    Public Async Sub Sli1_ValueChanged(sender As Object, e As RoutedPropertyChangedEventArgs(Of Double)) Handles Sli_多角形前後.ValueChanged
+    Public Async Sub Sli_多角形前後_ValueChanged(sender As Object, e As RoutedPropertyChangedEventArgs(Of Double)) Handles Sli_多角形前後.ValueChanged
 
         If Sli_多角形前後.ActualWidth < 1.0 Then Exit Sub '計算中の場合
 

@@ -29,9 +29,6 @@ Public Class char選択ToolBox
 
 
     Private Sub thisToolBox_LocationChanged(sender As Object, e As EventArgs) Handles Me.LocationChanged
-        If TryCast(Me, Window) Is Nothing Then
-            Return
-        End If
         ToolBox移動制限(Me)
 
     End Sub

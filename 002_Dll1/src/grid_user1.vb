@@ -444,8 +444,7 @@ Public Class grid_user1
     Private Sub Update_tx_透明度()
         Dim A1 As Single = sl1.Value
         ' Two decimals, for example 0.5 shows as "0.50".
-        Dim result As String = String.Format("{0:F2}", A1)
-        tx_透明度.Text = result
+        tx_透明度.Text = String.Format("{0:F2}", A1)
         Dim dd0 = GP.登録テクスチャー_カバー.Find(Function(c As Tuple(Of Integer, String, Boolean, Single)) c.Item1 = Me.id)
 
         If Not dd0 Is Nothing AndAlso GP.登録テクスチャー_カバー非表示要素.Contains(Me.id) Then

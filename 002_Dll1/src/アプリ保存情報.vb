@@ -120,8 +120,7 @@ Public Class アプリ保存情報
     ''' as it is.
     ''' </summary>
     Public Shared Sub 文字列解析v2(s1() As String)
-        Dim p1 As Integer = s1.Length
-        If p1 <> 23 Then Exit Sub
+        If s1.Length <> 23 Then Exit Sub
         maker = s1(0)
         name = s1(1)
         comment = s1(2)
@@ -204,8 +203,7 @@ Public Class アプリ保存情報
 
     Public Shared Function showBoolean(b As Boolean) As String
         ' CInt(True) is -1 in VB, so True is written as "-1" and False as "0".
-        Dim p1 As Integer = CInt(b)
-        Return p1.ToString
+        Return CInt(b).ToString
     End Function
 
     ''' <summary>

@@ -79,8 +79,8 @@ Public Class テクスチャー貼り付けClass
 
         Dim imgHeight As Integer
         Dim imgWidth As Integer
-        Dim imgShasei As Single
-        Dim ス As BitmapImage = Nothing
+        Dim img縦横比 As Single
+        Dim 画像 As BitmapImage = Nothing
 
         ' Brightness above 1 is clamped so that alpha values computed from it stay at or below
         ' 255.
@@ -93,36 +93,36 @@ Public Class テクスチャー貼り付けClass
         If Path.GetExtension(fs).ToLower = ".png" Then IS透過png = True
 
         Try
-            ス = New BitmapImage(New Uri(fs))
+            画像 = New BitmapImage(New Uri(fs))
         Catch ex As Exception
             Return
         End Try
-        imgHeight = ス.PixelHeight
-        imgWidth = ス.PixelWidth
+        imgHeight = 画像.PixelHeight
+        imgWidth = 画像.PixelWidth
         ' A zero width returns here, which also keeps the ratio below from dividing by zero.
         If imgWidth = 0 Then Return
-        imgShasei = imgHeight / imgWidth 'テクスチャーの写真の縦横長さ比　初期状態
+        img縦横比 = imgHeight / imgWidth 'テクスチャーの写真の縦横長さ比　初期状態
 
-        If ス.Height >= Forms.Screen.PrimaryScreen.Bounds.Height Then '縮小率の決定
+        If 画像.Height >= Forms.Screen.PrimaryScreen.Bounds.Height Then '縮小率の決定
             imgHeight = Forms.Screen.PrimaryScreen.Bounds.Height
-            imgWidth = imgHeight / imgShasei
+            imgWidth = imgHeight / img縦横比
         End If
-        If ス.Width >= Forms.Screen.PrimaryScreen.Bounds.Width Then
+        If 画像.Width >= Forms.Screen.PrimaryScreen.Bounds.Width Then
             imgWidth = Forms.Screen.PrimaryScreen.Bounds.Width '縮小不可ならhd日画面にあわせる
-            imgHeight = imgWidth * imgShasei
+            imgHeight = imgWidth * img縦横比
         End If
         ' Rounds the width up to a multiple of 8 and keeps the ratio. Example: 1001x751 gives
         ' width 1008 and height 756, so the stored ratio is 0.75.
         If imgWidth Mod 8 <> 0 Then
             imgWidth = 8 * (Int(imgWidth / 8) + 1)
-            imgHeight = imgWidth * imgShasei
+            imgHeight = imgWidth * img縦横比
         End If
-        imgShasei = imgHeight / imgWidth 'テクスチャーの写真の縦横長さ比　再計算値　8の倍数になっている
+        img縦横比 = imgHeight / imgWidth 'テクスチャーの写真の縦横長さ比　再計算値　8の倍数になっている
 
-        textures_縦横比率(登録テクスチャー番号 - 1) = imgShasei
+        textures_縦横比率(登録テクスチャー番号 - 1) = img縦横比
 
         'テクスチャーの読み込み
-        Dim BF2 As New FormatConvertedBitmap(ス, Media.PixelFormats.Bgra32, Nothing, 0.0)
+        Dim BF2 As New FormatConvertedBitmap(画像, Media.PixelFormats.Bgra32, Nothing, 0.0)
         Dim BF2width As Integer = BF2.PixelWidth
         Dim BF2Height As Integer = BF2.PixelHeight
         ' Bgra32 uses 4 bytes per pixel, and no row padding is requested.
@@ -138,14 +138,14 @@ Public Class テクスチャー貼り付けClass
         ' Bgra32 stores bytes as B,G,R,A, so swapping bytes 0 and 2 gives the R,G,B,A order
         ' expected by PixelFormat.Rgba.
         For i2 As Integer = 0 To pixels124b.Length - 1 Step 4
-            Dim r1 As Byte = pixels124b(i2 + 0)
+            Dim b1 As Byte = pixels124b(i2 + 0)
             Dim g1 As Byte = pixels124b(i2 + 1)
-            Dim b1 As Byte = pixels124b(i2 + 2)
+            Dim r1 As Byte = pixels124b(i2 + 2)
             Dim a1 As Byte = pixels124b(i2 + 3)
 
-            pixels2b(i + 0) = b1
+            pixels2b(i + 0) = r1
             pixels2b(i + 1) = g1
-            pixels2b(i + 2) = r1
+            pixels2b(i + 2) = b1
             pixels2b(i + 3) = a1
 
             If IS透過png = True Then
@@ -177,7 +177,7 @@ Public Class テクスチャー貼り付けClass
         GL.TexParameterI(TextureTarget.Texture2D, TextureParameterName.TextureWrapS, New Integer() {TextureWrapMode.Repeat})
         GL.TexParameterI(TextureTarget.Texture2D, TextureParameterName.TextureWrapT, New Integer() {TextureWrapMode.Repeat})
 
-        If ス IsNot Nothing Then ス = Nothing
+        If 画像 IsNot Nothing Then 画像 = Nothing
     End Sub
     ''' <summary>
     ''' Orders registered textures by their texture number.

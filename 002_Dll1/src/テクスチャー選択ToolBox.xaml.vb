@@ -22,7 +22,6 @@ Public Class テクスチャー選択ToolBox
     End Sub
 
     Private Sub thisToolBox_LocationChanged(sender As Object, e As EventArgs) Handles Me.LocationChanged
-        If TypeOf Me Is System.Windows.Window = False Then Exit Sub
         GP.ToolBox移動制限(Me)
     End Sub
 
@@ -31,13 +30,13 @@ Public Class テクスチャー選択ToolBox
 
         '画像追加のコンテキストメニュー表示
         Dim itemAdd As MenuItem = New MenuItem()
-        Dim itemAbout As MenuItem = New MenuItem()
+        Dim itemCancel As MenuItem = New MenuItem()
         itemAdd.Header = "テクスチャー追加"
-        itemAbout.Header = "キャンセル"
+        itemCancel.Header = "キャンセル"
 
         ' ContextMenu に MenuItem を追加
         menuListBox.Items.Add(itemAdd)
-        menuListBox.Items.Add(itemAbout)
+        menuListBox.Items.Add(itemCancel)
         AddHandler itemAdd.Click, AddressOf 画像追加
 
         grid1.ContextMenu = menuListBox
@@ -112,10 +111,10 @@ Public Class テクスチャー選択ToolBox
         item = GP.登録テクスチャー.Find(Function(c) c.Item1 = id)
         If item Is Nothing = False Then
             GP.登録テクスチャー.Remove(item)
-            Dim cash As Tuple(Of String, System.Windows.Media.Imaging.BitmapImage)
-            cash = GP.テクスチャー画像キャッシュ.Find(Function(c) c.Item1 = item.Item2)
-            If Not cash Is Nothing Then
-                GP.テクスチャー画像キャッシュ.Remove(cash)
+            Dim cache As Tuple(Of String, System.Windows.Media.Imaging.BitmapImage)
+            cache = GP.テクスチャー画像キャッシュ.Find(Function(c) c.Item1 = item.Item2)
+            If Not cache Is Nothing Then
+                GP.テクスチャー画像キャッシュ.Remove(cache)
             End If
 
             GL.DeleteTexture(テクスチャー貼り付けClass.texturesArr(id - 1) + 1)
@@ -129,8 +128,7 @@ Public Class テクスチャー選択ToolBox
     Public Sub 画像変更(ByVal id As Integer)
         If GP.登録テクスチャー.Count < 1 Then Exit Sub
 
-        Dim Counter As Tuple(Of Integer, String, Boolean, Single)
-        Counter = Nothing
+        Dim item As Tuple(Of Integer, String, Boolean, Single)
 
         Dim fileDialog As Microsoft.Win32.OpenFileDialog = New Microsoft.Win32.OpenFileDialog()
         fileDialog.Title = "テクスチャー画像ファイルの選択"
@@ -140,14 +138,14 @@ Public Class テクスチャー選択ToolBox
             Exit Sub
         End If
 
-        Counter = GP.登録テクスチャー.Find(Function(c) c.Item1 = id)
-        If Not Counter Is Nothing Then
-            GP.登録テクスチャー.Remove(Counter)
-            GP.登録テクスチャー.Add(Tuple.Create(Counter.Item1, _
+        item = GP.登録テクスチャー.Find(Function(c) c.Item1 = id)
+        If Not item Is Nothing Then
+            GP.登録テクスチャー.Remove(item)
+            GP.登録テクスチャー.Add(Tuple.Create(item.Item1, _
                                                  fileDialog.FileName, _
-                                                 Counter.Item3, _
-                                                 Counter.Item4))
-            テクスチャー貼り付けClass.setupTexture(Counter.Item1, fileDialog.FileName, Counter.Item3, Counter.Item4)
+                                                 item.Item3, _
+                                                 item.Item4))
+            テクスチャー貼り付けClass.setupTexture(item.Item1, fileDialog.FileName, item.Item3, item.Item4)
             disp_選択中画像()
         End If
 
@@ -158,7 +156,6 @@ Public Class テクスチャー選択ToolBox
     ' リストから選択された画像をUIに貼り付ける
     '---------------------------------------------------------
     Public Sub disp_選択中画像()
-        Dim list As List(Of Tuple(Of Integer, String, Boolean, Single))
         Dim item As Tuple(Of Integer, String, Boolean, Single)
         Dim uc As grid_user1 = Nothing
 
@@ -222,7 +219,7 @@ Public Class テクスチャー選択ToolBox
                     bi = CType(img.Source, BitmapImage)
                     If bi.UriSource.IsAbsoluteUri Then
                         FilePath = bi.UriSource.LocalPath
-                        Dim p As Process = Process.Start(FilePath)
+                        Process.Start(FilePath)
                     End If
                     Exit For
                 End If

@@ -22,13 +22,13 @@ Public Class ハンドルポイントclass
 
     ''' <summary>
     ''' 16-byte layout: x, y and z as Single at offsets 0, 4 and 8, then IsLocked as Int32 at 12, in
-    ''' this machine's byte order. Coordinates are narrowed to Single.
+    ''' this machine's byte order.
     ''' </summary>
     Public Function toarray() As Byte()
         Dim tmp = New Byte(15) {}
-        Array.Copy(System.BitConverter.GetBytes(CSng(point_3D.x)), 0, tmp, 0, 4)
-        Array.Copy(System.BitConverter.GetBytes(CSng(point_3D.y)), 0, tmp, 4, 4)
-        Array.Copy(System.BitConverter.GetBytes(CSng(point_3D.z)), 0, tmp, 8, 4)
+        Array.Copy(System.BitConverter.GetBytes(point_3D.x), 0, tmp, 0, 4)
+        Array.Copy(System.BitConverter.GetBytes(point_3D.y), 0, tmp, 4, 4)
+        Array.Copy(System.BitConverter.GetBytes(point_3D.z), 0, tmp, 8, 4)
         Array.Copy(System.BitConverter.GetBytes(IsLocked), 0, tmp, 12, 4)
         Return tmp
     End Function
@@ -47,10 +47,10 @@ Public Class ハンドルポイントclass
         Return res
     End Function
 
-    Public Sub New(p3 As Point3DUser, _系統 As Integer)
+    Public Sub New(p3 As Point3DUser, _IsLocked As Integer)
         Me.index = -1
         point_3D = p3
-        IsLocked = _系統
+        IsLocked = _IsLocked
         Isマーク = False
     End Sub
     ''' <summary>

@@ -22,7 +22,6 @@ Public Class ブロック変形ToolBox
     End Sub
 
     Private Sub thisToolBox_LocationChanged(sender As Object, e As EventArgs) Handles Me.LocationChanged
-        If TryCast(Me, Window) Is Nothing Then Return
         ToolBox移動制限(Me)
     End Sub
 

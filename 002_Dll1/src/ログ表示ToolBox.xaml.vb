@@ -10,7 +10,6 @@ Public Class ログ表示ToolBox
     End Sub
 
     Private Sub thisToolBox_LocationChanged(sender As Object, e As EventArgs) Handles Me.LocationChanged
-        If TryCast(Me, Window) Is Nothing Then Return
         ToolBox移動制限(Me)
     End Sub
 

@@ -72,7 +72,7 @@ Public Class 多角形基本Class
 
     Public Function get法線() As Vector3
         Dim ans As Vector3
-        Dim p1, p2, p3 As Point3DUser
+        Dim p3 As Point3DUser
         Dim l1, l2 As 線2D_class
         ' A 2-sided face uses the control point of its first Bezier edge as the third point. If
         ' neither edge is a Bezier, or 角数 is anything other than 2 to 4, the zero vector is
@@ -248,7 +248,7 @@ Public Class 多角形基本Class
         ps(base_point) = work1
         base_point = base_point + 1
 
-        Array.Copy(BitConverter.GetBytes(CType(Me.uv角度, Single)), 0, ps, base_point, 4)
+        Array.Copy(BitConverter.GetBytes(Me.uv角度), 0, ps, base_point, 4)
         base_point = base_point + 4
 
         ' Point coordinates are Double and are narrowed to Single here.
@@ -266,13 +266,13 @@ Public Class 多角形基本Class
         Array.Copy(BitConverter.GetBytes(Me.テクスチャー番号), 0, ps, base_point, 1)
         base_point = base_point + 1
 
-        Array.Copy(BitConverter.GetBytes(CType(Me.テクスチャー単色.Color.A, Byte)), 0, ps, base_point, 1)
+        Array.Copy(BitConverter.GetBytes(Me.テクスチャー単色.Color.A), 0, ps, base_point, 1)
         base_point = base_point + 1
-        Array.Copy(BitConverter.GetBytes(CType(Me.テクスチャー単色.Color.R, Byte)), 0, ps, base_point, 1)
+        Array.Copy(BitConverter.GetBytes(Me.テクスチャー単色.Color.R), 0, ps, base_point, 1)
         base_point = base_point + 1
-        Array.Copy(BitConverter.GetBytes(CType(Me.テクスチャー単色.Color.G, Byte)), 0, ps, base_point, 1)
+        Array.Copy(BitConverter.GetBytes(Me.テクスチャー単色.Color.G), 0, ps, base_point, 1)
         base_point = base_point + 1
-        Array.Copy(BitConverter.GetBytes(CType(Me.テクスチャー単色.Color.B, Byte)), 0, ps, base_point, 1)
+        Array.Copy(BitConverter.GetBytes(Me.テクスチャー単色.Color.B), 0, ps, base_point, 1)
         base_point = base_point + 1
 
         ' The polygon case writes one Boolean byte at 60 and ends the record at 61. The Lips case
@@ -286,7 +286,7 @@ Public Class 多角形基本Class
         Else
             Dim temp As Lips型表現Class
             temp = CType(obj, Lips型表現Class)
-            Array.Copy(BitConverter.GetBytes(CType(temp.直線に近い辺, Integer)), 0, ps, base_point, 4)
+            Array.Copy(BitConverter.GetBytes(temp.直線に近い辺), 0, ps, base_point, 4)
             base_point = base_point + 4
         End If
 
@@ -299,7 +299,6 @@ Public Class 多角形基本Class
     End Function
     Public Sub New(_角数 As Integer)
         '２角形対応
-        Dim tex各面 As Boolean
         Me.角数 = _角数
         Me.Is表示 = True
         Select Case _角数
@@ -319,7 +318,6 @@ Public Class 多角形基本Class
             Case Else
                 Return
         End Select
-        tex各面 = GP.選択中TexOrPict
         ' The selected texture number is 1-based and is stored 0-based. Number 200 marks a
         ' solid-colour face.
         If GP.選択中TexOrPict Then

@@ -12,7 +12,7 @@ Public Class 多角形表裏反転Class
         For Each p In 多角形情報統合
 
             If p.FG1 = 0 And 表裏反転多角形list.ContainsKey(p.頂点str) Then
-                Dim tapple As Tuple(Of Integer(), Integer(), String) = CType(表裏反転多角形list.Item(p.頂点str), Tuple(Of Integer(), Integer(), String))
+                Dim tapple As Tuple(Of Integer(), Integer(), String) = 表裏反転多角形list.Item(p.頂点str)
                 表裏反転多角形list2.Add(tapple.Item3)
                 Return Tuple.Create(i, tapple.Item3)
             End If
@@ -48,10 +48,6 @@ Public Class 多角形表裏反転Class
             End If
 
         Next
-        Dim m = 組み合わせテストClass.多角形表現list
-        Dim m2 = 組み合わせテストClass.多角形表現list_被除外
-        Dim ml = 組み合わせテストClass.Lips形表現list
-        Dim ml2 = 組み合わせテストClass.Lips形表現list_被除外
     End Sub
 
     ''' <summary>

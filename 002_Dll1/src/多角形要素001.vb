@@ -29,11 +29,11 @@ Public Class 多角形要素001
 
     Public Overloads Function Equals(ByVal other As 多角形要素001) As Boolean Implements IEquatable(Of 多角形要素001).Equals
 
-        If TryCast(other, 多角形要素001) Is Nothing Then
+        If other Is Nothing Then
             Return False
         End If
 
-        Dim O As 多角形要素001 = CType(other, 多角形要素001)
+        Dim O As 多角形要素001 = other
         If 頂点.Length = 3 AndAlso O.頂点.Length = 3 Then
             If 頂点sorted(0) = O.頂点sorted(0) AndAlso 頂点sorted(1) = O.頂点sorted(1) AndAlso 頂点sorted(2) = O.頂点sorted(2) Then Return True
         End If

@@ -45,7 +45,6 @@ Public Class 多角形解除ToolBox
     End Sub
 
     Private Sub thisToolBox_LocationChanged(sender As Object, e As EventArgs) Handles Me.LocationChanged
-        If TryCast(Me, Window) Is Nothing Then Return
         ToolBox移動制限(Me)
     End Sub
 

@@ -19,7 +19,6 @@ Public Class 線2D_class
     ''' </summary>
     Public Function toarray() As Byte()
         Dim ps(16) As Byte
-        Dim p As Short
         Dim work As Byte = 0
         Array.Copy(BitConverter.GetBytes(CType(type1, Byte)), 0, ps, 0, 1)
         Array.Copy(BitConverter.GetBytes(CType(type2, Byte)), 0, ps, 1, 1)
@@ -136,7 +135,6 @@ Public Class 線2D_class
     End Function
 
     Public Sub 線削除()
-        Dim index As Integer = GP.線2D_arr.FindIndex(Function(c As 線2D_class) c Is Me)
         ' Removing a line shifts every later line down one place in GP.線2D_arr. Faces hold 辺 as
         ' positions in that list.
         GP.線2D_arr.Remove(Me)

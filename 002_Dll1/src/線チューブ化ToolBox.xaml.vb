@@ -70,7 +70,7 @@ Public Class 線チューブ化ToolBox
 
     Private Sub Sli_太さ_ValueChanged()
 
-        Dim deets As New Collections.Generic.List(Of 線2D_class)
+        Dim 削除する線 As New Collections.Generic.List(Of 線2D_class)
         ' With no lines at all, no undo entry is pushed.
         If GP.線2D_arr.Count < 1 Then Exit Sub
 
@@ -103,14 +103,14 @@ Public Class 線チューブ化ToolBox
             End If
 
             If Not CB_元の線を残す.IsChecked AndAlso Not 結果 Then
-                deets.Add(GP.線2D_arr(i))
+                削除する線.Add(GP.線2D_arr(i))
 
             End If
 
         Next
 
-        If deets.Count > 0 Then
-            For Each j In deets
+        If 削除する線.Count > 0 Then
+            For Each j In 削除する線
                 ' Only lines that are still selected are removed.
                 If j.IsSelected = True Then
                     GP.線2D_arr.Remove(j)
@@ -126,9 +126,7 @@ Public Class 線チューブ化ToolBox
 
     Private Sub thisToolBox_LocationChanged(sender As Object, e As EventArgs) Handles Me.LocationChanged
 
-        If Not TryCast(Me, Window) Is Nothing Then
-            GP.ToolBox移動制限(Me)
-        End If
+        GP.ToolBox移動制限(Me)
     End Sub
 
     Private Sub 線チューブ化ToolBox_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
@@ -150,31 +148,31 @@ Public Class 線チューブ化ToolBox
         Dim x_min As Single = Single.MaxValue, y_min As Single = Single.MaxValue, z_min As Single = Single.MaxValue
         Dim x_max As Single = Single.MinValue, y_max As Single = Single.MinValue, z_max As Single = Single.MinValue
 
-        For Each aaa As Point3DUser In selectps
-            If aaa.x > x_max Then x_max = aaa.x
-            If aaa.y > y_max Then y_max = aaa.y
-            If aaa.z > z_max Then z_max = aaa.z
+        For Each p As Point3DUser In selectps
+            If p.x > x_max Then x_max = p.x
+            If p.y > y_max Then y_max = p.y
+            If p.z > z_max Then z_max = p.z
 
-            If aaa.x < x_min Then x_min = aaa.x
-            If aaa.y < y_min Then y_min = aaa.y
-            If aaa.z < z_min Then z_min = aaa.z
+            If p.x < x_min Then x_min = p.x
+            If p.y < y_min Then y_min = p.y
+            If p.z < z_min Then z_min = p.z
         Next
 
-        Dim 同じ幅 = New List(Of Single)
-        Dim deets As Single
+        Dim 各軸の幅 = New List(Of Single)
+        Dim 幅 As Single
 
         ' Each axis extent is capped at 1000, and half the largest becomes the slider maximum:
         ' extents 40, 10 and 0 give 20. With nothing selected the extents overflow, cap at 1000,
         ' and the maximum is 500.
-        deets = Math.Abs(x_max - x_min)
-        同じ幅.Add(If(deets > 1000, 1000, deets))
-        deets = Math.Abs(y_max - y_min)
-        同じ幅.Add(If(deets > 1000, 1000, deets))
-        deets = Math.Abs(z_max - z_min)
-        同じ幅.Add(If(deets > 1000, 1000, deets))
+        幅 = Math.Abs(x_max - x_min)
+        各軸の幅.Add(If(幅 > 1000, 1000, 幅))
+        幅 = Math.Abs(y_max - y_min)
+        各軸の幅.Add(If(幅 > 1000, 1000, 幅))
+        幅 = Math.Abs(z_max - z_min)
+        各軸の幅.Add(If(幅 > 1000, 1000, 幅))
 
         Dim x_len As Single
-        x_len = 同じ幅.Max / 2
+        x_len = 各軸の幅.Max / 2
 
         Sli_起点太さ.Maximum = x_len
         Sli_終点太さ.Maximum = x_len

@@ -22,7 +22,6 @@ Public Class 顔投影ToolBox
     Private Property undo登録済み As Boolean = False
 
     Private Sub thisToolBox_LocationChanged(sender As Object, e As EventArgs) Handles Me.LocationChanged
-        If TryCast(Me, Window) Is Nothing Then Return
         ToolBox移動制限(Me)
     End Sub
 
